@@ -1,0 +1,4 @@
+Partial Class AnsatzerfassungControl
+    Inherits System.Windows.Forms.UserControl
+
+End Class

@@ -1,0 +1,6 @@
+namespace MiraRex.Compression {
+	public interface ICompressionInfo {
+		long CompressedBytes {get;}
+		long UncompressedBytes {get;}
+	}
+}

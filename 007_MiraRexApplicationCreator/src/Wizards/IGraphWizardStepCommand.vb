@@ -1,0 +1,18 @@
+Namespace Wizards
+
+  ''' <summary>
+  ''' Contain the execution code for such anlysis/wizard
+  ''' </summary>
+  Public Interface IGraphWizardStepCommand
+    Inherits INamedObject
+
+    ''' <summary>
+    ''' Executes the data transfer in such a wizard using the given execution
+    ''' arguments buffer.
+    ''' </summary>
+    ''' <param name="args"></param>
+    Sub Execute(ByVal args As GraphWizardStepCommandExecutionArgs)
+
+  End Interface
+
+End Namespace

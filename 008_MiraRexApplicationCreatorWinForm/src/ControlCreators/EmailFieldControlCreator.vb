@@ -1,0 +1,36 @@
+Imports MiraRex.ApplicationCreator.WinForms.DataControls
+Imports MiraRex.ApplicationCreator.FieldTypes
+Imports MiraRex.WinForms.StandardForms
+
+Namespace ControlCreators
+Public Class EmailFieldControlCreator
+    Inherits ControlCreatorBase
+
+    <System.Diagnostics.CodeAnalysis.SuppressMessage("Microsoft.Reliability", "CA2000:Dispose objects before losing scope")>
+    Public Overrides Sub CreateControl(ByVal info As ControlCreatorInfo)
+
+        ' Only EmailField is handled. The length limit comes from the field.
+        If TypeOf info.Field Is EmailField Then
+            Dim StringField As EmailField = CType(info.Field, EmailField)
+            Dim TextBox As EmailTextBox
+            TextBox = New EmailTextBox
+            With TextBox
+                .Name = info.Field.Name
+                .MaxLength = StringField.MaxLength
+                .NoEdit = Not info.Editable
+                .Field = StringField
+                ' Scaling comes after the properties are set.
+                VisualStyleForm.ScaleControlToScaleFactor(CType(TextBox, System.Windows.Forms.Control))
+            End With
+            ' The control is not disposed here. It is handed on, bound through DatabaseValue and
+            ' shown with a label.
+            info.Control = TextBox
+            info.AddLabel = True
+            info.BoundProperty = "DatabaseValue"
+            info.WidthStyle = ControlCreatorInfo.SizeStyle.Maximum
+        End If
+
+    End Sub
+
+End Class
+End Namespace

@@ -1,0 +1,23 @@
+Imports MiraRex.ApplicationCreator.FieldTypes
+
+Namespace ControlCreators
+    ''' <summary>
+    ''' Creates data display controls for <see cref="TimestampField"/> fields.
+    ''' </summary>
+    Public Class TimestampFieldControlCreator
+        Inherits StringFieldControlCreator
+
+        ''' <summary>
+        ''' Creates the control.
+        ''' </summary>
+        Public Overrides Sub CreateControl(ByVal info As ControlCreatorInfo)
+            If TypeOf info.Field Is TimestampField Then
+                ' This field is display-only: info.Editable is forced to False after the text
+                ' control is created.
+                CreateTextControl(info, 1)
+                info.WidthStyle = ControlCreatorInfo.SizeStyle.Maximum
+                info.Editable = False
+            End If
+        End Sub
+    End Class
+End Namespace

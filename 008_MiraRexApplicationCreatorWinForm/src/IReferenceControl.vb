@@ -1,0 +1,6 @@
+''' <summary>
+''' Implemented by controls that show reference data and can reload it on request.
+''' </summary>
+Public Interface IReferenceControl
+    Sub ReloadReferenceData()
+End Interface

@@ -1,0 +1,11 @@
+Namespace TableActions
+Public Class ExecuteProcedureInvocationGroupTableAction
+    Inherits InvokeWizardTableAction
+
+    Public Sub New(ByVal viewName As String, ByVal options As TableActionOptions)
+        ' The wizard receives the primary key of the row the action was invoked from.
+        MyBase.New(viewName, options, Function(args) New ExecuteProcedureInvocationGroupWizard(args.InvokingPrimaryKey))
+    End Sub
+
+End Class
+End Namespace

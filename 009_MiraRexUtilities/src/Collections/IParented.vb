@@ -1,0 +1,14 @@
+Namespace Collections
+
+	''' <summary>
+	''' Provides the implementation for an object that has a parent instance
+	''' </summary>
+	''' <typeparam name="TParent">The non-null type of the parent instance</typeparam>
+	Public Interface IParented(Of TParent)
+
+		''' <summary>Called after the parent changed</summary>
+		Sub OnParentChanged(e As EventArgs)
+
+	End Interface
+
+End Namespace
