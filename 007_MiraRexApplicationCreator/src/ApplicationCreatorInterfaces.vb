@@ -147,13 +147,6 @@ Public Interface IRowRestrictionExpressionBuilder
   Function ExpressionFound(ByVal builder As RowRestrictionBuilder, ByRef expression As IRowRestrictionExpression) As Boolean
 End Interface
 
-Public Interface IRuntimeCalculator
-  ReadOnly Property Invocations As RuntimeCalculatorInvocations
-  ReadOnly Property InputFieldsForOnFieldValueChangeInvocation As HashSet(Of Field)
-  ReadOnly Property OutputFields As UnboundFieldCollection
-  Sub Invoke(ByVal args As RuntimeCalculatorInvocationArgs)
-End Interface
-
 ''' <summary>
 ''' Works as a pair around serialization: prepare before it, recover after it.
 ''' </summary>
@@ -178,6 +171,7 @@ End Interface
 
 Public Interface IStringSimilarityChecker
   Function AreSimilar(ByVal text1 As String, ByVal text2 As String) As Boolean
+  Property MinimumDifferences As Integer
 End Interface
 
 Public Interface ITableDependentRowRestrictionExpressionBuilder

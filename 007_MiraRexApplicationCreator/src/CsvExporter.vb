@@ -702,7 +702,7 @@ Implements IFileDataExporter
     ''' <param name="accessor">The <see cref="DataAccessor"/> to be exported.</param>
     ''' <param name="transaction">The <see cref="System.Data.IDbTransaction"/> to be used or <c>null</c> (<c>Nothing</c> in Visual Basic).</param>
     ''' <returns>An <see cref="Integer"/> value denoting the number of exported records.</returns>
-    Public Function ExportData(ByVal accessor As DataAccessor, ByVal transaction As System.Data.IDbTransaction) As Integer Implements IFileDataExporter.ExportData
+    Public Function ExportData(ByVal accessor As DataAccessor, ByVal transaction As System.Data.IDbTransaction) As Integer
         Return ExportData(accessor, transaction, New Object() {})
     End Function
     ''' <summary>Exports view data using the specified <see cref="DataAccessor"/> and transaction and the supplied parameters.</summary>
@@ -710,7 +710,7 @@ Implements IFileDataExporter
     ''' <param name="transaction">The <see cref="System.Data.IDbTransaction"/> to be used or <c>null</c> (<c>Nothing</c> in Visual Basic).</param>
     ''' <param name="parameters">A <see cref="ParamArrayAttribute"/> specifying the <see cref="ViewFilter"/> values to be used for the export.</param>
     ''' <returns>An <see cref="Integer"/> value denoting the number of exported records.</returns>
-    Public Function ExportData(ByVal accessor As DataAccessor, ByVal transaction As System.Data.IDbTransaction, ByVal ParamArray parameters() As Object) As Integer Implements IFileDataExporter.ExportData
+    Public Function ExportData(ByVal accessor As DataAccessor, ByVal transaction As System.Data.IDbTransaction, ByVal ParamArray parameters() As Object) As Integer
         ' Code pages: 437 is IBM PC, 1252 Windows Latin-1, 65000 UTF-7 and 65001 UTF-8. Any other
         ' value leaves 0, which GetEncoding maps to the system default ANSI code page.
         Dim codePage As Integer

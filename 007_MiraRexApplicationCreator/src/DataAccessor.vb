@@ -2344,7 +2344,7 @@ Public Class DataAccessor
     ''' that have their configured <see cref="IRuntimeCalculator.Invocations"/> invoked.
     ''' </summary>
     ''' ---------------------------------------------------------------------------------------------
-    Public ReadOnly Property RuntimeCalculatedValues() As FieldValuePairCollection
+    Public ReadOnly Property RuntimeCalculatedValues() As FieldValuePairCollection Implements IUserInterfaceConnector.RuntimeCalculatedValues
         Get
             Return _RuntimeCalculatedValues
         End Get

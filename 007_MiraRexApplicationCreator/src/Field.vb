@@ -24,6 +24,8 @@ Partial Public MustInherit Class Field
   End Enum
 
   Public MustOverride ReadOnly Property DataType() As Type Implements VBCoding.IVbType.DataType
+  Public MustOverride ReadOnly Property SqlServerTypeName() As String
+  Public MustOverride ReadOnly Property VbTypeName() As String
 
   Public MustOverride Function CreateSqlServerParameter() As SqlParameter Implements SqlServer.ISqlServerField.CreateSqlServerParameter
 
@@ -113,7 +115,7 @@ Partial Public MustInherit Class Field
     End Get
   End Property
 
-  Public Overridable Sub AddSqlServerCheckExpression(ByVal conditionBuilder As ConditionBuilder, ByVal serverFieldName As String)
+  Public Overridable Sub AddSqlServerCheckExpression(ByVal conditionBuilder As ConditionBuilder, ByVal serverFieldName As String) Implements ISqlServerField.AddSqlServerCheckExpression
     'Keine Checks beim allgemeinen Field
   End Sub
 
@@ -331,7 +333,7 @@ Partial Public MustInherit Class Field
     End With
   End Function
 
-  Public Overridable Function GetHumanReadableValueExpression(ByVal tableAliasToUse As String, ByVal potentialGroupByExpressions As StringCollection) As String Implements ISqlServerField.GetHumanReadableValueExpression
+  Public Overridable Function GetHumanReadableValueExpression(ByVal tableAliasToUse As String, ByVal potentialGroupByExpressions As StringCollection) As String Implements ISqlFormattable.GetHumanReadableValueExpression
     ' Human-readable columns are returned as the bare column. Other columns go through the
     ' string conversion with nesting level 0.
     If IsValueHumanReadable Then
@@ -393,7 +395,7 @@ Partial Public MustInherit Class Field
     End Get
   End Property
 
-  Public Overridable Function FormatValueForSqlServerReportingServicesUrlParameter(ByVal value As Object) As String Implements SqlServer.ISqlFormattable.FormatValueForSqlServerReportingServicesUrlParameter
+  Public Overridable Function FormatValueForSqlServerReportingServicesUrlParameter(ByVal value As Object) As String Implements SqlServer.ISqlServerField.FormatValueForSqlServerReportingServicesUrlParameter
     If value Is Nothing OrElse Convert.IsDBNull(value) Then
       Return String.Empty
     End If

@@ -9,6 +9,4 @@ Public Interface IRowRestrictionExpression
   Inherits ISqlServerCondition
 
   Sub Check()
-
-  Sub Document(ByVal documenter As RowRestrictionDocumenter)
 End Interface

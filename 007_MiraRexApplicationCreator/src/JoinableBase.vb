@@ -74,6 +74,10 @@ Public MustInherit Class JoinableBase
     End If
   End Function
 
+  Public MustOverride Function AddJoin(ByVal field As GuidField) As Join
+  Public MustOverride Function AddJoin(ByVal field As GuidField, ByVal joinType As JoinType) As Join
+  Public MustOverride Function AddJoin(ByVal precedingField As GuidField, ByVal field As GuidField, ByVal joinType As JoinType) As Join
+
   Public Property Condition As IRowRestrictionExpression
     Get
       Return myCondition

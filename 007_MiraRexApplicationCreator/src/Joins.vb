@@ -112,7 +112,7 @@ Partial Public Class Join
   ''' join exists, that join's preceding table is written instead of myJoinedTable. An optional
   ''' bracketed condition follows, then the next join on a new indented line.
   ''' </summary>
-  Public Sub Document(ByVal documenter As RowRestrictionDocumenter)
+  Public Sub Document(ByVal documenter As RowRestrictionDocumenter) Implements ISqlServerCondition.Document
     Dim joinChar As String
 
     Select Case myJoinType

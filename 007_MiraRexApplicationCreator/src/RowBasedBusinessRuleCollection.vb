@@ -8,7 +8,7 @@ Public Class RowBasedBusinessRuleCollection
 #Region "IDocumentAsProperty Members"
 
   'Structure is documented in Table.Document
-  Public Sub Document(ByVal doc As MiraRex.Utilities.HtmlDocumenter) Implements IDocumentAsProperty.Document
+  Public Sub Document(ByVal doc As MiraRex.Utilities.HtmlDocumenter)
     ' Raised here and lowered at the end of the method, so the caller's heading level is the
     ' same afterwards.
     doc.IncreaseHeadingLevel()
@@ -52,7 +52,7 @@ Public Class RowBasedBusinessRuleCollection
     doc.DecreaseHeadingLevel()
   End Sub
 
-  Public Sub DocumentAsProperty(ByVal propertyName As String, ByVal doc As MiraRex.Utilities.HtmlDocumenter) Implements MiraRex.Utilities.IDocumentAsProperty.DocumentAsProperty
+  Public Sub DocumentAsProperty(ByVal propertyName As String, ByVal doc As HtmlDocumenter) Implements IDocumentAsProperty.DocumentAsProperty
   End Sub
 
 #End Region

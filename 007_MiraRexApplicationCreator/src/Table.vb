@@ -1508,7 +1508,7 @@ Partial Public Class Table
     Return result
   End Function
 
-  Public Overridable Sub RegisterVersioningScopes(ByVal application As ApplicationDescription)
+  Public Overridable Sub RegisterVersioningScopes(ByVal application As ApplicationDescription) Implements IVersionable.RegisterVersioningScopes
   End Sub
 
   Private Readonly _Hints As New HintBaseCollection(Me)
@@ -2650,7 +2650,7 @@ Partial Public Class Table
     Next
   End Sub
 
-  Friend Overridable Sub DataGateWriteAssemblyAttributes(ByVal writer As TextWriter, ByVal describerNamespace As String) Implements IVersionable.DataGateWriteAssemblyAttributes
+  Friend Overridable Sub DataGateWriteAssemblyAttributes(ByVal writer As TextWriter, ByVal describerNamespace As String)
     If String.IsNullOrEmpty(describerNamespace) Then
       Throw New ArgumentNullException("describerNamespace")
     End If

@@ -50,6 +50,14 @@ Namespace SqlServer
     ''' <remarks>The nesting level information is not given here. If you need it, use <see cref="ISqlFormattable.GetSqlToStringExpression"/> and pass 1 for one level and -1 for no nesting limit.</remarks>
     Function GetHumanReadableValueExpression(ByVal tableAliasToUse As String, ByVal potentialGroupByExpressions As StringCollection) As String
 
+    Property FormatString() As String
+
+    ReadOnly Property IsValueHumanReadable() As Boolean
+
+    ReadOnly Property SupportsStatisticalComputations() As Boolean
+
+    ReadOnly Property SupportsMinMaxComputations() As Boolean
+
   End Interface
 
 End Namespace

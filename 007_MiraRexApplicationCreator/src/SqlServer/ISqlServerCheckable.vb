@@ -14,6 +14,7 @@ Namespace SqlServer
     ''' </summary>
     ''' <param name="conditionBuilder">factory for conditions</param>
     Sub AddSqlServerCheckExpression(ByVal conditionBuilder As ConditionBuilder)
+    ReadOnly Property HasSqlServerCheckExpression() As Boolean
 
   End Interface
 

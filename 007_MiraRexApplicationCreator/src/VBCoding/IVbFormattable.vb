@@ -17,5 +17,7 @@ Namespace VBCoding
     ''' the Visual basic syntax is returned.
     ''' </remarks>
     Function FormatValueForVb(ByVal value As Object) As String
+    Property FormatString() As String
+    ReadOnly Property MicrosoftOfficeFormatString() As String
   End Interface
 End Namespace
