@@ -39,6 +39,7 @@ Public Interface IDBFactory
   Function CreateConnection() As IDbConnection
   Function CreateCommand() As IDbCommand
   Function CreateDataAdapter(ByVal view As View, ByVal connection As IDbConnection, ByVal useImport As Boolean) As IDbDataAdapter
+  Function CreateDataAdapter(ByVal view As View, ByVal connection As IDbConnection, ByVal detailReferenceField As FieldTypes.ReferenceField) As IDbDataAdapter
   Function CreateDataAdapter(ByVal criteria As SearchCriteriaCollection, ByVal connection As IDbConnection) As IDbDataAdapter
   Function CreateDataAdapter(ByVal criteria As SearchCriteriaCollection, ByVal connection As IDbConnection, ByVal fieldsToReturn As ViewField()) As IDbDataAdapter
   Function CreateDataAdapter(ByVal procedure As Procedure, ByVal connection As IDbConnection) As IDbDataAdapter

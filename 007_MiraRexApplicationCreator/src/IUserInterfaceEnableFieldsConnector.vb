@@ -9,6 +9,12 @@ Public Interface IUserInterfaceEnableFieldsConnector
 
   Sub OnSelectFieldText(ByVal e As SelectFieldTextEventArgs)
 
+  Event EnableFields As EventHandler(Of EnableFieldsEventArgs)
+
+  Event SetFieldFocus As EventHandler(Of SetFieldFocusEventArgs)
+
+  Event SelectFieldText As EventHandler(Of SelectFieldTextEventArgs)
+
   Class EnableFieldsEventArgs
     Inherits EventArgs
 

@@ -307,7 +307,7 @@ Namespace AdHocAnalysis
 		''' </summary>
 		Private Sub ReplaceSupplementalReferenceSorts(ByVal node As TableNodeBase)
 			For Each info As FieldInfo In node.FieldInfos
-				If info.DisplayValue AndAlso info.SortDirection <> SortDirection.None AndAlso info.Field.Parent Is Nothing Then
+				If info.DisplayValue AndAlso info.SortDirection <> FieldInfo.SortDirectionType.None AndAlso info.Field.Parent Is Nothing Then
 					Dim referencingField As ReferenceField = TryCast(info.Field, ReferenceField)
 					If referencingField IsNot Nothing Then
 						' This is a supplemental sorting by a reference.
@@ -335,7 +335,7 @@ Namespace AdHocAnalysis
 						' IllegalSortingException is thrown for them.
 						If (reference.JoinType = ReferenceNodeJoinType.InnerJoin) Or (reference.JoinType = ReferenceNodeJoinType.LeftJoin) Then
 							primaryKeyFieldInfo.SortDirection = info.SortDirection
-						ElseIf info.SortDirection <> SortDirection.None Then
+						ElseIf info.SortDirection <> FieldInfo.SortDirectionType.None Then
 							Throw New IllegalSortingException(String.Format(Globalization.CultureInfo.CurrentCulture, "Sie können nicht nach dem Feld '{0}' der Datei '{1}' sortieren und gleichzeitig nur nach seiner Existenz oder Nichtexistenz filtern. Entfernen Sie die Sortierung oder verwenden Sie für die Datei '{2} ({0})' eine feste oder lose Verknüpfung.", info.Field.FriendlyName, node.Table.FriendlyName, referenceNode.Table.FriendlyName))
 						End If
 						reference = Nothing
@@ -379,7 +379,7 @@ Namespace AdHocAnalysis
 
 		Public Function FillCommand(ByVal command As IDbCommand, ByVal allowCustomPrecedingOrderByExpression As Boolean) As Boolean
 			If FillActualParameters() Then
-				FillCommand(command, If(allowCustomPrecedingOrderByExpression, SqlStatementStyles.AllowCustomPrecedingOrderByExpression, SqlStatementStyles.Default))
+				FillCommand(command, If(allowCustomPrecedingOrderByExpression, SqlStatementStyles.AllowCustomPrecedingOrderByExpression, SqlStatementStyles.None))
 				Return True
 			End If
 			Return False
@@ -471,7 +471,7 @@ Namespace AdHocAnalysis
 			RemoveUnusedItems()
 			If Not FillActualParameters() Then Return Nothing
 			Dim command As IDbCommand = DBFactory.CreateCommand()
-			FillCommand(command, If(allowCustomPrecedingOrderByExpression, SqlStatementStyles.AllowCustomPrecedingOrderByExpression, SqlStatementStyles.Default))
+			FillCommand(command, If(allowCustomPrecedingOrderByExpression, SqlStatementStyles.AllowCustomPrecedingOrderByExpression, SqlStatementStyles.None))
 			If transaction Is Nothing Then
 				Dim connection As IDbConnection = DBFactory.CreateConnection()
 				command.Connection = connection

@@ -52,10 +52,10 @@ Public Class BooleanFieldsSetRowValidator
     Select Case Me.Check
       Case CheckType.ExactlyOneSet
         If numSet <> 1 Then
-          ' Only AskUser and Abort produce a message. Any other action leaves sb Nothing, so no
+          ' Only Warn and Abort produce a message. Any other action leaves sb Nothing, so no
           ' error is reported.
           Select Case Me.Action
-            Case RowValidatorAction.AskUser
+            Case RowValidatorAction.Warn
               sb = New System.Text.StringBuilder("Von den folgenden Feldern sollte genau eines aktiviert sein: ")
             Case RowValidatorAction.Abort
               sb = New System.Text.StringBuilder("Von den folgenden Feldern muss genau eines aktiviert sein: ")
@@ -64,7 +64,7 @@ Public Class BooleanFieldsSetRowValidator
       Case CheckType.OneOrMoreSet
         If numSet = 0 Then
           Select Case Me.Action
-            Case RowValidatorAction.AskUser
+            Case RowValidatorAction.Warn
               sb = New System.Text.StringBuilder("Von den folgenden Feldern sollte mindestens eines aktiviert sein: ")
             Case RowValidatorAction.Abort
               sb = New System.Text.StringBuilder("Von den folgenden Feldern muss mindestens eines aktiviert sein: ")
@@ -73,7 +73,7 @@ Public Class BooleanFieldsSetRowValidator
       Case CheckType.ZeroOrOneSet
         If numSet > 1 Then
           Select Case Me.Action
-            Case RowValidatorAction.AskUser
+            Case RowValidatorAction.Warn
               sb = New System.Text.StringBuilder("Von den folgenden Feldern sollte höchstens eines aktiviert sein: ")
             Case RowValidatorAction.Abort
               sb = New System.Text.StringBuilder("Von den folgenden Feldern darf höchstens eines aktiviert sein: ")
@@ -82,7 +82,7 @@ Public Class BooleanFieldsSetRowValidator
       Case CheckType.AllSetOrAllNotSet
         If numSet <> 0 And numSet <> Me.myFields.Length Then
           Select Case Me.Action
-            Case RowValidatorAction.AskUser
+            Case RowValidatorAction.Warn
               sb = New System.Text.StringBuilder("Die folgenden Felder sollten entweder alle aktiviert oder alle nicht aktiviert sein: ")
             Case RowValidatorAction.Abort
               sb = New System.Text.StringBuilder("Die folgenden Felder müssen entweder alle aktiviert oder alle nicht aktiviert sein: ")
@@ -91,7 +91,7 @@ Public Class BooleanFieldsSetRowValidator
       Case CheckType.NoneSet
         If numSet <> 0 Then
           Select Case Me.Action
-            Case RowValidatorAction.AskUser
+            Case RowValidatorAction.Warn
               sb = New System.Text.StringBuilder("Die folgenden Felder sollten nicht aktiviert sein: ")
             Case RowValidatorAction.Abort
               sb = New System.Text.StringBuilder("Die folgenden Felder dürfen nicht aktiviert sein: ")
@@ -100,7 +100,7 @@ Public Class BooleanFieldsSetRowValidator
       Case CheckType.AllSet
         If numSet <> Me.myFields.Length Then
           Select Case Me.Action
-            Case RowValidatorAction.AskUser
+            Case RowValidatorAction.Warn
               sb = New System.Text.StringBuilder("Die folgenden Felder sollten aktiviert sein: ")
             Case RowValidatorAction.Abort
               sb = New System.Text.StringBuilder("Die folgenden Felder müssen aktiviert sein: ")
