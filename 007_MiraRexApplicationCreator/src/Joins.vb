@@ -9,6 +9,8 @@ Partial Public Class Join
 
   Private myJoinedTable As Table
   Private myJoinType As JoinType
+  Private myPrecedingField As GuidField
+  Private myJoinedField As GuidField
 
   ''' <summary>
   ''' Either field may be Nothing. ResolveFields fills it from the table references before anything

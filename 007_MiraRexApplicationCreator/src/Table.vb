@@ -1166,6 +1166,7 @@ Partial Public Class Table
   ''' <value></value>
   ''' <returns></returns>
   ''' <remarks></remarks>
+  Private myRowSequenceField As RowSequenceField
   Public ReadOnly Property RowSequenceField() As RowSequenceField
     Get
       Return Me.myRowSequenceField

@@ -578,7 +578,7 @@ Namespace AdHocAnalysis
 				' only if the sort field is a "parent sort fields" (a reference 
 				' parent).
 				For Each fieldInfo As FieldInfo In Me.FieldInfos
-					If fieldInfo.IsUsed AndAlso fieldInfo.SortDirection <> FieldInfo.SortDirectionType.None Then
+					If fieldInfo.IsUsed AndAlso fieldInfo.SortDirection <> AdHocAnalysis.FieldInfo.SortDirectionType.None Then
 						' Sorting by the primary key sorts by the default index, so each reference
 						' field in that index may lead to a restricted master table.
 						If fieldInfo.Field Is Me.Table.PrimaryKeyField Then
