@@ -26,7 +26,7 @@ Partial Public Class PersistentAppearanceForm : Inherits VisualStyleForm : Imple
 
 	Private myPersistAppearance As Boolean = True
 
-	Public Property PersistAppearance() As Boolean
+	Public Property PersistAppearance() As Boolean Implements IPersistentAppearanceForm.PersistAppearance
 		Get
 			Return myPersistAppearance
 		End Get
