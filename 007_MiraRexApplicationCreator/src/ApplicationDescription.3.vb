@@ -106,8 +106,8 @@ Partial Public Class ApplicationDescription
       (System.Collections.Concurrent.Partitioner.Create(0, Roles.Count, 1),
        options,
        Sub(indexRange, loopState, index)
-         Dim docST As New HtmlDocumenter(doc.HeadingLevel, doc.FiguresFolderName, True)
-         Dim docMT As New HtmlDocumenter(doc.HeadingLevel, doc.FiguresFolderName, True)
+         Dim docST As New HtmlDocumenter(doc.HeadingLevel, doc.Folder, True)
+         Dim docMT As New HtmlDocumenter(doc.HeadingLevel, doc.Folder, True)
          Dim doc0 As HtmlDocumenter
          Dim doc1 As HtmlDocumenter
          For i = indexRange.Item1 To indexRange.Item2 - 1

@@ -5,7 +5,19 @@ Imports System.Globalization
 Imports System.Text
 Imports System.Text.RegularExpressions
 
-Public Class Banking
+Namespace Banking
+
+''' <summary>
+''' IBAN and BIC helpers for SEPA payments.
+''' </summary>
+Public Class SepaHelper
+    ''' <summary>Two letters country code, two check digits, 11 to 30 letters or digits (BBAN)</summary>
+    Public Const IbanRegex As String = "^[A-Z]{2}[0-9]{2}[A-Z0-9]{11,30}$"
+    ''' <summary>Bank code (4 letters), country code (2 letters), location (2), optional branch (3)</summary>
+    Public Const BicRegex As String = "^[A-Z]{6}[A-Z0-9]{2}([A-Z0-9]{3})?$"
+    ''' <summary>Creditor identifier: country code, two check digits, business code, national identifier</summary>
+    Public Const PrivateIdentificationRegex As String = "^[A-Z]{2}[0-9]{2}[A-Z0-9]{3}[A-Z0-9]{1,28}$"
+
     Private Const CountryCodeGermany As String = "DE"
     Private Const NumericalCountryCodeGermany As String = "131400"
     Private myCountryCodePattern As New Regex("^[A-Z]{2}$")
@@ -53,6 +65,34 @@ Public Class Banking
         Return result.ToString()
     End Function
 
+    ''' <summary>
+    ''' True if iban (blanks allowed) has the form of an IBAN and its check digits fit: with the
+    ''' first four characters moved to the end and letters read as 10 (A) to 35 (Z), the number
+    ''' leaves 1 when divided by 97.
+    ''' </summary>
+    Public Shared Function IsValidIban(ByVal iban As String) As Boolean
+        If iban Is Nothing Then Return False
+        iban = iban.Replace(" ", String.Empty)
+        If Not Regex.IsMatch(iban, IbanRegex) Then Return False
+
+        Dim remainder As Integer
+        For Each c As Char In iban.Substring(4) & iban.Substring(0, 4)
+            If Char.IsLetter(c) Then
+                remainder = (remainder * 100 + Convert.ToInt32(c) - Convert.ToInt32("A"c) + 10) Mod 97
+            Else
+                remainder = (remainder * 10 + Convert.ToInt32(c) - Convert.ToInt32("0"c)) Mod 97
+            End If
+        Next
+        Return remainder = 1
+    End Function
+
+    ''' <summary>
+    ''' True if bic has the form of a BIC, 8 or 11 characters.
+    ''' </summary>
+    Public Shared Function IsValidBic(ByVal bic As String) As Boolean
+        Return bic IsNot Nothing AndAlso Regex.IsMatch(bic, BicRegex)
+    End Function
+
     Private Sub CheckParameters(ByVal accountNumber As String, ByVal bankCode As String)
         If String.IsNullOrEmpty(accountNumber) Then Throw New ArgumentNullException("accountNumber")
         If String.IsNullOrEmpty(bankCode) Then Throw New ArgumentNullException("bankCode")
@@ -68,3 +108,5 @@ Public Class Banking
         myBankCode = bankCode
     End Sub
 End Class
+
+End Namespace

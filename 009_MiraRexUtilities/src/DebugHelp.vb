@@ -42,7 +42,7 @@ End Class
 #End Region
 
 #Region "Specialized Exceptions"
-<System.Runtime.Serialization.Serializable()> _
+<Serializable()> _
 Public Class ExcelHelperException
     Inherits Exception
 

@@ -9,6 +9,12 @@ Namespace Collections
 		''' <summary>Called after the parent changed</summary>
 		Sub OnParentChanged(e As EventArgs)
 
+		''' <summary>The parent instance</summary>
+		Property Parent() As TParent
+
+		''' <summary>Raised after the parent changed</summary>
+		Event ParentChanged As EventHandler
+
 	End Interface
 
 End Namespace

@@ -28,6 +28,12 @@ Namespace Collections
 		''' </summary>
 		ReadOnly Property UniquePropertyValue() As TProperty
 
+		''' <summary>Raised before a new unique property value will be assigned</summary>
+		Event UniquePropertyChanging As EventHandler(Of UniquePropertyChangingEventArgs(Of TProperty))
+
+		''' <summary>Raised after a new unique property value has been assigned</summary>
+		Event UniquePropertyChanged As EventHandler
+
 	End Interface
 
 End Namespace

@@ -72,22 +72,22 @@ Namespace MessageLogging
         ''' <summary>
         ''' Raised when an action is started.
         ''' </summary>
-        Public Event ActionStarted As EventHandler(Of MessageEventArgs)
+        Public Event ActionStarted As EventHandler(Of MessageEventArgs) Implements IEventLogger.ActionStarted
 
         ''' <summary>
         ''' Raised when an action is finished.
         ''' </summary>
-        Public Event ActionFinished As EventHandler
+        Public Event ActionFinished As EventHandler Implements IEventLogger.ActionFinished
 
         ''' <summary>
         ''' Raised when a message is issued, be it information or status data.
         ''' </summary>
-        Public Event Message As EventHandler(Of MessageEventArgs)
+        Public Event Message As EventHandler(Of MessageEventArgs) Implements IEventLogger.Message
 
         ''' <summary>
         ''' Raised when an error is issued.
         ''' </summary>
-        Public Event ErrorOccurred As EventHandler(Of ErrorEventArgs)
+        Public Event ErrorOccurred As EventHandler(Of ErrorEventArgs) Implements IEventLogger.ErrorOccurred
 
         ''' <summary>
         ''' Raises the

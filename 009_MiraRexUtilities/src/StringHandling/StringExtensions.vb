@@ -255,6 +255,7 @@ Namespace StringHandling
 			Return myStringBuilder.ToString
 		End Function
 
+		<System.Runtime.CompilerServices.Extension()> _
 		Public Function ReplaceUmlautsAndDiacritics(ByVal text As String) As String
 			If text Is Nothing Then Throw New ArgumentNullException( _
 			  NameOf(text))
@@ -362,6 +363,7 @@ Namespace StringHandling
 			End If
 		End Function
 
+		<System.Runtime.CompilerServices.Extension()> _
 		Public Function ExtractPureEMailAddress(ByVal text As String) As String
 			If text Is Nothing Then Throw New ArgumentNullException( _
 			  NameOf(text))

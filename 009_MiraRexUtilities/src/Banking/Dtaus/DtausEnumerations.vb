@@ -7,6 +7,10 @@ Namespace Banking.Dtaus
 
 	Public Enum DtausTransferType
 		''' <summary>
+		''' No transfer type chosen yet
+		''' </summary>
+		Invalid = -1
+		''' <summary>
 		''' Lastschrift - Einzugsermächtigungsverfahren
 		''' </summary>
 		LastschriftEinzugsermaechtigungsVerfahren

@@ -1,0 +1,15 @@
+''' <summary>
+''' Implemented by objects that have a name, a name to show to users and a description.
+''' </summary>
+Public Interface INamedObject
+
+    ''' <summary>The (technical) name of the object</summary>
+    Property Name() As String
+
+    ''' <summary>The name shown to users</summary>
+    Property FriendlyName() As String
+
+    ''' <summary>A text describing the object</summary>
+    Property Description() As String
+
+End Interface
