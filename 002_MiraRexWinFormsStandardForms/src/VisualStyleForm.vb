@@ -67,6 +67,17 @@ Public Class VisualStyleForm : Inherits Form
 	End Sub
 
 	''' <summary>
+	''' Gives the controls that a derived form adds unique mnemonics; a search still running is
+	''' aborted when the form closes.
+	''' </summary>
+	Public ReadOnly Property ShortcutGenerator() As New ShortcutGenerator
+
+	Protected Overrides Sub OnFormClosed(ByVal e As FormClosedEventArgs)
+		ShortcutGenerator.AbortFindingShortcuts()
+		MyBase.OnFormClosed(e)
+	End Sub
+
+	''' <summary>
 	''' With visual styles, buttons, labels and group boxes of the standard style are drawn by the
 	''' system, unless the form implements IInhibitFlatStyleChanges and inhibits it.
 	''' </summary>
