@@ -8,7 +8,7 @@ Namespace Trees
 Public Class Node(Of TPayload)
     Implements IParented(Of Node(Of TPayload))
 
-    Private myNodes As New NodeCollection(Of TPayload)
+    Private myNodes As New NodeCollection(Of TPayload)(Me)
     Private myParent As Node(Of TPayload)
 
     Public ReadOnly Property Nodes() As NodeCollection(Of TPayload)
@@ -67,6 +67,14 @@ End Class
 
 Public Class NodeCollection(Of TPayload)
     Inherits ParentedUniqueReferenceItemsCollection(Of Node(Of TPayload), Node(Of TPayload))
+
+    Public Sub New()
+        MyBase.New()
+    End Sub
+
+    Public Sub New(ByVal parent As Node(Of TPayload))
+        MyBase.New(parent)
+    End Sub
 
     ''' <summary>
     ''' An empty collection returns without calling condition, so an empty tree yields an empty
