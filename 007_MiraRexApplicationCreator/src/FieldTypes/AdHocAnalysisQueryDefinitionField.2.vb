@@ -11,6 +11,7 @@ Namespace FieldTypes
   Public Class AdHocAnalysisQueryDefinitionField
     Inherits XmlField
     Implements IDataGateRichTyped(Of String, AdHocAnalysis.QueryDefinition)
+    Public Const DefaultFriendlyName As String = "Abfragedefinition"
 
     Public Sub New()
       ' The column is always named "QueryDefinition" and is never nullable.

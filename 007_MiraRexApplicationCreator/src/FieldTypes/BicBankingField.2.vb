@@ -5,6 +5,7 @@ Namespace FieldTypes
 
   Public Class BicBankingField
     Inherits StringField
+    Public Const DefaultFriendlyName As String = "BIC"
 
     ' BIC Kodex - http://www.bic-code.com/
 

@@ -11,6 +11,7 @@ Namespace FieldTypes
   Public Class BitmapAttachmentField
     Inherits AttachmentField(Of Bitmap)
     Implements IDataGateRichTyped(Of Byte(), BitmapAttachmentValue)
+    Public Const AbsoluteMaxBitmapDimension As Integer = 46340
 
 #Region "Helpers"
     ''' <summary>

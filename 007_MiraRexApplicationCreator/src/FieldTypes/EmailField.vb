@@ -7,6 +7,7 @@ Namespace FieldTypes
     ''' </summary>
     Public Class EmailField
         Inherits StringField
+        Public Const DefaultFriendlyName As String = "E-Mail-Adresse"
 
         Public Sub New(ByVal name As String, ByVal isNullable As Boolean)
             MyBase.New(name, isNullable, 1, 128)

@@ -5,6 +5,7 @@ Namespace FieldTypes
 
   Public Class IbanBankingField
     Inherits StringField
+    Public Const DefaultFriendlyName As String = "IBAN"
 
     ''' <summary>
     ''' Allows a length of 22 to 27 characters by default.

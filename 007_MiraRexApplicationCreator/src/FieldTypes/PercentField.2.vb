@@ -1,6 +1,7 @@
 Namespace FieldTypes
   Public Class PercentField
     Inherits FloatField
+    Public Const DefaultFormatString As String = "P2"
 
     Public Sub New(ByVal name As String, ByVal isNullable As Boolean)
       ' Values are fractions, so the range 0..1 covers 0 % to 100 %, e.g. 0.25 is 25 %.

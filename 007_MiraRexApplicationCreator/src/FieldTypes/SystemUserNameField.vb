@@ -7,6 +7,7 @@ Namespace FieldTypes
     ''' </summary>
     Public Class SystemUserNameField
         Inherits StringField
+        Public Const DefaultFriendlyName As String = "Benutzername"
 
         Public Enum FieldUsage
             UserFilledNotNullable
