@@ -95,6 +95,7 @@ Partial Public Class ArbitraryRestrictionExpression
 	Private myRestriction As ArbitraryRestriction
 	Private myExpression As IRowRestrictionExpression
 	Private myFindViewField As ViewField
+	Private myShortestPath As MiraRex.ApplicationCreator.FieldTypes.ReferenceField()
 
 
 	Public Sub New(ByVal restriction As ArbitraryRestriction, ByVal expression As IRowRestrictionExpression, ByVal shortestPath() As MiraRex.ApplicationCreator.FieldTypes.ReferenceField)

@@ -20,6 +20,17 @@ Partial Public Class ApplicationDescription
   Private myDatabase As DatabaseDefinition
   Private myDefaultApplicationVersioningScope As VersioningScope
   Private myIsReady As Boolean
+  Private myPhoneNumberDialStrategyOption As EnumerationField
+  Private myReportingServicesServerOption As StringField
+  Private myReportingServicesReportManagerDirectoryOption As StringField
+  Private myReportingServicesReportWebServiceDirectoryOption As StringField
+  Private myReportingServicesFolderOption As StringField
+  Private myReportingServicesExecutionMethodOption As EnumerationField
+  Private myReportingServicesLogReportExecutionOption As BooleanField
+  Private mySmtpServerNameOption As StringField
+  Private mySmtpServerPortOption As IntegerField
+  Private mySmtpServerAuthentificationOption As EnumerationField
+  Private myDefaultValidFileExtensionOption As ValidFileExtensionsField
 
   Public Sub New(ByVal name As String)
 
@@ -399,11 +410,6 @@ Partial Public Class ApplicationDescription
     End Get
   End Property
 
-  Public Enum SmtpServerAuthentificationType
-    Anonymous
-    WindowsIntegrated
-  End Enum
-
   Public ReadOnly Property SmtpServerAuthentification() As SmtpServerAuthentificationType
     Get
       Return Me.GeneralOptions.GetValue(Of Integer)(Me.mySmtpServerAuthentificationOption.Name, Me.mySmtpServerAuthentificationOption.DefaultValue)
@@ -528,11 +534,6 @@ Partial Public Class ApplicationDescription
       Return DirectCast(Me.GeneralOptions(Me.myReportingServicesFolderOption.Name).Value, String)
     End Get
   End Property
-
-  Public Enum ReportExecutionMethod
-    MdiChild
-    WebBrowser
-  End Enum
 
   Public ReadOnly Property ReportingServicesExecutionMethod() As ReportExecutionMethod
     Get

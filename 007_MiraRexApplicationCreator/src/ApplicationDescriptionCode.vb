@@ -424,6 +424,9 @@ Partial Public Class ApplicationDescription
 #End Region
 
 #Region "Reminder Options"
+  Private myReminderCheckOnStartDaysOptionField As EnumerationField
+  Private myReminderCheckOnStartCreatorOptionField As EnumerationField
+
   ''' <summary>
   ''' Builds the two reminder user options and registers them. The created fields are kept in
   ''' member variables so RemoveReminders can remove the same instances.

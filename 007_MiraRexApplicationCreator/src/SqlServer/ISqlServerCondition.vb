@@ -10,8 +10,6 @@ Namespace SqlServer
     ''' </summary>
     Function GetSqlServerCondition(ByVal args As GetSqlServerConditionArgs) As String
 
-    Sub Document(ByVal documenter As RowRestrictionDocumenter)
-
     ''' <summary>
     ''' Defines where the fields of the condition come from.
     ''' </summary>

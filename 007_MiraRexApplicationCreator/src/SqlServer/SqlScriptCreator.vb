@@ -239,8 +239,8 @@ Namespace SqlServer
         Throw New ArgumentNullException("fieldName")
       End If
 
-      Dim table As New Library.Identifier(tableName)
-      Dim field As New Library.Identifier(fieldName)
+      Dim table As New Identifier(tableName)
+      Dim field As New Identifier(fieldName)
       Return "CK_" + table.Name + "_" + field.Name
     End Function
 
@@ -271,8 +271,8 @@ Namespace SqlServer
         Throw New ArgumentNullException("fieldName")
       End If
 
-      Dim table As New Library.Identifier(tableName)
-      Dim field As New Library.Identifier(fieldName)
+      Dim table As New Identifier(tableName)
+      Dim field As New Identifier(fieldName)
       ' For table Order and field Status this gives DF_Order_Status.
       Return "DF_" + table.Name + "_" + field.Name
     End Function
@@ -292,9 +292,9 @@ Namespace SqlServer
     End Function
 
     Public Shared Function GetReferenceConstraintName(ByVal parentTableName As String, ByVal referenceFieldName As String, ByVal masterTableName As String) As String
-      Dim parentTable As New Library.Identifier(parentTableName)
-      Dim sourceField As New Library.Identifier(referenceFieldName)
-      Dim targetTable As New Library.Identifier(masterTableName)
+      Dim parentTable As New Identifier(parentTableName)
+      Dim sourceField As New Identifier(referenceFieldName)
+      Dim targetTable As New Identifier(masterTableName)
       ' For table Order, field Customer and master table Customer the name is
       ' FK_Order_Customer_Customer_ID; longer names are cut to SQL Server's 128-character
       ' identifier limit.
@@ -577,13 +577,13 @@ Namespace SqlServer
 
     End Function
 
-    Overloads Shared Function GetTableSource(ByVal table As Table, ByVal source As Library.ISqlServerCondition.FieldSource) As String
+    Overloads Shared Function GetTableSource(ByVal table As Table, ByVal source As ISqlServerCondition.FieldSource) As String
       Select Case source
-        Case Library.ISqlServerCondition.FieldSource.NativeTable
+        Case ISqlServerCondition.FieldSource.NativeTable
           Return GetNativeTableName(table)
-        Case Library.ISqlServerCondition.FieldSource.VisibilityView
+        Case ISqlServerCondition.FieldSource.VisibilityView
           Return GetVisibilityViewName(table)
-        Case Library.ISqlServerCondition.FieldSource.FindView
+        Case ISqlServerCondition.FieldSource.FindView
           Return GetFindViewName(table.FindView)
         Case Else
           ' InsertParameter has no table form and is rejected here, unlike in GetFieldSource.
@@ -591,15 +591,15 @@ Namespace SqlServer
       End Select
     End Function
 
-    Overloads Shared Function GetFieldSource(ByVal field As Field, ByVal source As Library.ISqlServerCondition.FieldSource) As String
+    Overloads Shared Function GetFieldSource(ByVal field As Field, ByVal source As ISqlServerCondition.FieldSource) As String
       Select Case source
-        Case Library.ISqlServerCondition.FieldSource.NativeTable
+        Case ISqlServerCondition.FieldSource.NativeTable
           Return GetNativeTableName(field.Parent) + "." + field.Name
-        Case Library.ISqlServerCondition.FieldSource.VisibilityView
+        Case ISqlServerCondition.FieldSource.VisibilityView
           Return GetVisibilityViewName(field.Parent) + "." + field.Name
-        Case Library.ISqlServerCondition.FieldSource.InsertParameter
+        Case ISqlServerCondition.FieldSource.InsertParameter
           Return "@" + field.Name
-        Case Library.ISqlServerCondition.FieldSource.FindView
+        Case ISqlServerCondition.FieldSource.FindView
           ' The find view may name the column differently, so the display field's name is used
           ' rather than field.Name.
           Return GetFindViewName(field.Parent.FindView) + "." + field.Parent.FindView.FindDisplayField(field).Name
