@@ -8,6 +8,9 @@ Namespace RowRestrictionExpressions
     Inherits JoinableBase
     Implements IRowRestrictionExpression
 
+    Private myCheckedField As GuidField
+    Private mySelectedField As GuidField
+
     ''' <summary>
     ''' Both fields are required. Their tables must belong to the same database, compared by
     ''' reference on Parent.Parent. Fields are stored only after every check has passed, so a failed

@@ -273,6 +273,7 @@ End Class
 Partial Public Class StringConstantTerm
   Inherits RowRestrictionExpressionTermBase
 
+  Private myFormattingField As StringField
   Private myValue As String
 
   Public Sub New(ByVal value As String)

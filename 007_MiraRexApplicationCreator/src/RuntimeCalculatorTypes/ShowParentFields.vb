@@ -20,6 +20,8 @@ Namespace RuntimeCalculatorTypes
 		Private myTable As Table
 		''' <summary>Contains the fields.</summary>
 		Private myFields As Field()
+		''' <summary>Contains the reference from the invoking table to its parent table.</summary>
+		Private myParentReference As ReferenceField
 #End Region
 
 #Region "Constructors"

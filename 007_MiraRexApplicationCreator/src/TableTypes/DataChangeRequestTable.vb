@@ -228,6 +228,16 @@ Partial Public Class DataChangeRequestTable
   End Property
 
   Private myChangeTracker As ApplicationCreator.RowBasedBusinessRuleTypes.ChangeTracker
+  Private myParentReferenceField As ReferenceField
+  Private myEmailNotificationField As BooleanField
+  Private myStateField As EnumerationField
+  Private myStateNewEntry As EnumerationField.Entry
+  Private myStateFailedEntry As EnumerationField.Entry
+  Private myStateDeniedEntry As EnumerationField.Entry
+  Private myStateRealizedEntry As EnumerationField.Entry
+  Private myReasonForStatusField As StringField
+  Private myRequestInfoField As DataChangeRequestField
+  Private myRemarksOrReasonField As StringField
 
 #End Region
 

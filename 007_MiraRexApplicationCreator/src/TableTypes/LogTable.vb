@@ -26,6 +26,7 @@ Namespace TableTypes
 
         Private myDetailTable As LogDetailTable
         Private myArbitraryRestriction As ArbitraryRestriction
+        Private myArbitraryRestrictionField As ReferenceField
 
         ''' <summary>
         ''' Shared set-up for all constructors. With no package the table joins definition.Tables at
@@ -478,6 +479,16 @@ Namespace TableTypes
             Private myMessageEntryType As Int32
             Private myErrorEntryType As Int32
             Private myWarningEntryType As Int32
+            Private myLogField As ReferenceField
+            Private mySequenceField As IntegerField
+            Private myStartTimeField As DateTimeField
+            Private myEndTimeField As DateTimeField
+            Private myParentSequenceField As IntegerField
+            Private myLevelField As IntegerField
+            Private myEntryTypeField As EnumerationField
+            Private myMessageField As StringField
+            Private myErrorsField As IntegerField
+            Private myWarningsField As IntegerField
 
             ''' <summary>
             ''' Created only by LogTable.Finish. It is registered directly when package is Nothing,

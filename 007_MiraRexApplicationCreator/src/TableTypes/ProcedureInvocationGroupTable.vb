@@ -10,6 +10,9 @@ Namespace TableTypes
         Public Const MaxCaptionLength As Int32 = 255
 
         Private myChangeTracker As ChangeTracker
+        Private myParentReferenceField As ReferenceField
+        Private myCommentsField As StringField
+        Private myVisibleForOthersField As BooleanField
 
         ''' <summary>
         ''' With a parent table, each group belongs to one parent row. The reference is placed

@@ -10,6 +10,10 @@ Partial Public Class ProcedureInvocationTable
     Private Const OriginalDescriptionLength As Integer = 1000
     Private Const NewDescriptionLength As Integer = 400
 
+    Private myProcedureInvocationGroupField As FieldTypes.ReferenceField
+    Private myDescriptionField As FieldTypes.StringField
+    Private myProcedureInvocationInfoField As FieldTypes.ProcedureInvocationInfoField
+
     Friend Sub New(ByVal parentTable As ProcedureInvocationGroupTable)
         MyBase.New("ProcedureInvocation")
         If parentTable Is Nothing Then

@@ -116,6 +116,13 @@ Partial Public Class ReminderTable
     End Sub
 
     Private myChangeTracker As RowBasedBusinessRuleTypes.ChangeTracker
+    Private myArbitraryReferenceField As FieldTypes.ArbitraryReferenceField
+    Private myCaptionField As FieldTypes.StringField
+    Private myReminderDateField As FieldTypes.DateTimeField
+    Private myRemarksField As FieldTypes.StringField
+    Private myIsResolvedField As FieldTypes.BooleanField
+    Private myResolvedDateField As FieldTypes.DateTimeField
+    Private myResolverNameField As FieldTypes.SystemUserNameField
 
     Public ReadOnly Property ReminderDateField() As FieldTypes.DateTimeField
         Get

@@ -17,6 +17,7 @@ Namespace UpdateActions
         Inherits RecursiveUpdateActionBase
 
         Private myNewDetailTable As Table
+        Private myNewBooleanField As BooleanField
 
         ''' <summary>
         ''' Queues the field and detail-table sub-actions and adds the rule. masterTable and field

@@ -15,6 +15,8 @@ Namespace UpdateActions
     Partial Public Class AddRowSequenceField
         Inherits RecursiveUpdateActionBase
 
+        Private _AddedField As RowSequenceField
+
         Public ReadOnly Property AddedField() As RowSequenceField
             Get
                 Return _AddedField

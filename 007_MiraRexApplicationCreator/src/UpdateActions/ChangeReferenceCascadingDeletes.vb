@@ -10,6 +10,8 @@ Namespace UpdateActions
 		''' dropped and re-added under the same name. The model's CascadeDeletes is changed here,
 		''' when the action is built, not when the SQL runs.
 		''' </summary>
+		Private myStatement As String
+
 		Public Sub New(ByVal field As ReferenceField, ByVal cascadeDeletes As Boolean)
 
 			MyBase.New(field.Parent.Parent.Parent)

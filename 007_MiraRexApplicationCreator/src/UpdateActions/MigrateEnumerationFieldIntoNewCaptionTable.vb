@@ -108,6 +108,9 @@ Namespace UpdateActions
 			Check(field, newTableName, newTableFriendlyName, captionFieldMaxLength, cascadeDeletes, copyPermissions, commandTimeoutSeconds)
 		End Sub
 
+		Private myNewTable As CaptionTable
+		Private myReplacingReference As ReferenceField
+
 		Public ReadOnly Property NewTable() As CaptionTable
 			Get
 				Return myNewTable

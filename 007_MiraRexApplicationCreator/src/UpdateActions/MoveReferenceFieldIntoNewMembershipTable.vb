@@ -6,6 +6,8 @@ Namespace UpdateActions
 	Partial Public Class MoveReferenceFieldIntoNewMembershipTable
 		Inherits RecursiveUpdateActionBase
 
+		Private myNewTable As TableTypes.MembershipTable
+
 		Public Sub New(ByVal reference As ReferenceField, ByVal newTableName As String, ByVal cascadeDeletesFromParentTable As Boolean, ByVal copyPermissionsFromParentTable As Boolean)
 
 			MyBase.New(reference.Parent.Parent.Parent)

@@ -6,6 +6,8 @@ Namespace UpdateActions
 	Partial Public Class RedirectReferenceToBooleanDeterminedOneToOneDetailTable
 		Inherits RecursiveUpdateActionBase
 
+		Private myMainSubAction As AddBooleanFieldAndOneToOneDetailTable
+
 		''' <summary>
 		''' Adds a boolean flag and a one-to-one detail table to the master table. It then marks
 		''' every referenced master row, creates a detail row for each one, and finally points the
