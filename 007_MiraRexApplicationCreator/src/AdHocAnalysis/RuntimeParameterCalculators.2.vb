@@ -24,17 +24,6 @@ Namespace AdHocAnalysis
     LastInTwoYearPeriod = 10
   End Enum
 
-  ''' <summary>
-  ''' Creates runtime parameter calculators for input fields.
-  ''' </summary>
-  Public Interface IRuntimeParameterCalculatorFactory
-    ''' <summary>
-    ''' Creates the calculator for inputField. Callers depend only on the shared base type that is
-    ''' returned.
-    ''' </summary>
-    Function CreateCalculator(ByVal inputField As InputField) As RuntimeParameterCalculatorBase
-  End Interface
-
   ''' -----------------------------------------------------------------------------
   ''' <summary>
   ''' Defines the possible starting points for a <see cref="IntegerRuntimeParameterCalculator"/>.
@@ -55,10 +44,5 @@ Namespace AdHocAnalysis
     DaysInCurrentMonth
     EvenYear
   End Enum
-
-  ''' <summary>
-  ''' The Structure constraint limits generators to value types such as Integer or Date.
-  ''' </summary>
-  Public Delegate Function RuntimeParameterValueGenerator(Of T As Structure)() As T
 
 End Namespace
