@@ -50,7 +50,7 @@ Public MustInherit Class ConditionBase
     Private myInputFields As InputFieldCollection
 
     Public Event ParentChanged As EventHandler Implements IParented(Of FieldInfo).ParentChanged
-    Public Sub OnParentChanged(ByVal e As EventArgs)
+    Public Sub OnParentChanged(ByVal e As EventArgs) Implements IParented(Of FieldInfo).OnParentChanged
         If e Is Nothing Then Throw New ArgumentNullException("e")
         RaiseEvent ParentChanged(Me, e)
     End Sub

@@ -280,7 +280,7 @@ Public Class FieldInfo
 
    Public Event ParentChanged As EventHandler Implements IParented(Of TableNodeBase).ParentChanged
 
-   Public Sub OnParentChanged(e As EventArgs)
+   Public Sub OnParentChanged(e As EventArgs) Implements IParented(Of TableNodeBase).OnParentChanged
       If e Is Nothing Then Throw New ArgumentNullException("e")
       RaiseEvent ParentChanged(Me, e)
    End Sub
@@ -524,12 +524,12 @@ Public Class FieldInfo
       End Get
    End Property
 
-   Public Sub OnUniquePropertyChanged(e As EventArgs)
+   Public Sub OnUniquePropertyChanged(e As EventArgs) Implements IUniqueProperty(Of Field).OnUniquePropertyChanged
       If e Is Nothing Then Throw New ArgumentNullException("e")
       RaiseEvent UniquePropertyChanged(Me, e)
    End Sub
 
-   Public Sub OnUniquePropertyChanging(e As UniquePropertyChangingEventArgs(Of Field))
+   Public Sub OnUniquePropertyChanging(e As UniquePropertyChangingEventArgs(Of Field)) Implements IUniqueProperty(Of Field).OnUniquePropertyChanging
       If e Is Nothing Then Throw New ArgumentNullException("e")
       RaiseEvent UniquePropertyChanging(Me, e)
    End Sub

@@ -21,7 +21,7 @@ Public Class InputField
     Public ReadOnly Property Field As Field
 
     Public Event ParentChanged As EventHandler Implements IParented(Of ConditionBase).ParentChanged
-    Public Sub OnParentChanged(ByVal e As EventArgs)
+    Public Sub OnParentChanged(ByVal e As EventArgs) Implements IParented(Of ConditionBase).OnParentChanged
         If e Is Nothing Then Throw New ArgumentNullException("e")
         RaiseEvent ParentChanged(Me, e)
     End Sub

@@ -7,14 +7,14 @@ Namespace AdHocAnalysis
 Public Class OrderByField
         Implements IUniqueProperty(Of String)
 
-        Public Event UniquePropertyChanging As EventHandler(Of UniquePropertyChangingEventArgs(Of String))
+        Public Event UniquePropertyChanging As EventHandler(Of UniquePropertyChangingEventArgs(Of String)) Implements IUniqueProperty(Of String).UniquePropertyChanging
         Protected Sub OnUniquePropertyChanging(ByVal e As UniquePropertyChangingEventArgs(Of String)) _
             Implements IUniqueProperty(Of String).OnUniquePropertyChanging
 
             If e Is Nothing Then Throw New ArgumentNullException("e")
             RaiseEvent UniquePropertyChanging(Me, e)
         End Sub
-        Public Event UniquePropertyChanged As EventHandler
+        Public Event UniquePropertyChanged As EventHandler Implements IUniqueProperty(Of String).UniquePropertyChanged
         Protected Sub OnUniquePropertyChanged(ByVal e As System.EventArgs) _
             Implements IUniqueProperty(Of String).OnUniquePropertyChanged
 
@@ -108,12 +108,12 @@ Public Class OrderByField
 
     Public Class QualifiedSelectFieldExpression
         Implements IUniqueProperty(Of String)
-        Public Event UniquePropertyChanged As EventHandler
+        Public Event UniquePropertyChanged As EventHandler Implements IUniqueProperty(Of String).UniquePropertyChanged
         Protected Sub OnUniquePropertyChanged(ByVal e As System.EventArgs) _
             Implements IUniqueProperty(Of String).OnUniquePropertyChanged
 
         End Sub
-        Public Event UniquePropertyChanging As EventHandler(Of UniquePropertyChangingEventArgs(Of String))
+        Public Event UniquePropertyChanging As EventHandler(Of UniquePropertyChangingEventArgs(Of String)) Implements IUniqueProperty(Of String).UniquePropertyChanging
         Protected Sub OnUniquePropertyChanging(ByVal e As UniquePropertyChangingEventArgs(Of String)) _
             Implements IUniqueProperty(Of String).OnUniquePropertyChanging
 

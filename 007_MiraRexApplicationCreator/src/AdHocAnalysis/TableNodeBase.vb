@@ -685,7 +685,7 @@ Namespace AdHocAnalysis
 			RaiseEvent UniquePropertyChanged(Me, e)
 		End Sub
 
-		Public Event UniquePropertyChanging As EventHandler(Of UniquePropertyChangingEventArgs(Of Table))
+		Public Event UniquePropertyChanging As EventHandler(Of UniquePropertyChangingEventArgs(Of Table)) Implements IUniqueProperty(Of Table).UniquePropertyChanging
 
 		Public Sub OnUniquePropertyChanging(ByVal e As UniquePropertyChangingEventArgs(Of Table)) _
 			Implements IUniqueProperty(Of Table).OnUniquePropertyChanging

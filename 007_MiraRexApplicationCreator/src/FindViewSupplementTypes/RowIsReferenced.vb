@@ -170,7 +170,7 @@ Namespace FindViewSupplementTypes
             Next i
             ' Conditions for several filter fields are joined with OR, so a row matches when any
             ' target field satisfies the comparison.
-            Dim condition As New Utilities.ConditionBuilder(Utilities.ConditionBuilder.ConnectingOperator.ConnectWithOr)
+            Dim condition As New ConditionBuilder(ConditionBuilder.ConnectingOperator.ConnectWithOr)
             ' ReferenceOnly leaves out the WHERE clause, so every row reached through the chain is
             ' returned.
             If Not Me.myReferenceOnly Then
@@ -197,7 +197,7 @@ Namespace FindViewSupplementTypes
                         ' With translation on, * becomes % and ? becomes _. With appending on, a
                         ' trailing % is added. Example: (REPLACE(REPLACE(@p, N'*', N'%'), N'?',
                         ' N'_') + N'%').
-                        If Me.myComparison = SqlServer.ComparisonType.StringLike Then
+                        If Me.myComparison = ComparisonType.StringLike Then
                             If Me.myAppendWildcardInStringLikeCondition Then .Append("(")
                             If Me.myTranslateToSqlWildcardsInStringLikeCondition Then
                                 .Append("REPLACE(REPLACE(")
@@ -269,7 +269,7 @@ Namespace FindViewSupplementTypes
 #End Region
 
         Private myFilterFields As New List(Of Field)
-        Private myComparison As SqlServer.ComparisonType = SqlServer.ComparisonType.Equals
+        Private myComparison As ComparisonType = ComparisonType.Equals
         Private myReferencesToMainTable() As ReferenceField
 
 #Region " StringLike-specific "

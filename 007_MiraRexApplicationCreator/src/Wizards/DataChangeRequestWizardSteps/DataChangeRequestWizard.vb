@@ -73,7 +73,7 @@ Namespace Wizards.DataChangeRequestWizardSteps
                 ' added separately in FillRequest. Hidden, system and server-determined fields are
                 ' not editable here.
                 If field IsNot myPayload.DetailReference AndAlso _
-                    field.UserInterface <> UI.UserInterfaceOption.Hidden AndAlso _
+                    field.UserInterface <> Field.UserInterfaceOption.Hidden AndAlso _
                     Not (field.IsSystemField Or field.IsServerDetermined) Then
 
                     Dim value As Object
@@ -264,7 +264,7 @@ Namespace Wizards.DataChangeRequestWizardSteps
             ' Read-only review text: minimum length 1, no practical maximum.
             myReviewField = New StringField("Review", True, 1, Integer.MaxValue)
             myReviewField.FriendlyName = "Gewünschte Änderungen:"
-            myReviewField.UserInterface = UI.UserInterfaceOption.VisibleReadOnly
+            myReviewField.UserInterface = Field.UserInterfaceOption.VisibleReadOnly
             wizard.ConfigureStringFieldForDisplayLinesAndWordWrap(myReviewField, 5, True)
             Me.Data.Add(myReviewField, myRequest.GetDescription)
 

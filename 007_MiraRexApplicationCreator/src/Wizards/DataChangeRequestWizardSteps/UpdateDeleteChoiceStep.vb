@@ -15,8 +15,8 @@ Namespace Wizards.DataChangeRequestWizardSteps
         Private myStepManager As StepManager
         Private myPayload As RowPayload
         Private myChoiceField As FieldTypes.EnumerationField
-        Private myUpdateEntry As EnumerationFieldEntry
-        Private myDeleteEntry As EnumerationFieldEntry
+        Private myUpdateEntry As FieldTypes.EnumerationField.Entry
+        Private myDeleteEntry As FieldTypes.EnumerationField.Entry
 
 #End Region
 
