@@ -57,6 +57,7 @@ Namespace AdHocAnalysis
     ''' default changes the meaning of code already generated.
     ''' </summary>
     Private myJoinType As ReferenceNodeJoinType = ReferenceNodeJoinType.InnerJoin
+    Private myReference As FieldTypes.ReferenceField
 
     Protected MustOverride Function GetJoinCondition(ByVal context As CommandBuilderContext) As String
 
