@@ -6,7 +6,7 @@ Imports MiraRex.Utilities.Collections
 ''' </summary>
 <Serializable()> _
 Public Class IdentifierNameValuePair
-    Implements IUniqueProperty(Of String)
+    Implements IUniqueProperty(Of String), ISerializationPreparation
 
     Private myIdentifierName As String = String.Empty
     Private myValue As Object = DBNull.Value
@@ -41,6 +41,17 @@ Public Class IdentifierNameValuePair
             myValue = value
         End Set
     End Property
+
+    ''' <summary>
+    ''' A serializer writes no DBNull: Value DBNull becomes Nothing until RecoverFromSerialization.
+    ''' </summary>
+    Public Overridable Sub PrepareForSerialization() Implements ISerializationPreparation.PrepareForSerialization
+        If Convert.IsDBNull(myValue) Then myValue = Nothing
+    End Sub
+
+    Public Overridable Sub RecoverFromSerialization() Implements ISerializationPreparation.RecoverFromSerialization
+        If myValue Is Nothing Then myValue = DBNull.Value
+    End Sub
 
 #Region "IUniqueProperty impl"
     <NonSerialized()> _

@@ -7,6 +7,7 @@ Imports System.Xml.Serialization
 ''' </summary>
 <Serializable()> _
 Public Class ProcedureInvocationInfo
+    Implements ISerializationPreparation
 
     Private myProcedureName As String = String.Empty
     Private myFileName As String = String.Empty
@@ -59,10 +60,12 @@ Public Class ProcedureInvocationInfo
     ''' <summary>
     ''' Copies ParameterValues into SerializedParameterValues, DBNull as Nothing.
     ''' </summary>
-    Public Sub PrepareForSerialization()
+    Public Sub PrepareForSerialization() Implements ISerializationPreparation.PrepareForSerialization
         Dim values As New List(Of IdentifierNameValuePair)
         For Each pair As IdentifierNameValuePair In myParameterValues
-            values.Add(New IdentifierNameValuePair(pair.IdentifierName, If(Convert.IsDBNull(pair.Value), Nothing, pair.Value)))
+            Dim copy As New IdentifierNameValuePair(pair.IdentifierName, pair.Value)
+            copy.PrepareForSerialization()
+            values.Add(copy)
         Next
         mySerializedParameterValues = values.ToArray()
     End Sub
@@ -71,11 +74,12 @@ Public Class ProcedureInvocationInfo
     ''' Rebuilds ParameterValues from SerializedParameterValues, Nothing as DBNull, and clears
     ''' SerializedParameterValues.
     ''' </summary>
-    Public Sub RecoverFromSerialization()
+    Public Sub RecoverFromSerialization() Implements ISerializationPreparation.RecoverFromSerialization
         If mySerializedParameterValues IsNot Nothing Then
             myParameterValues.Clear()
             For Each pair As IdentifierNameValuePair In mySerializedParameterValues
-                myParameterValues.Add(pair.IdentifierName, If(pair.Value Is Nothing, DBNull.Value, pair.Value))
+                pair.RecoverFromSerialization()
+                myParameterValues.Add(pair)
             Next
             mySerializedParameterValues = Nothing
         End If

@@ -17,6 +17,10 @@ Namespace DataOverview
     ''' </summary>
     Sub Execute(ByVal args As DataOverviewCommandArgs)
 
+    Property IsImportant As Boolean
+
+    ReadOnly Property WillOpenForm As Boolean
+
   End Interface
 
   ''' -----------------------------------------------------------------------------

@@ -67,7 +67,7 @@ Namespace Wizards
 
 #Region "Properties, indexers, and other public members"
 
-			Public ReadOnly Property AdditionalFieldData() As FieldValuePairCollection Implements IUserInterfaceEnableFieldsConnector.AdditionalFieldData
+			Public ReadOnly Property AdditionalFieldData() As FieldValuePairCollection
 				Get
 					Return mAdditionalFieldData
 				End Get
@@ -187,7 +187,7 @@ Namespace Wizards
 				End Get
 			End Property
 
-			Public Sub UIEnableAdditionalField(ByVal [field] As Field, ByVal enable As Boolean) Implements IUserInterfaceEnableFieldsConnector.UIEnableAdditionalField
+			Public Sub UIEnableAdditionalField(ByVal [field] As Field, ByVal enable As Boolean)
 				If [field] Is Nothing Then Throw New ArgumentNullException("field")
 				' Membership is tested by reference, so an equal but distinct Field instance is
 				' rejected.
@@ -196,26 +196,26 @@ Namespace Wizards
 				OnEnableFields(New IUserInterfaceEnableFieldsConnector.EnableFieldsEventArgs([field], enable))
 			End Sub
 
-			Public Sub UIEnableAdditionalField(ByVal fieldName As String, ByVal enable As Boolean) Implements IUserInterfaceEnableFieldsConnector.UIEnableAdditionalField
+			Public Sub UIEnableAdditionalField(ByVal fieldName As String, ByVal enable As Boolean)
 				If String.IsNullOrEmpty(fieldName) Then Throw New ArgumentNullException("fieldName")
 
 				UIEnableAdditionalField(AdditionalFieldData(fieldName).Field, enable)
 			End Sub
 
-			Public Sub UISetAdditionalFieldFocus(ByVal [field] As Field) Implements IUserInterfaceEnableFieldsConnector.UISetAdditionalFieldFocus
+			Public Sub UISetAdditionalFieldFocus(ByVal [field] As Field)
 				If [field] Is Nothing Then Throw New ArgumentNullException("field")
 				If Not AdditionalFieldData.Contains([field]) Then Throw New ArgumentException("field must denote a field in AdditionalFieldData.")
 
 				OnSetFieldFocus(New IUserInterfaceEnableFieldsConnector.SetFieldFocusEventArgs([field]))
 			End Sub
 
-			Public Sub UISetAdditionalFieldFocus(ByVal fieldName As String) Implements IUserInterfaceEnableFieldsConnector.UISetAdditionalFieldFocus
+			Public Sub UISetAdditionalFieldFocus(ByVal fieldName As String)
 				If String.IsNullOrEmpty(fieldName) Then Throw New ArgumentNullException("Field")
 
 				OnSetFieldFocus(New IUserInterfaceEnableFieldsConnector.SetFieldFocusEventArgs(AdditionalFieldData(fieldName).Field))
 			End Sub
 
-			Public Sub UISelectAdditionalFieldText(ByVal [field] As Field, ByVal start As Integer, ByVal length As Integer) Implements IUserInterfaceEnableFieldsConnector.UISelectAdditionalFieldText
+			Public Sub UISelectAdditionalFieldText(ByVal [field] As Field, ByVal start As Integer, ByVal length As Integer)
 				If [field] Is Nothing Then Throw New ArgumentNullException("field")
 				' Only negative values are rejected. No upper bound against the text length is
 				' checked here.
@@ -225,7 +225,7 @@ Namespace Wizards
 				OnSelectFieldText(New IUserInterfaceEnableFieldsConnector.SelectFieldTextEventArgs([field], start, length))
 			End Sub
 
-			Public Sub UISelectAdditionalFieldText(ByVal fieldName As String, ByVal start As Integer, ByVal length As Integer) Implements IUserInterfaceEnableFieldsConnector.UISelectAdditionalFieldText
+			Public Sub UISelectAdditionalFieldText(ByVal fieldName As String, ByVal start As Integer, ByVal length As Integer)
 				If String.IsNullOrEmpty(fieldName) Then Throw New ArgumentNullException("fieldName")
 
 				UISelectAdditionalFieldText(AdditionalFieldData(fieldName).Field, start, length)

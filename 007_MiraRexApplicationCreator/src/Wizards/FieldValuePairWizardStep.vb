@@ -590,18 +590,18 @@ Public Class FieldValuePairWizardStep
     End Sub
 
 
-    Public Sub UIEnableField(ByVal field As Field, ByVal enable As Boolean) Implements IUserInterfaceEnableFieldsConnector.UIEnableField
+    Public Sub UIEnableField(ByVal field As Field, ByVal enable As Boolean)
         If field Is Nothing Then Throw New ArgumentNullException("field")
         If Me.Data.Where(Function(pair As FieldValuePair) pair.Field Is field) Is Nothing Then
             Throw New ArgumentException("field must denote a field in Data.")
         End If
         Me.OnEnableFields(New IUserInterfaceEnableFieldsConnector.EnableFieldsEventArgs(field, enable))
     End Sub
-    Public Sub UIEnableField(ByVal fieldName As String, ByVal enable As Boolean) Implements IUserInterfaceEnableFieldsConnector.UIEnableField
+    Public Sub UIEnableField(ByVal fieldName As String, ByVal enable As Boolean)
         If String.IsNullOrEmpty(fieldName) Then Throw New ArgumentNullException("fieldName")
         Me.UIEnableField(Me.Data(fieldName).Field, enable)
     End Sub
-    Public Sub UISetFieldFocus(ByVal field As Field) Implements IUserInterfaceEnableFieldsConnector.UISetFieldFocus
+    Public Sub UISetFieldFocus(ByVal field As Field)
         If field Is Nothing Then Throw New ArgumentNullException("field")
         If Me.Data.Contains(field) Then
             Me.OnSetFieldFocus(New IUserInterfaceEnableFieldsConnector.SetFieldFocusEventArgs(field))
@@ -609,11 +609,11 @@ Public Class FieldValuePairWizardStep
             Throw New ArgumentException("field must denote a field in Data.")
         End If
     End Sub
-    Public Sub UISetFieldFocus(ByVal fieldName As String) Implements IUserInterfaceEnableFieldsConnector.UISetFieldFocus
+    Public Sub UISetFieldFocus(ByVal fieldName As String)
         If String.IsNullOrEmpty(fieldName) Then Throw New ArgumentNullException("Field")
         Me.OnSetFieldFocus(New IUserInterfaceEnableFieldsConnector.SetFieldFocusEventArgs(Me.Data(fieldName).Field))
     End Sub
-    Public Sub UISelectFieldText(ByVal field As Field, ByVal start As Integer, ByVal length As Integer) Implements IUserInterfaceEnableFieldsConnector.UISelectFieldText
+    Public Sub UISelectFieldText(ByVal field As Field, ByVal start As Integer, ByVal length As Integer)
         If field Is Nothing Then Throw New ArgumentNullException("field")
         ' Only non-negative values are checked. Bounds against the text length are left to the
         ' event handlers.
@@ -622,7 +622,7 @@ Public Class FieldValuePairWizardStep
         ' Unlike UISetFieldFocus, this does not check that the field is in Data.
         Me.OnSelectFieldText(New IUserInterfaceEnableFieldsConnector.SelectFieldTextEventArgs(field, start, length))
     End Sub
-    Public Sub UISelectFieldText(ByVal fieldName As String, ByVal start As Integer, ByVal length As Integer) Implements IUserInterfaceEnableFieldsConnector.UISelectFieldText
+    Public Sub UISelectFieldText(ByVal fieldName As String, ByVal start As Integer, ByVal length As Integer)
         If String.IsNullOrEmpty(fieldName) Then Throw New ArgumentNullException("fieldName")
         Me.UISelectFieldText(Me.Data(fieldName).Field, start, length)
     End Sub

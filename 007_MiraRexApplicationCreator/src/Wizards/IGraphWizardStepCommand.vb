@@ -13,6 +13,12 @@ Namespace Wizards
     ''' <param name="args"></param>
     Sub Execute(ByVal args As GraphWizardStepCommandExecutionArgs)
 
+    Property Enabled As Boolean
+
+    Property LegendFillColor As Microsoft.Msagl.Drawing.Color?
+
+    Event EnabledChanged As EventHandler
+
   End Interface
 
 End Namespace
