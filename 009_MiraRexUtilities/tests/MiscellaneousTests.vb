@@ -64,6 +64,17 @@ Public Class MiscellaneousTests
   End Sub
 
   <Fact>
+  Public Sub PhoneNumberIsFormattedAndMadeDialable()
+    Dim number As PhoneNumber = PhoneNumber.Parse(" 0049 (0)89/1234-56 ")
+    Assert.Equal("+49 89 1234 56", number.FormattedNumber)
+    Assert.Equal("+4989123456", number.DialableNumber)
+    Assert.Equal("089 123456", PhoneNumber.Parse("089  123456").FormattedNumber)
+    Dim note As PhoneNumber = PhoneNumber.Parse("ask Mr. Smith")
+    Assert.Equal("ask Mr. Smith", note.FormattedNumber)
+    Assert.Equal(String.Empty, note.DialableNumber)
+  End Sub
+
+  <Fact>
   Public Sub CrcGeneratorGivesTheCrc32CheckValue()
     Dim generator As New CrcGenerator()
     generator.Accept(1)
