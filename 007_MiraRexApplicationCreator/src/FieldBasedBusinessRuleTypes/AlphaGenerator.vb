@@ -8,6 +8,7 @@ Partial Public Class AlphaGenerator
         _AlphaField = alphaField
     End Sub
 
+    Private _AlphaField As StringField
     Public ReadOnly Property AlphaField() As StringField
         Get
             Return _AlphaField

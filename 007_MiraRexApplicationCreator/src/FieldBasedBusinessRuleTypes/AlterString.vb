@@ -24,7 +24,7 @@ Namespace FieldBasedBusinessRuleTypes
 
 #Region " Hauptlogik der Aktion "
 
-    Public Overrides Sub Action(ByVal args As FieldBasedBusinessRuleTypes.FieldBasedBusinessRuleBase.ActionArgs)
+    Public Overrides Sub Action(ByVal args As FieldBasedBusinessRuleBase.ActionArgs)
       ' DBNull.ToString returns an empty string, so ProcessString receives "" instead of Nothing
       ' for an empty field.
       Dim originalValue As String = args.Row(WatchedField.Name).ToString()

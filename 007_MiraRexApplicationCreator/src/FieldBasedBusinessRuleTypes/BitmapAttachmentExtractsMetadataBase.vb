@@ -21,6 +21,7 @@ Partial Public MustInherit Class BitmapAttachmentExtractsMetadataBase
 
     End Sub
 
+    Private mySource As BitmapAttachmentField
     Protected ReadOnly Property Source() As BitmapAttachmentField
         Get
             Return mySource

@@ -14,6 +14,7 @@ Partial Public Class BitmapAttachmentSetsAspectRatio
         Me._Target = target
     End Sub
 
+    Private _Target As FloatField
     Public ReadOnly Property Target() As FloatField
         Get
             Return _Target

@@ -18,7 +18,7 @@ Namespace FieldBasedBusinessRuleTypes
 
 #Region " Hauptlogik der Aktion "
 
-    Public Overrides Sub Action(ByVal args As FieldBasedBusinessRuleTypes.FieldBasedBusinessRuleBase.ActionArgs)
+    Public Overrides Sub Action(ByVal args As FieldBasedBusinessRuleBase.ActionArgs)
       ' A new value equal to TrueMeansEnable enables the dependent controls, and the opposite
       ' value disables them. Example: with TrueMeansEnable False, checking the box disables the
       ' fields.

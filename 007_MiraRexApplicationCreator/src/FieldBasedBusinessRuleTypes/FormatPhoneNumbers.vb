@@ -104,6 +104,7 @@ Partial Public Class FormatPhoneNumbers
 
     End Sub
 
+    Private _Field As StringField
     Public ReadOnly Property Field() As StringField
         Get
             Return _Field

@@ -4,8 +4,10 @@ Partial Public Class HierarchyTableCaptionFiller
     Inherits FieldBasedBusinessRuleBase
 
 
+    Private myReferenceToParent As ReferenceField
     Private myCaptionField As Field
     Private mySepearator As String
+    Private mycompleteCaptionField As StringField
 
 
     ''' <summary>

@@ -4,12 +4,14 @@ Namespace FieldBasedBusinessRuleTypes
 Partial Public Class ProcedureInvocationInfoDescriptionGenerator
     Inherits FieldBasedBusinessRuleBase
 
+    Private _InfoField As ProcedureInvocationInfoField
     Public ReadOnly Property InfoField() As ProcedureInvocationInfoField
         Get
             Return _InfoField
         End Get
     End Property
 
+    Private _DescriptionField As StringField
     Public ReadOnly Property DescriptionField() As StringField
         Get
             Return _DescriptionField

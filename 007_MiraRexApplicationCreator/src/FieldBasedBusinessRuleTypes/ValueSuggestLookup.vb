@@ -273,6 +273,7 @@ Namespace FieldBasedBusinessRuleTypes
       End Get
     End Property
 
+    Private myInhibitField As BooleanField
     Public ReadOnly Property InhibitField As BooleanField
       Get
         Return myInhibitField

@@ -12,6 +12,10 @@ Namespace FieldTypes
   ''' </summary>
   Public Class GenderField
   Inherits EnumerationField
+  Public Const DefaultMaleEntryName As String = "Male"
+  Public Const DefaultMaleEntryFriendlyName As String = "männlich"
+  Public Const DefaultFemaleEntryName As String = "Female"
+  Public Const DefaultFemaleEntryFriendlyName As String = "weiblich"
 
 #Region " Construction "
 

@@ -417,6 +417,9 @@ Namespace RowBasedBusinessRuleTypes
 	Partial Public Class BooleanFieldDeterminesOneToOneDetailRowsOfReferencingTable : Inherits RowBasedBusinessRuleBase
 
         Private myTrueMeansCreateFalseMeansDelete As Boolean
+        Private myBooleanField As BooleanField
+        Private myOneToOneDetailReferenceField As ReferenceField
+        Private myReferencingField As ReferenceField
 
         ''' <summary>
         ''' Shared by both constructors. referencingField must point at the boolean field's table,
@@ -512,6 +515,8 @@ Namespace RowBasedBusinessRuleTypes
 
 
 		Private myTrueMeansCreateFalseMeansDelete As Boolean
+		Private myBooleanField As BooleanField
+		Private myOneToOneReferenceField As ReferenceField
 
 		''' <summary>
 		''' Shared validation for both constructors. myTrueMeansCreateFalseMeansDelete is set by the

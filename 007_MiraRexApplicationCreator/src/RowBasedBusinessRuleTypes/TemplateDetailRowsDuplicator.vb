@@ -56,6 +56,7 @@ Namespace RowBasedBusinessRuleTypes
 
 #Region " Properties "
     Private myTemplateTable As Table
+    Private myDetailReference As FieldTypes.ReferenceField
     Private myFilterFieldInMasterTable As Field
     Private myFilterFieldInTemplateTable As Field
 #End Region

@@ -21,6 +21,7 @@ Namespace RowValidatorTypes
 		End Enum
 
 		Private myField As Field, myReferenceField As Field, myCheck As CheckType
+		Private myReferencingField As ReferenceField
 
 		''' <summary>
 		''' Shared by both constructors. The field and the foreign key must sit in the same table,
