@@ -91,7 +91,7 @@ Namespace UpdateActions
 #Region "Methods"
 
     Protected Overrides Function GetSqlServerVersioningUpdateStatements() As String
-      Dim parts As New Utilities.ConditionBuilder()
+      Dim parts As New ConditionBuilder()
 
       Dim scripts As New System.Text.StringBuilder()
 
