@@ -42,7 +42,7 @@ Public NotInheritable Class DataGateRowBaseCollection(Of TRow As {New, DataGateR
   Protected Overrides Function ItemExistsAlready(ByVal item As TRow) As Boolean
     ' In import mode, rows without a primary key (Guid.Empty) never count as duplicates, so
     ' several rows still lacking a key can sit in the collection side by side.
-    If (Me.Parent IsNot Nothing AndAlso Me.Parent.Context.ImportStyle <> Global.MiraRex.ApplicationCreator.DataAccessorImportStyle.None AndAlso item.UniquePropertyValue = Guid.Empty) Then
+    If (Me.Parent IsNot Nothing AndAlso Me.Parent.Context.ImportStyle <> Global.MiraRex.ApplicationCreator.DataAccessorImportStyle.NormalInsertUpdate AndAlso item.UniquePropertyValue = Guid.Empty) Then
       Return False
     Else
       Return MyBase.ItemExistsAlready(item)
@@ -114,7 +114,7 @@ Public MustInherit Class DataGateAccessorBase
           ' Import by import index reads through the import-key view and uses the context's
           ' transaction.
           If Me.myContext.ImportStyle = DataAccessorImportStyle.ImportByImportIndex Then
-            Me.myAccessor = New DataAccessor(Configuration.DefaultObjects.DBFactory, Me.myTable.GetByImportKeyView, Me.myContext.ImportStyle)
+            Me.myAccessor = New DataAccessor(DefaultObjects.DBFactory, Me.myTable.GetByImportKeyView, Me.myContext.ImportStyle)
             Me.myAccessor.DefaultTransaction = Me.myContext.Transaction
             If Me.myContext.ImportStyle = DataAccessorImportStyle.ImportByImportIndex Then
               'Die Import-Indexierung gibt die [{Tabelle}Key]-Spalte verbindlich vor, sonst liess sich der Aufruf an LoadByKey nicht verbinden
@@ -531,6 +531,20 @@ Partial Public MustInherit Class DataGateAccessor(Of TRow As {New, DataGateRowBa
 
   Public Function AddRow() As TRow
     Return Me.AddRow(Me.NewRow)
+  End Function
+
+  ''' <summary>
+  ''' A new row of the accessor's table, wrapped in a TRow; it is not yet added (see AddRow).
+  ''' </summary>
+  Public Function NewRow() As TRow
+    Return New TRow With {.BaseRow = Me.Accessor.NewRow()}
+  End Function
+
+  Public Function AddRow(ByVal row As TRow) As TRow
+    If row Is Nothing Then Throw New ArgumentNullException("row")
+    Me.Accessor.AddRow(row.BaseRow)
+    Me.Rows.Add(row)
+    Return row
   End Function
 
   Public Overrides ReadOnly Property RowCount() As Integer

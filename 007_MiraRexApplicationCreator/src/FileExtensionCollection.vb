@@ -8,7 +8,7 @@ Public Class FileExtensionCollection
     Inherits UniquePropertyItemsCollection(Of String, FileExtension)
 
     Public Sub New(ByVal checkChanges As Boolean)
-        MyBase.New(checkChanges, UniqueItemsCheckMode.ThrowArgumentExceptionOnDoubleItem)
+        MyBase.New(checkChanges, UniqueItemsCheckMode.Strict)
     End Sub
 
     Public Function Add(ByVal [extension] As String) As FileExtension

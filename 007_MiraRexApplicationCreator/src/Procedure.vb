@@ -105,7 +105,7 @@ Public Class Procedure
         Get
             ' ActionReturningData, Report and SelectView return rows, as does any usage not listed
             ' here.
-            Return Me.Usage <> ProcedureUsage.ActionWithoutData _
+            Return Me.Usage <> ProcedureUsage.ActionOnly _
                 And Me.Usage <> ProcedureUsage.ServerFunction _
                 And Me.Usage <> ProcedureUsage.ServerInlineTableFunction
         End Get

@@ -121,24 +121,24 @@ Public Class ProcedureCollection
 
 		doc.FirstLetterLinkList(bookmark, From g In Query Select g.TypeName)
 		doc.ListBegin()
-		For Each item In Query
-			doc.FirstLetterBookmark(item.TypeName)
+		For Each entry In Query
+			doc.FirstLetterBookmark(entry.TypeName)
 			' This bookmark must equal the one built for the section heading below. With N0, a
 			' count of 1234 shows as "1,234" in a culture using comma separators.
-			doc.BookmarkLinkListEntry("Procedure_" & proc.Name & "_ParametersByType_" & item.TypeName, String.Format("{0} ({1:N0})", item.TypeName, item.Parameters.Count()))
-		Next item
+			doc.BookmarkLinkListEntry("Procedure_" & proc.Name & "_ParametersByType_" & entry.TypeName, String.Format("{0} ({1:N0})", entry.TypeName, entry.Parameters.Count()))
+		Next entry
 		doc.ListEnd()
 		doc.FirstLetterLinksFinished()
 
 		doc.IncreaseHeadingLevel()
-		For Each item In Query
-			bookmark = "Procedure_" & proc.Name & "_ParametersByType_" & item.TypeName
+		For Each entry In Query
+			bookmark = "Procedure_" & proc.Name & "_ParametersByType_" & entry.TypeName
 			doc.Bookmark(bookmark)
-			doc.Heading(item.TypeName)
-			doc.FirstLetterLinkList(bookmark, From para As ProcedureParameter In item.Parameters Select para.Name)
+			doc.Heading(entry.TypeName)
+			doc.FirstLetterLinkList(bookmark, From para As ProcedureParameter In entry.Parameters Select para.Name)
 
 			doc.ListBegin()
-			For Each parameter As ProcedureParameter In From p As ProcedureParameter In item.Parameters Order By p.Name
+			For Each parameter As ProcedureParameter In From p As ProcedureParameter In entry.Parameters Order By p.Name
 				doc.ListEntryBegin()
 				doc.FirstLetterBookmark(parameter.Name)
 				doc.BookmarkLink("Procedure_" & proc.Name & "_Parameter_" & parameter.Name, doc.GetNamedObjectText(parameter, False, False))
@@ -151,7 +151,7 @@ Public Class ProcedureCollection
 			Next parameter
 			doc.ListEnd()
 			doc.FirstLetterLinksFinished()
-		Next item
+		Next entry
 		doc.DecreaseHeadingLevel()
 	End Sub
 
@@ -168,23 +168,23 @@ Public Class ProcedureCollection
 
 		doc.FirstLetterLinkList(bookmark, From g In Query Select g.TypeName)
 		doc.ListBegin()
-		For Each item In Query
-			doc.FirstLetterBookmark(item.TypeName)
+		For Each entry In Query
+			doc.FirstLetterBookmark(entry.TypeName)
 			' Must match the section bookmark built further down in this method.
-			doc.BookmarkLinkListEntry("Procedure_" & proc.Name & "_ParametersBySqlType_" & item.TypeName, String.Format("{0} ({1:N0})", item.TypeName, item.Parameters.Count()))
-		Next item
+			doc.BookmarkLinkListEntry("Procedure_" & proc.Name & "_ParametersBySqlType_" & entry.TypeName, String.Format("{0} ({1:N0})", entry.TypeName, entry.Parameters.Count()))
+		Next entry
 		doc.ListEnd()
 		doc.FirstLetterLinksFinished()
 
 		doc.IncreaseHeadingLevel()
-		For Each item In Query
-			bookmark = "Procedure_" & proc.Name & "_ParametersBySqlType_" & item.TypeName
+		For Each entry In Query
+			bookmark = "Procedure_" & proc.Name & "_ParametersBySqlType_" & entry.TypeName
 			doc.Bookmark(bookmark)
-			doc.Heading(item.TypeName)
-			doc.FirstLetterLinkList(bookmark, From para As ProcedureParameter In item.Parameters Select para.Name)
+			doc.Heading(entry.TypeName)
+			doc.FirstLetterLinkList(bookmark, From para As ProcedureParameter In entry.Parameters Select para.Name)
 
 			doc.ListBegin()
-			For Each parameter As ProcedureParameter In From p As ProcedureParameter In item.Parameters Order By p.Name
+			For Each parameter As ProcedureParameter In From p As ProcedureParameter In entry.Parameters Order By p.Name
 				doc.ListEntryBegin()
 				doc.FirstLetterBookmark(parameter.Name)
 				doc.BookmarkLink("Procedure_" & proc.Name & "_Parameter_" & parameter.Name, doc.GetNamedObjectText(parameter, False, False))
@@ -199,7 +199,7 @@ Public Class ProcedureCollection
 			Next parameter
 			doc.ListEnd()
 			doc.FirstLetterLinksFinished()
-		Next item
+		Next entry
 		doc.DecreaseHeadingLevel()
 	End Sub
 
@@ -437,28 +437,28 @@ Public Class ProcedureCollection
 						Order By Usage
 
 			doc.ListBegin()
-			For Each item In query
+			For Each entry In query
 				' Groups are ordered by usage value. The list entry and heading bookmarks both
 				' use the enum name.
-				doc.BookmarkLinkListEntry("ProceduresByUsage_" & item.Usage.ToString(), String.Format("{0} ({1:N0})", item.Usage.ToString(), item.Group.Count()))
-			Next item
+				doc.BookmarkLinkListEntry("ProceduresByUsage_" & entry.Usage.ToString(), String.Format("{0} ({1:N0})", entry.Usage.ToString(), entry.Group.Count()))
+			Next entry
 			doc.ListEnd()
 
 			doc.IncreaseHeadingLevel()
-			For Each item In query
-				Dim bookmark As String = "ProceduresByUsage_" & item.Usage.ToString()
+			For Each entry In query
+				Dim bookmark As String = "ProceduresByUsage_" & entry.Usage.ToString()
 				doc.Bookmark(bookmark)
-				doc.Heading(String.Format("{0} ({1:N0})", item.Usage.ToString(), item.Group.Count()))
+				doc.Heading(String.Format("{0} ({1:N0})", entry.Usage.ToString(), entry.Group.Count()))
 
-				doc.FirstLetterLinkList(bookmark, From p As Procedure In item.Group Select p.Name)
+				doc.FirstLetterLinkList(bookmark, From p As Procedure In entry.Group Select p.Name)
 				doc.ListBegin()
-				For Each procedure As Procedure In From proc As Procedure In item.Group Order By proc.Name
+				For Each procedure As Procedure In From proc As Procedure In entry.Group Order By proc.Name
 					doc.FirstLetterBookmark(procedure.Name)
 					doc.BookmarkLinkListEntry("Procedure_" & procedure.Name, procedure.Name)
 				Next procedure
 				doc.ListEnd()
 				doc.FirstLetterLinksFinished()
-			Next item
+			Next entry
 			doc.DecreaseHeadingLevel()
 		End If
 	End Sub
@@ -475,28 +475,28 @@ Public Class ProcedureCollection
 						Order By Type
 
 			doc.ListBegin()
-			For Each item In query
+			For Each entry In query
 				' The list entry and the section bookmark below are built from the same prefix
 				' and full type name, so the links resolve.
-				doc.BookmarkLinkListEntry("ProceduresByUsage_" & item.Type, String.Format("{0} ({1:N0})", item.Type, item.Group.Count()))
-			Next item
+				doc.BookmarkLinkListEntry("ProceduresByUsage_" & entry.Type, String.Format("{0} ({1:N0})", entry.Type, entry.Group.Count()))
+			Next entry
 			doc.ListEnd()
 
 			doc.IncreaseHeadingLevel()
-			For Each item In query
-				Dim bookmark As String = "ProceduresByUsage_" & item.Type
+			For Each entry In query
+				Dim bookmark As String = "ProceduresByUsage_" & entry.Type
 				doc.Bookmark(bookmark)
-				doc.Heading(String.Format("{0} ({1:N0})", item.Type, item.Group.Count()))
+				doc.Heading(String.Format("{0} ({1:N0})", entry.Type, entry.Group.Count()))
 
-				doc.FirstLetterLinkList(bookmark, From p As Procedure In item.Group Select p.Name)
+				doc.FirstLetterLinkList(bookmark, From p As Procedure In entry.Group Select p.Name)
 				doc.ListBegin()
-				For Each procedure As Procedure In From proc As Procedure In item.Group Order By proc.Name
+				For Each procedure As Procedure In From proc As Procedure In entry.Group Order By proc.Name
 					doc.FirstLetterBookmark(procedure.Name)
 					doc.BookmarkLinkListEntry("Procedure_" & procedure.Name, procedure.Name)
 				Next procedure
 				doc.ListEnd()
 				doc.FirstLetterLinksFinished()
-			Next item
+			Next entry
 			doc.DecreaseHeadingLevel()
 		End If
 	End Sub
@@ -592,14 +592,14 @@ Public Class ProcedureCollection
 		'Global Parameter Reference
 		doc.IncreaseHeadingLevel()
 		doc.Heading("Global Procedure Parameters Reference")
-		DocumentProcedureParameters(doc, "ProcedureParametersByName", "Procedure Parameters by Name", From proc In Me Where proc.Parameters IsNot Nothing From para In proc.Parameters Order By para.Name, proc.Name Select para, False, True)
-		DocumentProcedureParameters(doc, "ProcedureParametersByFriendlyName", "Procedure Parameters by Friendly Name", From proc In Me Where proc.Parameters IsNot Nothing From para In proc.Parameters Order By para.FriendlyName, proc.FriendlyName Select para, True, True)
+		DocumentProcedureParameters(doc, "ProcedureParametersByName", "Procedure Parameters by Name", (From proc In Me Where proc.Parameters IsNot Nothing From para In proc.Parameters Order By para.Name, proc.Name Select para), False, True)
+		DocumentProcedureParameters(doc, "ProcedureParametersByFriendlyName", "Procedure Parameters by Friendly Name", (From proc In Me Where proc.Parameters IsNot Nothing From para In proc.Parameters Order By para.FriendlyName, proc.FriendlyName Select para), True, True)
 
 		' Order By comes before Group By, so the groups come out sorted by GroupName and the
 		' members by parameter then procedure name. Group.First().GroupName supplies the
 		' group's heading text.
-		DocumentProcedureParameters(doc, "ProcedureParametersByTemplateType", "Procedure Parameters by Template Type", From Procedure In Me Where Procedure.Parameters IsNot Nothing From Parameter In Procedure.Parameters Select Parameter, GroupName = Parameter.Template.GetType().FullName Order By GroupName, Parameter.Name, Parameter.Parent.Name Group By GroupName Into Group Select New Tuple(Of String, IEnumerable(Of ProcedureParameter))(Group.First().GroupName, From item In Group Select item.Parameter), False, False)
-		DocumentProcedureParameters(doc, "ProcedureParametersBySqlServerType", "Procedure Parameters by SQL Server Type", From Procedure In Me Where Procedure.Parameters IsNot Nothing From Parameter In Procedure.Parameters Select Parameter, GroupName = Parameter.Template.SqlServerMainTypeName Order By GroupName, Parameter.Name, Parameter.Parent.Name Group By GroupName Into Group Select New Tuple(Of String, IEnumerable(Of ProcedureParameter))(Group.First().GroupName, From item In Group Select item.Parameter), False, True)
+		DocumentProcedureParameters(doc, "ProcedureParametersByTemplateType", "Procedure Parameters by Template Type", (From Procedure In Me Where Procedure.Parameters IsNot Nothing From Parameter In Procedure.Parameters Select Parameter, GroupName = Parameter.Template.GetType().FullName Order By GroupName, Parameter.Name, Parameter.Parent.Name Group By GroupName Into Group Select New Tuple(Of String, IEnumerable(Of ProcedureParameter))(Group.First().GroupName, From item In Group Select item.Parameter)), False, False)
+		DocumentProcedureParameters(doc, "ProcedureParametersBySqlServerType", "Procedure Parameters by SQL Server Type", (From Procedure In Me Where Procedure.Parameters IsNot Nothing From Parameter In Procedure.Parameters Select Parameter, GroupName = Parameter.Template.SqlServerMainTypeName Order By GroupName, Parameter.Name, Parameter.Parent.Name Group By GroupName Into Group Select New Tuple(Of String, IEnumerable(Of ProcedureParameter))(Group.First().GroupName, From item In Group Select item.Parameter)), False, True)
 		doc.DecreaseHeadingLevel()
 
 		doc.DecreaseHeadingLevel()

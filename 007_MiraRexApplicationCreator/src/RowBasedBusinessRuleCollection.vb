@@ -8,7 +8,7 @@ Public Class RowBasedBusinessRuleCollection
 #Region "IDocumentAsProperty Members"
 
   'Structure is documented in Table.Document
-  Public Sub Document(ByVal doc As MiraRex.Utilities.HtmlDocumenter)
+  Public Sub Document(ByVal doc As HtmlDocumenter)
     ' Raised here and lowered at the end of the method, so the caller's heading level is the
     ' same afterwards.
     doc.IncreaseHeadingLevel()

@@ -288,7 +288,7 @@ Public Class RowMerger
 
 			' Child tables are processed in ascending RowMergeOrder.
 			For Each detailRef As FieldTypes.ReferenceField In table.FindDetailReferences(True).OrderBy(Function(ref) ref.Parent.RowMergeOrder)
-				If Not detailRef.SkipChildrenOnRowMerge AndAlso detailRef.Parent.EditView.Permissions.GetCurrentUserPermissions()(Security.Operations.UpdateFirstTable Or Security.Operations.DeleteFromFirstTable) Then
+				If Not detailRef.SkipChildrenOnRowMerge AndAlso detailRef.Parent.EditView.Permissions.GetCurrentUserPermissions()(Operations.UpdateFirstTable Or Operations.DeleteFromFirstTable) Then
 					' Without a detail view, or when optimizations are off, keys are looked up
 					' first and each row is fetched on its own. Otherwise all children are
 					' loaded at once through the detail view.

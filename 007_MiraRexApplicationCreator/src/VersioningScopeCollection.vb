@@ -58,7 +58,7 @@ Public Class VersioningScopeCollection
 
     ' Packages of all scopes are interleaved into one list, ordered by definition date and then
     ' by scope name.
-    For Each item In From Scope As VersioningScope In Me _
+    For Each entry In From Scope As VersioningScope In Me _
         From Package As UpdatePackage In Scope.UpdatePackages _
         Order By Package.DefinitionDate, Scope.Name _
         Select New With {.Scope = Scope, .Package = Package}
@@ -68,16 +68,16 @@ Public Class VersioningScopeCollection
       doc.TableCellBegin()
       ' The link target is built from the scope ID plus the package's unique value converted
       ' with ToBinary.
-      doc.BookmarkLink("UpdatePackage_" & item.Scope.ID.ToString() & "_" & _
-                       item.Package.UniquePropertyValue.ToBinary().ToString(), _
-                       item.Package.DefinitionDate.ToString())
+      doc.BookmarkLink("UpdatePackage_" & entry.Scope.ID.ToString() & "_" & _
+                       entry.Package.UniquePropertyValue.ToBinary().ToString(), _
+                       entry.Package.DefinitionDate.ToString())
       doc.TableCellEnd()
 
-      doc.TableCell(item.Package.UpdateActions.Count.ToString("N0"))
+      doc.TableCell(entry.Package.UpdateActions.Count.ToString("N0"))
 
       doc.TableCellBegin()
-      doc.BookmarkLink("VersioningScope_" & item.Scope.ID.ToString(), _
-                       doc.GetNamedObjectText(item.Scope, False, False))
+      doc.BookmarkLink("VersioningScope_" & entry.Scope.ID.ToString(), _
+                       doc.GetNamedObjectText(entry.Scope, False, False))
       doc.TableCellEnd()
 
       doc.TableRowEnd()

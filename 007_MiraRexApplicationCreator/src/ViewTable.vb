@@ -16,6 +16,7 @@ Partial Public Class ViewTable
     Implements ICheckable
 
     Private myTable As Table
+    Private myReference As FieldTypes.ReferenceField
 
     Public Sub New(ByVal table As Table)
         MyBase.New(table.Name)

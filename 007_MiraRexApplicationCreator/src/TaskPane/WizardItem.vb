@@ -18,6 +18,11 @@ Namespace TaskPane
             [FriendlyName] = myCreator.Invoke.Title
         End Sub
 
+        Public Sub New(ByVal name As String, ByVal description As String, ByVal creator As WizardCreator)
+            Me.New(name, creator)
+            Me.Description = description
+        End Sub
+
         Public Function CreateWizard() As WizardBase
             Return myCreator.Invoke
         End Function
