@@ -80,7 +80,8 @@ namespace MiraRex.Compression {
 		}
 
 		private void Finish(){
-			WriteLZWCode (actPrefix);
+			if (actPrefix != noPrefixCode)
+				WriteLZWCode (actPrefix);
 			WriteLZWCode (endOfInformationCode);
 			
 			if (nextBitInActByte > 1) {

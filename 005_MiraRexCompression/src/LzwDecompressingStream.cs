@@ -108,6 +108,7 @@ namespace MiraRex.Compression {
 			int i;
 			
 			if (finishedReading) return -1;
+			finishedReading = true; // stays set where the data turn out corrupt, so that Close does not read on
 			if (bytesReadSoFar == 0) {
 				code = (short)mySource.ReadByte();
 				if (code < 0) throw new EndOfStreamException("Keine Versionsnummer gefunden.");
@@ -157,6 +158,7 @@ namespace MiraRex.Compression {
 						break;
 				}
 			}
+			finishedReading = false;
 			result = decodedBytes[0];
 			decodedBytes.RemoveAt(0);
 			return result;

@@ -19,16 +19,16 @@ namespace MiraRex.Compression {
 				try {
 				
 					dest = new FileStream(destinationFileName, FileMode.Create, FileAccess.Write, FileShare.None);
-					using (var cs = new LzwCompressingStream(dest)) {
+					var cs = new LzwCompressingStream(dest);
+					using (cs) {
 						while (true) {
 							bytesReadNow = source.Read (buffer,0, FileChunkSize);
 							if (bytesReadNow == 0) 
 								break;
 							cs.Write (buffer, 0, bytesReadNow);
 						}
-						
-						SetBytes(cs.CompressedBytes, cs.UncompressedBytes);
 					}
+					SetBytes(cs.CompressedBytes, cs.UncompressedBytes);
 				}
 				finally {
 					if (dest != null){
