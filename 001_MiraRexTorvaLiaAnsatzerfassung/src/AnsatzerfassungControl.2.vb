@@ -20,7 +20,7 @@ Partial Public Class AnsatzerfassungControl
 #Region "Convenience Functions for Working with this Form"
 
     Private Sub ApplyFilter()
-        Dim bc As New ConditionBuilder(ConditionBuilder.ConnectingOperator.And)
+        Dim bc As New ConditionBuilder(ConditionBuilder.ConnectingOperator.ConnectWithAnd)
 
         Dim rowState As DataViewRowState
 
@@ -109,7 +109,7 @@ Partial Public Class AnsatzerfassungControl
             ' Rows whose number ends in " gesamt" stay visible whatever the filter, because they
             ' are ORed with all other conditions. With no condition, bc2 gets no expression at
             ' all.
-            Dim bc2 As New ConditionBuilder(ConditionBuilder.ConnectingOperator.Or)
+            Dim bc2 As New ConditionBuilder(ConditionBuilder.ConnectingOperator.ConnectWithOr)
             If bc.HasCondition Then
                 bc2.AddExpression("HaushaltsstelleNummer LIKE '* gesamt'")
                 bc2.AddExpression(bc.ToString())
@@ -362,8 +362,8 @@ Partial Public Class AnsatzerfassungControl
     ''' AvailableCommandsChanged is raised only on the transition to Modified, not on every edit.
     ''' </summary>
     Private Sub MarkEdited()
-        If Me.cRowMarker.State <> RowMarker.RowMarkerState.Modified Then
-            Me.cRowMarker.State = RowMarker.RowMarkerState.Modified
+        If Me.cRowMarker.State <> RowMarker.RowMarkerState.Edited Then
+            Me.cRowMarker.State = RowMarker.RowMarkerState.Edited
             Me.OnAvailableCommandsChanged(EventArgs.Empty)
         End If
     End Sub

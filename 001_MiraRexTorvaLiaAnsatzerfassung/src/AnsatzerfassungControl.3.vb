@@ -122,7 +122,7 @@ Partial Public Class AnsatzerfassungControl
 
 				' The marker is reset after loading and setup, so they do not count as unsaved
 				' edits. Save availability in CommandAvailable depends on this state.
-				cRowMarker.State = RowMarker.RowMarkerState.Unchanged
+				cRowMarker.State = RowMarker.RowMarkerState.Saved
 				myStore.SubtotalView = MainView
 
 				ErlaeuterungYear0Label.Text = "Erläuterungen " & myStore.Startjahr.ToString() & ":"
@@ -180,7 +180,7 @@ Partial Public Class AnsatzerfassungControl
 		End Select
 	End Function
 
-	Public ReadOnly Property HasChangesNotSavedInDatabase() As Boolean Implements IDataDocument.HasChangesNotSavedInDatabase
+	Public ReadOnly Property HasChangesNotSavedInDatabase() As Boolean
 		Get
 			EndEdit()
 			Return myStore.Data.HasChanges()
@@ -189,7 +189,7 @@ Partial Public Class AnsatzerfassungControl
 
 	Public Function CheckHasChangesNotSaved() As Boolean
 		EndEdit()
-		Return cRowMarker.State = RowMarker.RowMarkerState.Changed
+		Return cRowMarker.State = RowMarker.RowMarkerState.Edited
 	End Function
 
 	Public ReadOnly Property CurrentHaushaltsstelleId() As Guid

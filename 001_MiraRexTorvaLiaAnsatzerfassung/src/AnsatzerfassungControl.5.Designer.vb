@@ -403,7 +403,7 @@ Partial Class AnsatzerfassungControl
         Me.cRowMarker.Location = New System.Drawing.Point(0, 0)
         Me.cRowMarker.Name = "cRowMarker"
         Me.cRowMarker.Size = New System.Drawing.Size(24, 640)
-        Me.cRowMarker.State = MiraRex.WinForms.Controls.RowMarker.RowMarkerState.PositionMark
+        Me.cRowMarker.State = MiraRex.WinForms.Controls.RowMarker.RowMarkerState.Marked
         Me.cRowMarker.TabIndex = 5
         Me.cRowMarker.Text = "cRowMarker"
         '

@@ -154,7 +154,7 @@ Partial Class AnsatzerfassungControl
     Private Const MaxFontSize As Integer = 24
     Private Const DefaultFontSize As Integer = 8
 
-    Public Event AvailableCommandsChanged As EventHandler
+    Public Event AvailableCommandsChanged As EventHandler Implements MiraRex.ApplicationCreator.WinForms.IDataDocument.AvailableCommandsChanged
     Public Event BrowseHaushaltsstelle As EventHandler(Of BrowseHaushaltsstelleEventArgs)
     Public Event ReconnectToDatabase As EventHandler(Of ReconnectToDatabaseEventArgs)
 

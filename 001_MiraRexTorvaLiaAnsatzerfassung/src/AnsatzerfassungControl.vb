@@ -342,7 +342,7 @@ Partial Public Class AnsatzerfassungControl
             ' reset only after Save succeeds.
             EndEdit()
             myStore.Save()
-            cRowMarker.State = RowMarker.RowMarkerState.Normal
+            cRowMarker.State = RowMarker.RowMarkerState.Saved
         Finally
             Me.Cursor = Cursors.Default
         End Try
@@ -353,7 +353,7 @@ Partial Public Class AnsatzerfassungControl
         ComputeTotals(False)
         ResizeTotals()
         SetNavigator()
-        cRowMarker.State = RowMarker.RowMarkerState.Normal
+        cRowMarker.State = RowMarker.RowMarkerState.Saved
     End Sub
 
     Private Shared Function TrimToMaxLength(ByVal value As String, ByVal maxLength As Integer) As String
@@ -365,7 +365,7 @@ Partial Public Class AnsatzerfassungControl
         Dim index As Integer = -1
         Dim digits As String = String.Empty
 
-        Dim conditions As New ConditionBuilder(If(negate, ConditionBuilder.ConnectingOperator.[And], ConditionBuilder.ConnectingOperator.[Or]))
+        Dim conditions As New ConditionBuilder(If(negate, ConditionBuilder.ConnectingOperator.ConnectWithAnd, ConditionBuilder.ConnectingOperator.ConnectWithOr))
         ' Patterns are separated by ';'. Each one is trimmed and cut to the segment length; empty
         ' and duplicate patterns are dropped.
         For Each filter As String In filterValue.Split(";"c).Select(Function(value) TrimToMaxLength(value.Trim(), defaultLength)).Where(Function(trimmed As String) trimmed.Length > 0).Distinct()
