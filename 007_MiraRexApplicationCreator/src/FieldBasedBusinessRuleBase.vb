@@ -291,7 +291,7 @@ Public MustInherit Class FieldBasedBusinessRuleBase
     ''' <summary>
     ''' Gets or sets the value of the given field in a data row.
     ''' </summary>
-    Protected Property FieldValue(ByVal row As DataRow, ByVal field As Field) As Object
+    Default Protected Property FieldValue(ByVal row As DataRow, ByVal field As Field) As Object
         Get
             Return row(field.Name)
         End Get

@@ -134,7 +134,7 @@ Public MustInherit Class RowValidatorBase
     ''' <summary>
     ''' Provides access to the value of a <see cref="Field" /> in the row.
     ''' </summary>
-    Protected ReadOnly Property FieldValue(ByVal args As CheckRowArgs, ByVal field As Field) As Object
+    Default Protected ReadOnly Property FieldValue(ByVal args As CheckRowArgs, ByVal field As Field) As Object
         Get
             ' The column name comes from the view table's display field, so the field must be
             ' among that view table's display fields. An empty column yields DBNull.Value, not
@@ -148,7 +148,7 @@ Public MustInherit Class RowValidatorBase
     ''' </summary>
     ''' <param name="version">The version to provide, or 
     ''' <b>Nothing</b> if the row does not have a version of the specified kind.</param>
-    Protected ReadOnly Property FieldValue(ByVal args As CheckRowArgs, ByVal field As Field, ByVal version As DataRowVersion) As Object
+    Default Protected ReadOnly Property FieldValue(ByVal args As CheckRowArgs, ByVal field As Field, ByVal version As DataRowVersion) As Object
         Get
             ' The DataRow indexer throws for a missing version, such as Original on an added
             ' row or Proposed outside an edit. This returns Nothing instead.

@@ -26,16 +26,16 @@ Public Class BooleanFieldSetsAndClearsUserNameAndDateTime
         neededDateTimeField = CType(fields(1), DateTimeField)
 
         ' Only a stored True stamps. False and DBNull both take the clearing branch.
-        If (Me.Item(args.Row, WatchedField).Equals(True)) Then
-            Me.Item(args.Row, neededUserNameField) = SystemUserNameField.GetCurrentUserName
-            Me.Item(args.Row, neededDateTimeField) = neededDateTimeField.TrimToUsage(DateTime.Now)
+        If (Me.FieldValue(args.Row, WatchedField).Equals(True)) Then
+            Me.FieldValue(args.Row, neededUserNameField) = SystemUserNameField.GetCurrentUserName
+            Me.FieldValue(args.Row, neededDateTimeField) = neededDateTimeField.TrimToUsage(DateTime.Now)
         Else
             ' Both stamps are cleared together or not at all. If either column is not nullable,
             ' the old stamps stay when the flag is cleared.
             If (neededUserNameField.IsNullable _
                         AndAlso neededDateTimeField.IsNullable) Then
-                Me.Item(args.Row, neededUserNameField) = DBNull.Value
-                Me.Item(args.Row, neededDateTimeField) = DBNull.Value
+                Me.FieldValue(args.Row, neededUserNameField) = DBNull.Value
+                Me.FieldValue(args.Row, neededDateTimeField) = DBNull.Value
             End If
         End If
     End Sub
@@ -98,13 +98,13 @@ Public Class IndividualizeReferencedFieldControlledByBooleanField
         End If
 
         ' A DBNull flag equals neither True nor False, so in that case the field stays enabled.
-        Dim disableIndividualizedField As Boolean = Me.TrueMeansUseDefault.Equals(Me.Item(args.Row, Me.BooleanField))
+        Dim disableIndividualizedField As Boolean = Me.TrueMeansUseDefault.Equals(Me.FieldValue(args.Row, Me.BooleanField))
         ' The parent default is also copied when the individualized field is empty, even while it
         ' stays editable.
         If disableIndividualizedField _
                     OrElse Me.IsNull(args.Row, Me.IndividualizedField) Then
             Dim parentDt As DataTable
-            parentDt = Me.ReferenceToParent.MasterTable.FindRows(args.Transaction, Me.ReferenceToParent.MasterTable.PrimaryKeyField, Me.Item(args.Row, Me.ReferenceToParent), 0, False, New Field() {Me.ParentDefaultField})
+            parentDt = Me.ReferenceToParent.MasterTable.FindRows(args.Transaction, Me.ReferenceToParent.MasterTable.PrimaryKeyField, Me.FieldValue(args.Row, Me.ReferenceToParent), 0, False, New Field() {Me.ParentDefaultField})
 
             Dim defaultValue As Object
             ' Only ParentDefaultField is requested, so column 0 holds its value. The parent row
@@ -112,8 +112,8 @@ Public Class IndividualizeReferencedFieldControlledByBooleanField
             defaultValue = parentDt.Rows(0)(0)
 
             ' Writes only on a real difference, as judged by Field.AreValuesEqual.
-            If Not Field.AreValuesEqual(Me.Item(args.Row, Me.IndividualizedField), defaultValue) Then
-                Me.Item(args.Row, Me.IndividualizedField) = defaultValue
+            If Not Field.AreValuesEqual(Me.FieldValue(args.Row, Me.IndividualizedField), defaultValue) Then
+                Me.FieldValue(args.Row, Me.IndividualizedField) = defaultValue
             End If
         End If
         args.Connector.EnableControl(Me.IndividualizedField, Not disableIndividualizedField)

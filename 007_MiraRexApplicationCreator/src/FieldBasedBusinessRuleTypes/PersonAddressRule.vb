@@ -208,7 +208,7 @@ Namespace FieldBasedBusinessRuleTypes
     ''' </summary>
     Private Function GetStringValue(ByVal row As DataRow, ByVal field As StringField) As String
       If field Is Nothing Then Return String.Empty
-      Dim value As Object = Me(row, field)
+      Dim value As Object = Me.FieldValue(row, field)
       If Convert.IsDBNull(value) Then
         Return String.Empty
       Else
@@ -305,7 +305,7 @@ Namespace FieldBasedBusinessRuleTypes
       ' (wenn sowohl Genderfeld existiert als auch Wert eingetragen ist ODER acceptEmptyGenderField = True) und
       ' (wenn eines der relevanten Felder geändert wurde und es sich nicht um PersonTextfeld selbst handelt)
 
-      If (Me.ConstructAddressAutomaticallyField Is Nothing OrElse Convert.ToBoolean(Me(args.Row, ConstructAddressAutomaticallyField))) AndAlso (acceptEmptyGenderField OrElse Not Convert.IsDBNull(Me.Item(args.Row, GenderField))) Then
+      If (Me.ConstructAddressAutomaticallyField Is Nothing OrElse Convert.ToBoolean(Me.FieldValue(args.Row, ConstructAddressAutomaticallyField))) AndAlso (acceptEmptyGenderField OrElse Not Convert.IsDBNull(Me.FieldValue(args.Row, GenderField))) Then
         ' Without a changed field, the text is built whenever the conditions above hold.
         If args.ChangedField Is Nothing Then
           Return True
@@ -326,7 +326,7 @@ Namespace FieldBasedBusinessRuleTypes
     ''' An empty gender counts as male. The value 0 is male; any other value is female.
     ''' </summary>
     Protected Function IsMale(ByVal args As ActionArgs) As Boolean
-      Dim genderValue As Object = Me(args.Row, GenderField)
+      Dim genderValue As Object = Me.FieldValue(args.Row, GenderField)
       If Convert.IsDBNull(genderValue) Then
         Return True
       Else
@@ -357,7 +357,7 @@ Namespace FieldBasedBusinessRuleTypes
       Set(ByVal value As String)
         ' An empty text is stored as DBNull, not as an empty string.
         If value Is Nothing OrElse String.IsNullOrEmpty(value) Then
-          Me(args.Row, Me.PersonAddressField) = DBNull.Value
+          Me.FieldValue(args.Row, Me.PersonAddressField) = DBNull.Value
         Else
           Dim shortened As String
           shortened = value
@@ -366,7 +366,7 @@ Namespace FieldBasedBusinessRuleTypes
           If shortened.Length > Me.PersonAddressField.MaxLength Then
             shortened = shortened.Substring(0, Me.PersonAddressField.MaxLength)
           End If
-          Me(args.Row, Me.PersonAddressField) = shortened
+          Me.FieldValue(args.Row, Me.PersonAddressField) = shortened
         End If
       End Set
     End Property

@@ -23,7 +23,7 @@ Namespace RowBasedBusinessRuleTypes
       ' This stamps local machine time (DateTime.Now), not UTC, passed through the field's
       ' TrimToUsage. The old and new trigger values are ignored. The cast holds because the
       ' constructor only accepts a DateTimeField target.
-      Me.Item(row) = CType(TargetField, DateTimeField).TrimToUsage(DateTime.Now)
+      Me.TargetFieldValue(row) = CType(TargetField, DateTimeField).TrimToUsage(DateTime.Now)
     End Sub
 
   End Class

@@ -23,7 +23,7 @@ Namespace RowBasedBusinessRuleTypes
     ''' of the call. The constructor only accepts a SystemUserNameField as target.
     ''' </summary>
     Protected Overrides Sub SetTargetValue(args As RowBasedBusinessRuleBase.InterceptionArgs, row As System.Data.DataRow, oldTriggerFieldValue As Object, newTriggerFieldValue As Object)
-      Me.Item(row) = SystemUserNameField.GetCurrentUserName()
+      Me.TargetFieldValue(row) = SystemUserNameField.GetCurrentUserName()
     End Sub
 
 

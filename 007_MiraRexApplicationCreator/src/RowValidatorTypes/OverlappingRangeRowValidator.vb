@@ -134,7 +134,7 @@ Namespace RowValidatorTypes
                     criteria.Add(New NumberedViewFieldSearchCriteria( _
                         findView.FindFilterField(restrictingField), _
                         ComparisonType.Equals, _
-                        Me(args, restrictingField)))
+                        Me.FieldValue(args, restrictingField)))
                 Next
             End If
 
@@ -144,7 +144,7 @@ Namespace RowValidatorTypes
             criteria.Add(New NumberedViewFieldSearchCriteria( _
                 findView.FindDisplayField(FirstField.Parent.PrimaryKeyField), _
                 ComparisonType.Unequals, _
-                Me(args, FirstField.Parent.PrimaryKeyField)))
+                Me.FieldValue(args, FirstField.Parent.PrimaryKeyField)))
 
             ' Only whether a row exists and one key value are needed, so the results are not
             ' sorted.

@@ -54,13 +54,13 @@ Namespace RowValidatorTypes
         ''' </summary>
         Default Public ReadOnly Property FirstFieldValue(ByVal args As CheckRowArgs) As Object
             Get
-                Return Me(args, myFirstField)
+                Return Me.FieldValue(args, myFirstField)
             End Get
         End Property
 
         Public ReadOnly Property SecondFieldValue(ByVal args As CheckRowArgs) As Object
             Get
-                Return Me(args, mySecondField)
+                Return Me.FieldValue(args, mySecondField)
             End Get
         End Property
 
