@@ -3,6 +3,13 @@ Namespace FieldBasedBusinessRuleTypes
   Partial Public Class DifferenceCalculator
     Inherits BinaryOperatorCalculatorBase
 
+    ''' <summary>
+    ''' resultField receives field1 minus field2.
+    ''' </summary>
+    Public Sub New(ByVal field1 As NumericField, ByVal field2 As NumericField, ByVal resultField As NumericField)
+      MyBase.New(field1, field2, resultField, Function(value1, value2) value1 - value2)
+    End Sub
+
   End Class
 
   ''' <summary>

@@ -28,6 +28,11 @@ Namespace FieldTypes
       ''' </summary>
       Auto
 
+      ''' <summary>
+      ''' Dataexplorationsviews werden nie erzeugt.
+      ''' </summary>
+      Suppress
+
     End Enum
 
     ''' <summary>

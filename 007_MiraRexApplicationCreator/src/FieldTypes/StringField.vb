@@ -55,6 +55,28 @@ Namespace FieldTypes
             Me.DefaultValue = defaultValue
         End Sub
 
+        ''' <summary>
+        ''' The kind of text held: free text or narrow text of one short line.
+        ''' </summary>
+        Public Enum StringContentType
+            Text
+            NarrowText
+        End Enum
+
+        Public Sub New(ByVal name As String, ByVal isNullable As Boolean, _
+                       ByVal minLength As Integer, ByVal contentType As StringContentType, ByVal maxLength As Integer)
+            Me.New(name, isNullable, minLength, maxLength)
+            myContentType = contentType
+        End Sub
+
+        Private myContentType As StringContentType = StringContentType.Text
+
+        Public ReadOnly Property ContentType() As StringContentType
+            Get
+                Return myContentType
+            End Get
+        End Property
+
         Public Property MinLength() As Integer
             Get
                 Return myMinLength

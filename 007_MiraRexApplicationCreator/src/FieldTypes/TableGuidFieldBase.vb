@@ -15,6 +15,11 @@ Namespace FieldTypes
       MyBase.New(name, isNullable)
     End Sub
 
+    ''' <summary>
+    ''' The table whose rows this field identifies.
+    ''' </summary>
+    Public MustOverride ReadOnly Property ReferencedTable() As Table
+
   End Class
 
 End Namespace

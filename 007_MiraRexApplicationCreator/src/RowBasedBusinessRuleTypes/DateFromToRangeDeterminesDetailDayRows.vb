@@ -17,7 +17,7 @@ Namespace RowBasedBusinessRuleTypes
     ''' <exception cref="ArgumentNullException">If <paramref name="masterTableFromField"/>, <paramref name="masterTableToField"/> or <paramref name="detailTableValueField"/> is null.</exception>
     ''' <exception cref="ArgumentException">If <paramref name="masterTableFromField"/> and <paramref name="masterTableToField"/> do not belong to the same <see cref="Table"/>.</exception>
     Public Sub New(masterTableFromField As DateTimeField, masterTableToField As DateTimeField, detailTableValueField As DateTimeField)
-      MyBase.New(masterTableFromField, masterTableToField, DirectCast(detailTableValueField, ComparableField(Of Date)))
+      MyBase.New(masterTableFromField, masterTableToField, DirectCast(detailTableValueField, RangeValidatingField))
     End Sub
 
     ''' <summary>

@@ -18,8 +18,8 @@ Namespace RowBasedBusinessRuleTypes
     ''' <exception cref="ArgumentNullException">If <paramref name="masterTableFromField"/>, <paramref name="masterTableToField"/> or <paramref name="detailTableValueField"/> is null.</exception>
     ''' <exception cref="ArgumentException">If <paramref name="masterTableFromField"/> and <paramref name="masterTableToField"/> do not belong to the same <see cref="Table"/>.</exception>
     Public Sub New(masterTableFromField As IntegerField, masterTableToField As IntegerField, detailTableValueField As IntegerField)
-      ' The cast hands the detail field to the base constructor as ComparableField(Of Integer).
-      MyBase.New(masterTableFromField, masterTableToField, DirectCast(detailTableValueField, ComparableField(Of Integer)))
+      ' The cast hands the detail field to the base constructor as RangeValidatingField.
+      MyBase.New(masterTableFromField, masterTableToField, DirectCast(detailTableValueField, RangeValidatingField))
     End Sub
 
     ''' <summary>

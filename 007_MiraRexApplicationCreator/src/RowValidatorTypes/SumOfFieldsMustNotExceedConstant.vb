@@ -53,6 +53,22 @@ Public Class SumOfFieldsMustNotExceedConstant(Of T As NumericField)
 
 #End Region
 
+  ''' <summary>
+  '''   Empty fields count as zero; a sum above MaxValue is reported on the first field.
+  ''' </summary>
+  Public Overrides Sub CheckRow(ByVal args As CheckRowArgs)
+    If args Is Nothing Then Throw New ArgumentNullException("args")
+    Dim sum As Decimal
+    For Each eachField As T In myFields
+      If Not Convert.IsDBNull(args.Row(eachField.Name)) Then sum += CDec(args.Row(eachField.Name))
+    Next
+    If sum > Me.MaxValue Then
+      Dim names As String = String.Join("', '", Array.ConvertAll(myFields, Function(eachField As T) eachField.FriendlyName))
+      args.ErrorMessage = String.Format("Die Summe der Felder '{0}' darf {1} nicht überschreiten.", names, Me.MaxValue)
+      args.FocusField = myFields(0)
+    End If
+  End Sub
+
 #Region "Felder"
 
   ''' <summary>
