@@ -20,6 +20,7 @@ Namespace TableTypes
     ''' </remarks>
     Public MustInherit Class AttachmentTableBase
         Inherits Table
+        Public Const DefaultAttachmentFieldFriendlyName As String = "Anhang"
 
 #Region "Constructors"
 
