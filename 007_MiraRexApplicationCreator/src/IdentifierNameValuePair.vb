@@ -1,14 +1,12 @@
-Imports MiraRex.Utilities.Collections
-
 ''' <summary>
 ''' A value stored under an identifier name, such as a procedure parameter value or a requested
 ''' field value. The identifier name is unique within an IdentifierNameValuePairCollection.
 ''' </summary>
 <Serializable()> _
 Public Class IdentifierNameValuePair
-    Implements IUniqueProperty(Of String), ISerializationPreparation
+    Inherits UniqueStringPropertyBase
+    Implements ISerializationPreparation
 
-    Private myIdentifierName As String = String.Empty
     Private myValue As Object = DBNull.Value
 
     Public Sub New()
@@ -21,15 +19,10 @@ Public Class IdentifierNameValuePair
 
     Public Property IdentifierName() As String
         Get
-            Return myIdentifierName
+            Return UniquePropertyValue
         End Get
         Set(ByVal value As String)
-            If value Is Nothing Then Throw New ArgumentNullException("IdentifierName")
-            If value <> myIdentifierName Then
-                OnUniquePropertyChanging(New UniquePropertyChangingEventArgs(Of String)(value))
-                myIdentifierName = value
-                OnUniquePropertyChanged(EventArgs.Empty)
-            End If
+            SetUniquePropertyValue(value, "IdentifierName")
         End Set
     End Property
 
@@ -52,27 +45,5 @@ Public Class IdentifierNameValuePair
     Public Overridable Sub RecoverFromSerialization() Implements ISerializationPreparation.RecoverFromSerialization
         If myValue Is Nothing Then myValue = DBNull.Value
     End Sub
-
-#Region "IUniqueProperty impl"
-    <NonSerialized()> _
-    Public Event UniquePropertyChanging(ByVal sender As Object, ByVal e As UniquePropertyChangingEventArgs(Of String)) Implements IUniqueProperty(Of String).UniquePropertyChanging
-
-    <NonSerialized()> _
-    Public Event UniquePropertyChanged(ByVal sender As Object, ByVal e As EventArgs) Implements IUniqueProperty(Of String).UniquePropertyChanged
-
-    Protected Sub OnUniquePropertyChanging(ByVal e As UniquePropertyChangingEventArgs(Of String)) Implements IUniqueProperty(Of String).OnUniquePropertyChanging
-        RaiseEvent UniquePropertyChanging(Me, e)
-    End Sub
-
-    Protected Sub OnUniquePropertyChanged(ByVal e As EventArgs) Implements IUniqueProperty(Of String).OnUniquePropertyChanged
-        RaiseEvent UniquePropertyChanged(Me, e)
-    End Sub
-
-    Public ReadOnly Property UniquePropertyValue() As String Implements IUniqueProperty(Of String).UniquePropertyValue
-        Get
-            Return myIdentifierName
-        End Get
-    End Property
-#End Region
 
 End Class
