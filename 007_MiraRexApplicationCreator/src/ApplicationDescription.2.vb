@@ -61,10 +61,10 @@ Partial Public Class ApplicationDescription
                         .HintableNamedObject = CType(f, NamedObject), _
                         .ObjectType = "Supplement Field", _
                         .ObjectFile = String.Empty, _
-                        .ObjectLink = "Table_" & t.Name & "_SupplementFieldView_" & s.Name & "_Field_" & f.Name, _
+                        .ObjectLink = "Table_" & t.Name & "_SupplementFieldView_" & s.SelectView.Name & "_Field_" & f.Name, _
                         .ParentType = "Supplement View", _
-                        .Parent = CType(s, NamedObject), _
-                        .ParentLink = "Table_" & t.Name & "_SupplementFieldView_" & s.Name _
+                        .Parent = CType(s.SelectView, NamedObject), _
+                        .ParentLink = "Table_" & t.Name & "_SupplementFieldView_" & s.SelectView.Name _
                         } _
                 ) _
                 .Union _

@@ -41,7 +41,7 @@ Partial Public Class ApplicationDescription
       Dim imageFileName = Database.Name & "_" & diagramMapName & ".gif"
 
       Using b = diagram.ToBitmap()
-        b.Save(Path.Combine(diagramFolderName, imageFileName), System.Drawing.Imaging.ImageFormat.Gif)
+        b.Save(IO.Path.Combine(diagramFolderName, imageFileName), System.Drawing.Imaging.ImageFormat.Gif)
       End Using
 
       Dim friendlyFigureTypeName As String

@@ -25,7 +25,7 @@ Partial Public Class ApplicationDescription
         ' table fields before supplement rows in the ThenBy below.
         Dim groupedFields =
                 From info In (From table In Database.Tables From field In table.Fields Select New With {.Field = field, .Table = table, .GroupName = If(bySqlServerType, field.SqlServerTypeName, field.GetType().Name), .SupplementFieldView = CType(Nothing, SupplementFieldView), .SupplementName = ""}).
-                                Union(From table In Database.Tables From supplementFieldView In table.SupplementFieldViews From field In supplementFieldView.ResultFields Select New With {.Field = field, .Table = table, .GroupName = If(bySqlServerType, field.SqlServerTypeName, field.GetType().Name), .SupplementFieldView = supplementFieldView, .SupplementName = (supplementFieldView.SupplementSubclassName)})
+                                Union(From table In Database.Tables From supplementFieldView In table.SupplementFieldViews From field In supplementFieldView.ResultFields Select New With {.Field = field, .Table = table, .GroupName = If(bySqlServerType, field.SqlServerTypeName, field.GetType().Name), .SupplementFieldView = supplementFieldView, .SupplementName = (supplementFieldView.SelectView.Name)})
                 Group By info.GroupName Into Group, Count()
                 Order By GroupName
 

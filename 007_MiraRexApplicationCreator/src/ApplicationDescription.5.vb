@@ -73,25 +73,25 @@ Partial Public Class ApplicationDescription
                 doc.TableRowBegin()
 
                 doc.TableCellBegin()
-                doc.FirstLetterBookmark(doc.GetNamedObjectText(info.ResultField))
+                doc.FirstLetterBookmark(doc.GetNamedObjectText(info.ResultField, False, False))
                 ' Links into the table's own page. The anchor holds table, view and field
                 ' names, so equally named fields in different views get distinct targets.
                 doc.BookmarkExternalLink(doc.ContentFolderPrefix & info.Table.Name & ".html",
-                                         doc.GetNamedObjectText(info.ResultField),
+                                         doc.GetNamedObjectText(info.ResultField, False, False),
                                          "Table_" & info.Table.Name & "_SupplementFieldView_" & info.View.SelectView.Name & "_Field_" &
                                          info.ResultField.Name)
                 doc.TableCellEnd()
 
                 doc.TableCellBegin()
                 doc.BookmarkExternalLink(doc.ContentFolderPrefix & info.Table.Name & ".html",
-                                         doc.GetNamedObjectText(info.Table))
+                                         doc.GetNamedObjectText(info.Table, False, False), Nothing)
                 doc.TableCellEnd()
 
                 doc.TableCell(info.ResultField.IsNullable.ToString)
 
                 doc.TableCellBegin()
                 doc.BookmarkExternalLink(doc.ContentFolderPrefix & info.Table.Name & ".html",
-                                         doc.GetNamedObjectText(info.View.SelectView),
+                                         doc.GetNamedObjectText(info.View.SelectView, False, False),
                                          "Table_" & info.Table.Name & "_SupplementFieldView_" & info.View.SelectView.Name)
                 doc.TableCellEnd()
 
@@ -171,10 +171,10 @@ Partial Public Class ApplicationDescription
 
                 doc.TableCellBegin()
                 doc.BookmarkExternalLinkListEntry(doc.ContentFolderPrefix & info.Table.Name & ".html",
-                                         doc.GetNamedObjectText(info.Table))
+                                         doc.GetNamedObjectText(info.Table, False, False), Nothing)
                 doc.TableCellEnd()
 
-                doc.TableCell(doc.GetNamedObjectText(info.Supplement))
+                doc.TableCell(doc.GetNamedObjectText(info.Supplement, False, False))
                 doc.TableCell(info.Supplement.GetType.FullName)
                 doc.TableCell(info.Supplement.Description)
 
@@ -255,14 +255,14 @@ Partial Public Class ApplicationDescription
                 doc.TableCellBegin()
                 doc.FirstLetterBookmark(r.Table.Name)
                 doc.BookmarkExternalLink(doc.ContentFolderPrefix & r.Table.Name & ".html",
-                                         doc.GetNamedObjectText(r.Table))
+                                         doc.GetNamedObjectText(r.Table, False, False), Nothing)
                 doc.TableCellEnd()
 
                 doc.TableCellBegin()
                 ' Rules with no watched field get an empty cell rather than a link.
                 If r.WatchedField IsNot Nothing Then
                     doc.BookmarkExternalLink(doc.ContentFolderPrefix & r.Table.Name & ".html",
-                                             doc.GetNamedObjectText(r.WatchedField),
+                                             doc.GetNamedObjectText(r.WatchedField, False, False),
                                              "Table_" & r.Table.Name & "_Field_" & r.WatchedField.Name)
                 End If
                 doc.TableCellEnd()

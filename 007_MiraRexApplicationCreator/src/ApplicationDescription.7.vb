@@ -61,9 +61,9 @@ Partial Public Class ApplicationDescription
             doc.TableRowBegin()
             doc.TableCellBegin()
             doc.FirstLetterBookmark(sample.Table.Name)
-            doc.BookmarkExternalLink(doc.ContentFolderPrefix & sample.Table.Name & ".html", doc.GetNamedObjectText(sample.Table), Nothing)
+            doc.BookmarkExternalLink(doc.ContentFolderPrefix & sample.Table.Name & ".html", doc.GetNamedObjectText(sample.Table, False, False), Nothing)
             doc.TableCellEnd()
-            doc.TableCell(doc.GetNamedObjectText(sample.Supplement))
+            doc.TableCell(doc.GetNamedObjectText(sample.Supplement, False, False))
             doc.TableCell(sample.Expression)
             doc.TableRowEnd()
          Next
@@ -122,11 +122,11 @@ Partial Public Class ApplicationDescription
             doc.TableRowBegin()
             doc.TableCellBegin()
             doc.FirstLetterBookmark(TableAction.Table.Name)
-            doc.BookmarkExternalLink(doc.ContentFolderPrefix & TableAction.Table.Name & ".html", doc.GetNamedObjectText(TableAction.Table), Nothing)
+            doc.BookmarkExternalLink(doc.ContentFolderPrefix & TableAction.Table.Name & ".html", doc.GetNamedObjectText(TableAction.Table, False, False), Nothing)
             doc.TableCellEnd()
             doc.TableCellBegin()
             ' The third argument names the anchor for this action within the table's own page.
-            doc.BookmarkExternalLink(doc.ContentFolderPrefix & TableAction.Table.Name & ".html", doc.GetNamedObjectText(TableAction.Action), "Table_" & TableAction.Table.Name & "_TableAction_" & TableAction.Action.Name)
+            doc.BookmarkExternalLink(doc.ContentFolderPrefix & TableAction.Table.Name & ".html", doc.GetNamedObjectText(TableAction.Action, False, False), "Table_" & TableAction.Table.Name & "_TableAction_" & TableAction.Action.Name)
             doc.TableCellEnd()
             doc.TableRowEnd()
          Next
@@ -140,10 +140,24 @@ Partial Public Class ApplicationDescription
    End Sub
 
    ''' <summary>
+   ''' The database diagram without infrastructure tables, at the documentation's first heading level.
+   ''' </summary>
+   Private Function DocumentDatabaseWithoutInfrastructureTablesDiagram(ByVal folderName As String) As String
+      Return CreateDatabaseDiagram(1, folderName, Function(t As Table) Not t.IsInfrastructureTable, "WithoutInfrastructureTables", "Database Diagram (without infrastructure tables)")
+   End Function
+
+   ''' <summary>
+   ''' The database diagram of all tables, at the documentation's first heading level.
+   ''' </summary>
+   Private Function DocumentDatabaseWithInfrastructureTablesDiagram(ByVal folderName As String) As String
+      Return CreateDatabaseDiagram(1, folderName, Nothing, "WithInfrastructureTables", "Database Diagram (full)")
+   End Function
+
+   ''' <summary>
    ''' Returns empty HTML when folderName is empty, and then no image is written.
    ''' </summary>
    Private Function CreateDatabaseDiagram(ByVal headingLevel As Integer, ByVal folderName As String, ByVal filter As Predicate(Of Table), ByVal diagramFileNameSuffix As String, ByVal heading As String) As String
-      Dim doc As New HtmlDocumenter(headingLevel)
+      Dim doc As New HtmlDocumenter(headingLevel, folderName, False)
       If Not String.IsNullOrEmpty(folderName) Then
          Dim CD As New MiraRex.ApplicationCreator.DatabaseDiagrams.DatabaseDiagram(Me, filter)
          Dim DiagramFileName = Me.Database.Name
@@ -155,7 +169,7 @@ Partial Public Class ApplicationDescription
          DiagramFileName = DiagramFileName & ".gif"
          ' The bitmap is disposed once it has been saved.
          Using GifImage = CD.ToBitmap()
-            GifImage.Save(Path.Combine(folderName & "\Content", DiagramFileName), System.Drawing.Imaging.ImageFormat.Gif)
+            GifImage.Save(IO.Path.Combine(folderName & "\Content", DiagramFileName), System.Drawing.Imaging.ImageFormat.Gif)
          End Using
          CD.Document(doc, "DatabaseDiagram" & diagramFileNameSuffix, heading, "DatabaseDiagramMap" & diagramFileNameSuffix, DiagramFileName, "./content/")
          ' Document has already run, so the placeholder text follows whatever it wrote.

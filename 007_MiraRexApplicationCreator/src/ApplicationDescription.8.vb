@@ -102,8 +102,8 @@ Partial Public Class ApplicationDescription
 
     Me.Roles.Document(doc)
 
-    Dim databaseDiagramDocumenter = DirectCast(Nothing, HtmlDocumenter)
-    Dim databaseDiagramWithInfrastructureDocumenter = DirectCast(Nothing, HtmlDocumenter)
+    Dim databaseDiagramDocumenter = DirectCast(Nothing, String)
+    Dim databaseDiagramWithInfrastructureDocumenter = DirectCast(Nothing, String)
 
     Dim parallelOptions = New System.Threading.Tasks.ParallelOptions()
     If multithreaded Then

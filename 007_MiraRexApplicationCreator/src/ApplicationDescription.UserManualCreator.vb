@@ -94,7 +94,7 @@ Partial Public Class ApplicationDescription
                 ' Editable fields get an instruction to the user. Read-only or non-normal
                 ' fields get a description ("Dieses Feld enthält ...") instead. The type text
                 ' below fits both sentence forms.
-                If field.UserInterface = Field.UserInterfaceOption.Normal AndAlso Not isReadOnly Then
+                If field.UserInterface = Field.UserInterfaceOption.Editable AndAlso Not isReadOnly Then
                     If isReference Then
                         myDoc.Text("Wählen Sie ")
                     Else
@@ -174,7 +174,7 @@ Partial Public Class ApplicationDescription
                 End If
 
                 ' Write the remaining requirements and descriptions
-                If field.UserInterface = Field.UserInterfaceOption.Normal AndAlso Not isReadOnly Then
+                If field.UserInterface = Field.UserInterfaceOption.Editable AndAlso Not isReadOnly Then
                     ' Completes the imperative begun above, e.g. "Geben Sie eine Zahl zwischen
                     ' 1 und 10 ein oder lassen Sie das Feld frei." References start with
                     ' "Wählen Sie", which takes no trailing "ein".
@@ -254,7 +254,7 @@ Partial Public Class ApplicationDescription
                 ' primary key field. PrimaryKeyFields must hold at least one item. The query
                 ' is deferred and enumerated twice, by ToArray and by WriteFields, in the same
                 ' order, so names and fields stay aligned.
-                Dim fields = (From field In table.Fields Where Not (field Is referenceField OrElse field Is table.PrimaryKeyFields.Item(0)))
+                Dim fields = (From field In table.Fields Where Not (field Is referenceField OrElse field Is table.PrimaryKeyField))
                 WriteFields("Feld", fields, fields.Select(Function([field]) field.FriendlyName).ToArray(), False)
                 WriteIndexes(table)
 
@@ -305,7 +305,7 @@ Partial Public Class ApplicationDescription
         Private Sub WriteParameters(ByVal procedure As Procedure, ByVal intro As String, ByVal inputParameters As Boolean)
             If Not procedure.Parameters Is Nothing Then
                 Dim parameters = procedure.Parameters.Where( _
-                        Function(parameter) parameter.IsInputParameter = inputParameters)
+                        Function(parameter) (parameter.Direction = ParameterDirection.Input) = inputParameters)
 
                 ' Reference parameters whose master table has an arbitrary restriction are
                 ' left out of the manual.

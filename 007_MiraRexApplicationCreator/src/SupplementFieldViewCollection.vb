@@ -42,7 +42,7 @@ Public Class SupplementFieldViewCollection
 	''' adds it here. The procedure goes into the database of the first role's parent, and every
 	''' role in the list is granted select.
 	''' </summary>
-	Public Function Add(ByVal viewName As String, ByVal sqlSelectStatement As String, ByVal primaryKeyFieldName As String, ByVal permittedRoles As IEnumerable(Of Role), ByVal ParamArray resultFields As Field()) As SupplementFieldView
+	Public Overloads Function Add(ByVal viewName As String, ByVal sqlSelectStatement As String, ByVal primaryKeyFieldName As String, ByVal permittedRoles As IEnumerable(Of Role), ByVal ParamArray resultFields As Field()) As SupplementFieldView
 		If String.IsNullOrEmpty(viewName) Then Throw New ArgumentNullException("viewName")
 		If String.IsNullOrEmpty(sqlSelectStatement) Then Throw New ArgumentNullException("sqlSelectStatement")
 		If String.IsNullOrEmpty(primaryKeyFieldName) Then Throw New ArgumentNullException("primaryKeyFieldName")
@@ -61,7 +61,7 @@ Public Class SupplementFieldViewCollection
 	''' <summary>
 	''' Same as the first overload, but for a single role.
 	''' </summary>
-	Public Function Add(ByVal viewName As String, ByVal sqlSelectStatement As String, ByVal primaryKeyFieldName As String, ByVal permittedRole As Role, ByVal ParamArray resultFields As Field()) As SupplementFieldView
+	Public Overloads Function Add(ByVal viewName As String, ByVal sqlSelectStatement As String, ByVal primaryKeyFieldName As String, ByVal permittedRole As Role, ByVal ParamArray resultFields As Field()) As SupplementFieldView
 		If String.IsNullOrEmpty(viewName) Then Throw New ArgumentNullException("viewName")
 		If String.IsNullOrEmpty(sqlSelectStatement) Then Throw New ArgumentNullException("sqlSelectStatement")
 		If String.IsNullOrEmpty(primaryKeyFieldName) Then Throw New ArgumentNullException("primaryKeyFieldName")
@@ -76,7 +76,7 @@ Public Class SupplementFieldViewCollection
 	''' <summary>
 	''' Same as the first overload, but the key column defaults to "ID".
 	''' </summary>
-	Public Function Add(ByVal viewName As String, ByVal sqlSelectStatement As String, ByVal permittedRoles As IEnumerable(Of Role), ByVal ParamArray resultFields As Field()) As SupplementFieldView
+	Public Overloads Function Add(ByVal viewName As String, ByVal sqlSelectStatement As String, ByVal permittedRoles As IEnumerable(Of Role), ByVal ParamArray resultFields As Field()) As SupplementFieldView
 		If String.IsNullOrEmpty(viewName) Then Throw New ArgumentNullException("viewName")
 		If String.IsNullOrEmpty(sqlSelectStatement) Then Throw New ArgumentNullException("sqlSelectStatement")
 		If permittedRoles Is Nothing OrElse permittedRoles.Count = 0 Then Throw New ArgumentNullException("permittedRoles")
@@ -92,7 +92,7 @@ Public Class SupplementFieldViewCollection
 	''' <summary>
 	''' Single role, with the key column defaulting to "ID".
 	''' </summary>
-	Public Function Add(ByVal viewName As String, ByVal sqlSelectStatement As String, ByVal permittedRole As Role, ByVal ParamArray resultFields As Field()) As SupplementFieldView
+	Public Overloads Function Add(ByVal viewName As String, ByVal sqlSelectStatement As String, ByVal permittedRole As Role, ByVal ParamArray resultFields As Field()) As SupplementFieldView
 		If String.IsNullOrEmpty(viewName) Then Throw New ArgumentNullException("viewName")
 		If String.IsNullOrEmpty(sqlSelectStatement) Then Throw New ArgumentNullException("sqlSelectStatement")
 		If permittedRole Is Nothing Then Throw New ArgumentNullException("permittedRole")

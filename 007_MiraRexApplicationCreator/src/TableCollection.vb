@@ -18,7 +18,7 @@ Public Class TableCollection
   ''' <summary>Adds the <see cref="Table"/> with the given name to this collection.</summary>
   ''' <returns>The <see cref="Table"/>.</returns>
   ''' <remarks>The table is created programmatically and added (Add).</remarks>
-  Public Function Add(tableName As String) As Table
+  Public Overloads Function Add(tableName As String) As Table
     ' The new Table is handed to the inherited Add, and whatever that returns is returned to the
     ' caller.
     Return MyBase.Add(New Table(tableName))

@@ -301,9 +301,9 @@ Namespace DatabaseDiagrams
     End Function
 
     Private Sub DrawColorCodedPermissions(ByVal gr As Graphics, ByVal node As TableNode, ByVal rp As RolePermission)
-      ' operations and colors are paired by index, and Array.IndexOf on operations picks the
+      ' singleOperations and colors are paired by index, and Array.IndexOf on singleOperations picks the
       ' color, so both arrays must keep the same order.
-      Dim operations() As Operations = {Operations.SelectFromAllTables, Operations.InsertIntoFirstTable, Operations.UpdateFirstTable, Operations.DeleteFromFirstTable, Operations.ImportIntoFirstTable}
+      Dim singleOperations() As Operations = {Operations.SelectFromAllTables, Operations.InsertIntoFirstTable, Operations.UpdateFirstTable, Operations.DeleteFromFirstTable, Operations.ImportIntoFirstTable}
       Dim colors() As Color = {BitmapOperationSelectColor, BitmapOperationInsertColor, BitmapOperationUpdateColor, BitmapOperationDeleteColor, BitmapOperationImportColor}
       ' Permissions fill the bottom third of the node, below the name.
       Dim permissionRowHeight As Integer = node.Height \ 3
@@ -318,21 +318,21 @@ Namespace DatabaseDiagrams
       ElseIf permission = Operations.SelectFromAllTables OrElse permission = Operations.InsertIntoFirstTable OrElse permission = Operations.UpdateFirstTable OrElse permission = Operations.DeleteFromFirstTable Then
         ' A zero result of permission And MaxUIOperations means the UI does not allow the
         ' operation. It is then drawn as a line instead of a fill.
-        DrawRolePermission(gr, colors(Array.IndexOf(operations, permission)), rp.HasRestriction(permission), (permission And node.UniquePropertyValue.MaxUIOperations) = 0, top, node.Left, node.Width, permissionRowHeight)
+        DrawRolePermission(gr, colors(Array.IndexOf(singleOperations, permission)), rp.HasRestriction(permission), (permission And node.UniquePropertyValue.MaxUIOperations) = 0, top, node.Left, node.Width, permissionRowHeight)
       ElseIf permission = Operations.ImportIntoFirstTable Then
         ' Import never has row restrictions, so it is always drawn unsplit.
-        DrawRolePermission(gr, colors(Array.IndexOf(operations, permission)), False, (permission And node.UniquePropertyValue.MaxUIOperations) = 0, top, node.Left, node.Width, permissionRowHeight)
+        DrawRolePermission(gr, colors(Array.IndexOf(singleOperations, permission)), False, (permission And node.UniquePropertyValue.MaxUIOperations) = 0, top, node.Left, node.Width, permissionRowHeight)
       Else
         ' Visual Basic declares the upper bound, so columnLeft has operations.Length + 1 entries:
         ' the slot boundaries including the right edge. Multiplying before the integer division
         ' lets neighboring slots share exact edges. Example: Left 10 and Width 100 with five
         ' operations give 10, 30, 50, 70, 90, 110.
-        Dim columnLeft(operations.Length) As Integer
-        For i As Integer = 0 To operations.Length
-          columnLeft(i) = node.Left + node.Width * CInt(i) \ CInt(operations.Length())
+        Dim columnLeft(singleOperations.Length) As Integer
+        For i As Integer = 0 To singleOperations.Length
+          columnLeft(i) = node.Left + node.Width * CInt(i) \ CInt(singleOperations.Length())
         Next
-        For i As Integer = 0 To operations.Length - 1
-          Dim operation As Operations = operations(i)
+        For i As Integer = 0 To singleOperations.Length - 1
+          Dim operation As Operations = singleOperations(i)
           If rp.PermissionSet(operation) Then
             DrawRolePermission(gr, colors(i), operation <> Operations.ImportIntoFirstTable AndAlso rp.HasRestriction(operation), (node.UniquePropertyValue.MaxUIOperations And operation) = 0, top, columnLeft(i), columnLeft(i + 1) - columnLeft(i), permissionRowHeight)
           End If
@@ -615,9 +615,9 @@ Namespace DatabaseDiagrams
               sb.Append(" restricted by MaxUIPermissons")
             End If
           Else
-            Dim operations() As Operations = {Operations.SelectFromAllTables, Operations.InsertIntoFirstTable, Operations.UpdateFirstTable, Operations.DeleteFromFirstTable, Operations.ImportIntoFirstTable}
-            For i As Integer = 0 To operations.Length - 1
-              Dim operation As Operations = operations(i)
+            Dim singleOperations() As Operations = {Operations.SelectFromAllTables, Operations.InsertIntoFirstTable, Operations.UpdateFirstTable, Operations.DeleteFromFirstTable, Operations.ImportIntoFirstTable}
+            For i As Integer = 0 To singleOperations.Length - 1
+              Dim operation As Operations = singleOperations(i)
               If rp.PermissionSet(operation) Then
                 sb.Append(Environment.NewLine)
                 ' GetOperationText throws for combined flags, so only single operations from the

@@ -93,7 +93,7 @@ Namespace DatabaseDiagrams
       myHasDetailReferences = (myDetailReferences.Length > 0)
       'Parent references
       myParentReferences = New List(Of FieldTypes.ReferenceField)
-      For Each field As Configuration.ApplicationConfiguration.Field In myTable.Fields
+      For Each field As Field In myTable.Fields
         If Not field.IsSystemField Then
           Dim referenceField As FieldTypes.ReferenceField = TryCast(field, FieldTypes.ReferenceField)
           If referenceField IsNot Nothing AndAlso myTableSet.Contains(referenceField.Parent) Then

@@ -238,6 +238,8 @@ End Class
 Partial Public Class EnumerationConstantTerm
   Inherits RowRestrictionExpressionTermBase
 
+  Private myValue As EnumerationField.Entry
+
   Public Sub New(ByVal value As EnumerationField.Entry)
     If (value Is Nothing) Then
       Throw New ArgumentNullException("value")

@@ -819,9 +819,9 @@ Namespace SqlServer
 
             If proc.Usage = ProcedureUsage.SelectView Then
                 For Each rolePermission As RolePermission In proc.Permissions
-                    ' Operations is a flag set. A role holding nothing besides ExecuteProcedure
-                    ' would give an empty permission list, so it is skipped.
-                    If (rolePermission.PermissionSet.Operations And Not Operations.ExecuteProcedure) <> 0 Then
+                    ' Operations is a flag set. A role holding no operation would give an empty
+                    ' permission list, so it is skipped.
+                    If (rolePermission.PermissionSet.Operations And Not Operations.None) <> 0 Then
                         Append("GRANT ")
                         first = True
                         AppendPermission(first, rolePermission.PermissionSet, Operations.SelectFromAllTables, "SELECT")

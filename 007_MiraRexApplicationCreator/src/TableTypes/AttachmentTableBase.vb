@@ -21,6 +21,9 @@ Namespace TableTypes
     Public MustInherit Class AttachmentTableBase
         Inherits Table
 
+        ''' <summary>The friendly name the attachment tables give their attachment field.</summary>
+        Public Const DefaultAttachmentFieldFriendlyName As String = "Anlage"
+
 #Region "Constructors"
 
         ''' <summary>

@@ -27,15 +27,15 @@ Public Class RowChangeLogFieldValueTable
         myFieldNameField = New FieldNameField("FieldName", False)
         myFieldNameField.UserInterface = Field.UserInterfaceOption.Hidden
         Fields.Add(myFieldNameField)
-        myFieldFriendlyNameField = New StringField("FieldFriendlyName", False, 1, StringField.StringContentType.Text, 256)
+        myFieldFriendlyNameField = New StringField("FieldFriendlyName", False, 1, 256)
         myFieldFriendlyNameField.FriendlyName = "Feldbezeichnung"
         Fields.Add(myFieldFriendlyNameField)
         ' Nullable display text, capped at 1000 characters. The actual value goes to OldValue or
         ' OldBlobValue.
-        myOldValueTextField = New StringField("OldValueText", True, 1, StringField.StringContentType.NarrowText, 1000)
+        myOldValueTextField = New StringField("OldValueText", True, 1, 1000)
         myOldValueTextField.FriendlyName = "Vorheriger Feldinhalt"
         Fields.Add(myOldValueTextField)
-        myNewValueTextField = New StringField("NewValueText", True, 1, StringField.StringContentType.NarrowText, 1000)
+        myNewValueTextField = New StringField("NewValueText", True, 1, 1000)
         myNewValueTextField.FriendlyName = "Neuer Feldinhalt"
         Fields.Add(myNewValueTextField)
 

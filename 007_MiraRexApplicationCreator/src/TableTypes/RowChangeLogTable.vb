@@ -280,7 +280,7 @@ Namespace TableTypes
     ''' </summary>
     Public Sub ActivateLogging(package As UpdatePackage, ParamArray tables() As Table)
       For Each table In tables
-        ActivateLogging(package, table, Nothing)
+        ActivateLogging(package, table, CType(Nothing, IRowChangeLogFilter))
       Next
     End Sub
 
@@ -290,7 +290,7 @@ Namespace TableTypes
 
     Public Sub ActivateLogging(ParamArray tables() As Table)
       For Each table In tables
-        ActivateLogging(Nothing, table, Nothing)
+        ActivateLogging(Nothing, table, CType(Nothing, IRowChangeLogFilter))
       Next
     End Sub
 

@@ -61,11 +61,11 @@ Namespace UpdateActions
             ' changes to the boolean field.
             If Not (masterTable.EditView Is Nothing) Then
                 For Each permission As RolePermission In masterTable.EditView.Permissions
-                    If permission.PermissionSet.Item(Operations.SelectFromAllTables) Then myNewDetailTable.AddEditView.Permissions.Grant(permission.Role, Operations.SelectFromAllTables)
-                    If permission.PermissionSet.Item(Operations.UpdateFirstTable) Then _
+                    If permission.PermissionSet(Operations.SelectFromAllTables) Then myNewDetailTable.AddEditView.Permissions.Grant(permission.Role, Operations.SelectFromAllTables)
+                    If permission.PermissionSet(Operations.UpdateFirstTable) Then _
                         myNewDetailTable.AddEditView.Permissions.Grant(permission.Role, Operations.InsertIntoFirstTable Or Operations.DeleteFromFirstTable _
                             Or Operations.ImportIntoFirstTable)
-                    If permission.PermissionSet.Item(Operations.DeleteFromFirstTable) Then myNewDetailTable.AddEditView.Permissions.Grant(permission.Role, Operations.DeleteFromFirstTable)
+                    If permission.PermissionSet(Operations.DeleteFromFirstTable) Then myNewDetailTable.AddEditView.Permissions.Grant(permission.Role, Operations.DeleteFromFirstTable)
                 Next
             End If
 

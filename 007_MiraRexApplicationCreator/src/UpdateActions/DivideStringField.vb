@@ -109,6 +109,8 @@ Namespace UpdateActions
     Private myTargetField1 As StringField
     Private myTargetField2 As StringField
     Private mySeparator As Char
+    ''' <summary>The characters besides letters and digits that may stand inside an N'...' literal (the same list as the separator's error message).</summary>
+    Private Const ValidSpecialSeparators As String = " !#$%&()*+,-./:;<=>?@[\]^_{|}~"
 
 #End Region
 
