@@ -20,6 +20,7 @@ Namespace TableTypes
     ''' </remarks>
     Public MustInherit Class AttachmentTableBase
         Inherits Table
+        Public Const DefaultAttachmentFieldFriendlyName As String = "Anhang"
 
         ''' <summary>The friendly name the attachment tables give their attachment field.</summary>
         Public Const DefaultAttachmentFieldFriendlyName As String = "Anlage"
