@@ -365,19 +365,19 @@ Namespace AdHocAnalysis
 
     Public ReadOnly Property UseLiteralValuesForParameters As Boolean
       Get
-        Return ((Me.Style And SqlStatementStyles.UseLiteralValuesForParameters) <> SqlStatementStyles.Default)
+        Return ((Me.Style And SqlStatementStyles.UseLiteralValuesForParameters) <> SqlStatementStyles.None)
       End Get
     End Property
 
     Public ReadOnly Property SupplementFieldsWithHumanReadableTextRepresentation As Boolean
       Get
-        Return ((Me.Style And SqlStatementStyles.SupplementFieldsWithHumanReadableRepresentation) <> SqlStatementStyles.Default)
+        Return ((Me.Style And SqlStatementStyles.SupplementFieldsWithHumanReadableRepresentation) <> SqlStatementStyles.None)
       End Get
     End Property
 
     Public ReadOnly Property UseAsciiHumanReadableAliasNameSuffix As Boolean
       Get
-        Return ((Me.Style And SqlStatementStyles.UseAsciiHumanReadableAliasNameSuffix) <> SqlStatementStyles.Default)
+        Return ((Me.Style And SqlStatementStyles.UseAsciiHumanReadableAliasNameSuffix) <> SqlStatementStyles.None)
       End Get
     End Property
 
@@ -389,7 +389,7 @@ Namespace AdHocAnalysis
 
     Public ReadOnly Property AllowCustomPrecedingOrderByExpression As Boolean
       Get
-        Return ((Me.Style And SqlStatementStyles.AllowCustomPrecedingOrderByExpression) <> SqlStatementStyles.Default)
+        Return ((Me.Style And SqlStatementStyles.AllowCustomPrecedingOrderByExpression) <> SqlStatementStyles.None)
       End Get
     End Property
 
@@ -401,7 +401,7 @@ Namespace AdHocAnalysis
     ''' The ASCII flag selects "2". Without the flag the Unicode subscript "₂" is returned.
     ''' </summary>
     Public Shared Function GetHumanReadableAliasNameSuffix(ByVal styles As SqlStatementStyles) As String
-      If ((styles And SqlStatementStyles.UseAsciiHumanReadableAliasNameSuffix) <> SqlStatementStyles.Default) Then
+      If ((styles And SqlStatementStyles.UseAsciiHumanReadableAliasNameSuffix) <> SqlStatementStyles.None) Then
         Return AsciiHumanReadableAliasNameSuffix
       Else
         Return UnicodeHumanReadableAliasNameSuffix

@@ -114,7 +114,7 @@ Public Class FieldInfo
 
          ' Lookup order: the table's own fields, then supplement views, then find-view
          ' supplements, then dynamic fields. The first source that yields a field wins.
-         Dim t As Table = ApplicationDescription.Database.Tables(sa(0))
+         Dim t As Table = DefaultObjects.ApplicationDescription.Database.Tables(sa(0))
          Dim f As Field = t.Fields(sa(1))
 
          If f Is Nothing Then

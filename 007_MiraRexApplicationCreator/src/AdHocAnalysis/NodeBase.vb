@@ -566,6 +566,7 @@ Namespace AdHocAnalysis
   Partial Public Class ValidReference
     Private myTable As Table
     Private myIsDetailReference As Boolean
+    Private myReference As FieldTypes.ReferenceField
 
     ''' <summary>
     ''' The table must be one end of the reference. isDetailReference says which direction the node

@@ -212,7 +212,7 @@ Namespace AdHocAnalysis
 		''' <remarks></remarks>
 		Public Shared Function GetPossibleRoots(ByVal useImportantPossibleTables As Boolean, ByVal useUnimportantPossibleTables As Boolean) As UniqueReferenceItemsCollection(Of Table)
 			Dim returnValue As New UniqueReferenceItemsCollection(Of Table)
-			For Each candidate As Table In ApplicationDescription.Database.TablesInFriendlyNameOrder()
+			For Each candidate As Table In DefaultObjects.ApplicationDescription.Database.TablesInFriendlyNameOrder()
 				If Not candidate.IsSystemTable AndAlso _
 				((useImportantPossibleTables AndAlso candidate.MasterForm IsNot Nothing AndAlso candidate.MasterForm.IsImportant) OrElse _
 				(useUnimportantPossibleTables AndAlso (candidate.MasterForm Is Nothing OrElse Not candidate.MasterForm.IsImportant))) _
@@ -257,7 +257,7 @@ Namespace AdHocAnalysis
 		Public Function GetSqlStatement(ByVal style As SqlStatementStyles) As String
 			If Not FillActualParameters() Then Return String.Empty
 
-			Using command As IDbCommand = DBFactory.CreateCommand
+			Using command As IDbCommand = DefaultObjects.DBFactory.CreateCommand
 				FillCommand(command, style)
 				Return command.CommandText
 			End Using
@@ -312,7 +312,7 @@ Namespace AdHocAnalysis
 					If referencingField IsNot Nothing Then
 						' This is a supplemental sorting by a reference.
 						' Replace it with a supplemental sorting by the master table's primary key.
-						Dim referenceNode As TableNodeBase = node.Nodes(referencingField)
+						Dim referenceNode As TableNodeBase = node.Nodes.Item(referencingField)
 						If referenceNode Is Nothing Then
 							' A new reference node gets a left join, so adding the sort does not
 							' drop rows whose reference is null.
@@ -379,7 +379,7 @@ Namespace AdHocAnalysis
 
 		Public Function FillCommand(ByVal command As IDbCommand, ByVal allowCustomPrecedingOrderByExpression As Boolean) As Boolean
 			If FillActualParameters() Then
-				FillCommand(command, If(allowCustomPrecedingOrderByExpression, SqlStatementStyles.AllowCustomPrecedingOrderByExpression, SqlStatementStyles.Default))
+				FillCommand(command, If(allowCustomPrecedingOrderByExpression, SqlStatementStyles.AllowCustomPrecedingOrderByExpression, SqlStatementStyles.None))
 				Return True
 			End If
 			Return False
@@ -470,10 +470,10 @@ Namespace AdHocAnalysis
 		Public Function ExecuteReader(ByVal transaction As IDbTransaction, ByVal allowCustomPrecedingOrderByExpression As Boolean) As IDataReader
 			RemoveUnusedItems()
 			If Not FillActualParameters() Then Return Nothing
-			Dim command As IDbCommand = DBFactory.CreateCommand()
-			FillCommand(command, If(allowCustomPrecedingOrderByExpression, SqlStatementStyles.AllowCustomPrecedingOrderByExpression, SqlStatementStyles.Default))
+			Dim command As IDbCommand = DefaultObjects.DBFactory.CreateCommand()
+			FillCommand(command, If(allowCustomPrecedingOrderByExpression, SqlStatementStyles.AllowCustomPrecedingOrderByExpression, SqlStatementStyles.None))
 			If transaction Is Nothing Then
-				Dim connection As IDbConnection = DBFactory.CreateConnection()
+				Dim connection As IDbConnection = DefaultObjects.DBFactory.CreateConnection()
 				command.Connection = connection
 				connection.Open()
 				myRunningDatabaseCommand = command
@@ -532,11 +532,11 @@ Namespace AdHocAnalysis
 					' It sets the cancelled flag to True, so the flag must be reset after the new
 					' command is stored.
 					CancelQueryExecution()
-					Dim adapter As IDbDataAdapter = DBFactory.CreateDataAdapter(Me, allowCustomPrecedingOrderByExpression)
+					Dim adapter As IDbDataAdapter = DefaultObjects.DBFactory.CreateDataAdapter(Me, allowCustomPrecedingOrderByExpression)
 					myRunningDatabaseCommand = adapter.SelectCommand
 					myWasRunningDatabaseCommandCancelled = False
 					If transaction Is Nothing Then
-						Using connection As IDbConnection = DBFactory.CreateConnection
+						Using connection As IDbConnection = DefaultObjects.DBFactory.CreateConnection
 							connection.Open()
 							adapter.SelectCommand.Connection = connection
 							Try
@@ -1158,7 +1158,7 @@ Namespace AdHocAnalysis
 				If info Is Nothing Then info = node.FieldInfos.Add(field)
 				info.DisplayValue = True
 			Else
-				Dim referenceNode As ReferenceNodeBase = node.Nodes(referencingField)
+				Dim referenceNode As ReferenceNodeBase = node.Nodes.Item(referencingField)
 				If referenceNode Is Nothing Then
 					' No node is added when no unique valid reference exists, and that field is
 					' skipped.
@@ -1194,7 +1194,7 @@ Namespace AdHocAnalysis
 			shortestPath = Root.Table.FindShortestPath(table, True, includeNullableReferences)
 			For Each pathField As ReferenceField In shortestPath
 				If node.Nodes.Contains(pathField) Then
-					node = node.Nodes(pathField)
+					node = node.Nodes.Item(pathField)
 				Else
 					node = node.Nodes.Add(pathField.MasterTable)
 				End If

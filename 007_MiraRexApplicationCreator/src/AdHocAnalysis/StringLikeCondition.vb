@@ -91,6 +91,7 @@ Namespace AdHocAnalysis
         Return myPatternInputField
       End Get
     End Property
+    Private myPatternInputField As InputField
 
     ''' <summary>
     ''' Gets or sets the search pattern with the <c>Like</c> condition.
@@ -117,6 +118,7 @@ Namespace AdHocAnalysis
         End If
       End Set
     End Property
+    Private myPattern As String
 
     ''' <summary>
     ''' Builds the condition for the command text.

@@ -24,9 +24,9 @@ Public Class FieldIsNull
   End Sub
 
   Public Overrides Function CreateCriteria(ByVal enteredValue As Object, ByVal parameterName As String) As SupplementalSearchCriteria
-    ' parameterName is not used. Only a boxed True yields a criteria.
+    ' Only a boxed True yields a criteria.
     If True.Equals(enteredValue) Then
-      Return New IsNullCriteria(Me, myField, myTrueFindsNull)
+      Return New IsNullCriteria(Me, myField, myTrueFindsNull, parameterName)
     Else
       Return Nothing
     End If
@@ -35,16 +35,16 @@ Public Class FieldIsNull
   Private Class IsNullCriteria
     Inherits SupplementalSearchCriteria
 
-    Public Sub New(ByVal parentSupplement As FindViewSupplementBase, ByVal field As Field, ByVal trueFindsNull As Boolean)
+    Public Sub New(ByVal parentSupplement As FindViewSupplementBase, ByVal field As Field, ByVal trueFindsNull As Boolean, ByVal parameterName As String)
       ' The SQL selects the primary key's display field as ID from the table's find view. With
       ' trueFindsNull True the filter is "IS NULL", otherwise "IS NOT NULL". The find view is read
       ' when the lambda runs, not here.
-      MyBase.New(parentSupplement, DBNull.Value, New Generic.Dictionary(Of Type, ScriptPieceGetter) From { _
-        {GetType(SqlServer.SqlServerCriteriaStatementStyle), Function(style As SqlServer.SqlServerCriteriaStatementStyle) String.Format("SELECT {0} AS ID FROM {1} WHERE {2} IS{3} NULL", _
+      MyBase.New(parentSupplement, parameterName, New RowIsInQueryCriteria(field.Parent, _
+        Function(style As SqlServer.SqlServerCriteriaStatementStyle) String.Format("SELECT {0} AS ID FROM {1} WHERE {2} IS{3} NULL", _
                                             field.Parent.FindView.FindDisplayField(field.Parent.PrimaryKeyField).Name, _
                                             SqlServer.SqlScriptCreator.GetFindViewName(field.Parent.FindView), _
                                             field.Parent.FindView.FindDisplayField(field).Name, _
-                                            CObj(IIf(trueFindsNull, String.Empty, " NOT")))}})
+                                            CObj(IIf(trueFindsNull, String.Empty, " NOT"))), parameterName), DBNull.Value)
     End Sub
   End Class
 End Class

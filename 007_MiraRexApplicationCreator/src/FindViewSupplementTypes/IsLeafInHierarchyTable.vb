@@ -80,7 +80,10 @@ Namespace FindViewSupplementTypes
 			''' <param name="sourceConvention">Inherits SupplementalSearchCriteria.New.</param>
 			''' <param name="parameterName">Inherits SupplementalSearchCriteria.New.</param>
 			Public Sub New(ByVal sourceConvention As FindViewSupplementBase, ByVal hierarchyParentField As ReferenceField, ByVal trueFindsLeafs As Boolean, ByVal parameterName As String)
-				MyBase.New(sourceConvention, parameterName, Nothing, Nothing)
+				MyBase.New(sourceConvention, parameterName, New RowIsInQueryCriteria(hierarchyParentField.Parent, CreateStatementCreator(hierarchyParentField, trueFindsLeafs), parameterName), Nothing)
+			End Sub
+
+			Private Shared Function CreateStatementCreator(ByVal hierarchyParentField As ReferenceField, ByVal trueFindsLeafs As Boolean) As Func(Of SqlServer.SqlServerCriteriaStatementStyle, String)
 				' Yields the find-view IDs of rows with no child row (trueFindsLeafs) or with at
 				' least one child row. Columns are named through the find view's display fields,
 				' not the table columns. Example with trueFindsLeafs: ... WHERE NOT EXISTS(SELECT
@@ -88,8 +91,8 @@ Namespace FindViewSupplementTypes
 				Dim statementCreator As Func(Of SqlServer.SqlServerCriteriaStatementStyle, String) = Function(style)
 																									 Return String.Format("SELECT {0} AS ID FROM {1} AS T1 WHERE {2}EXISTS(SELECT * FROM {1} AS T2 WHERE T2.{3} = T1.{0})", hierarchyParentField.Parent.FindView.FindDisplayField(hierarchyParentField.Parent.PrimaryKeyField).Name, SqlServer.SqlScriptCreator.GetFindViewName(hierarchyParentField.Parent.FindView), IIf(trueFindsLeafs, "NOT ", String.Empty), hierarchyParentField.Parent.FindView.FindDisplayField(hierarchyParentField).Name)
 																								 End Function
-				Call MyBase.SetStatementsAndParameters(Nothing, statementCreator, Nothing, Nothing, Nothing, Nothing, parameterName)
-			End Sub
+				Return statementCreator
+			End Function
 
 		End Class
 

@@ -85,7 +85,7 @@ Namespace Wizards
             End Sub
 
             Public Overrides Function GetNextStep() As MiraRex.ApplicationCreator.Wizards.WizardStepBase
-                Return CType(myQueryTypeSelectionField.Entries.Item(CInt(Me.Item(myQueryTypeSelectionField))), FieldTypes.EnumerationField.TaggedEntry(Of WizardStepCreator)).Tag.Invoke()
+                Return CType(myQueryTypeSelectionField.Entries.Item(CInt(Me.FieldValue(myQueryTypeSelectionField))), FieldTypes.EnumerationField.TaggedEntry(Of WizardStepCreator)).Tag.Invoke()
             End Function
 
             Private myFirstStepCreators As Generic.IEnumerable(Of WizardStepCreator)

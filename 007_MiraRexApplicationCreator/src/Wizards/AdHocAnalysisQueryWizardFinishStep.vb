@@ -56,7 +56,7 @@ Namespace Wizards
                     End If
                     ' This overwrites any remarks already in the field every time the step is
                     ' initialized.
-                    Me.Item(myRemarksField) = docuString
+                    Me.FieldValue(myRemarksField) = docuString
                 End If
             End Using
 

@@ -31,7 +31,7 @@ Namespace Wizards
                 ' Only visible fields are shown. RowReference and IsResolved are excluded and keep
                 ' their stored values.
                 For Each field As Field In DefaultObjects.ApplicationDescription.Database.ReminderTable.Fields
-                    If field.UserInterface = Field.UserInterfaceOption.Visible AndAlso _
+                    If field.UserInterface = Field.UserInterfaceOption.Editable AndAlso _
                         field.Name <> "RowReference" AndAlso _
                         field.Name <> "IsResolved" Then
                         Data.Add(field, row(field.Name))

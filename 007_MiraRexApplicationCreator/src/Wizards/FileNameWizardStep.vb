@@ -58,7 +58,7 @@ Public Class FileNameWizardStep
         Get
             ' Reads the value currently held by the field, so it reflects what the user has
             ' entered so far.
-            Return Me.FieldValueTyped(Of String)(myFileNameField)
+            Return Me.FieldValueTyped(Of String)(myFileNameField, Nothing)
         End Get
     End Property
 

@@ -79,7 +79,7 @@ Partial Public Class ProcedureInvocationDefinitionWizard
                 If parameter.Direction = ParameterDirection.Input OrElse _
                     parameter.Direction = ParameterDirection.InputOutput Then
 
-                    If parameter.Template.UserInterface = ParameterUserInterface.UserVisible AndAlso _
+                    If parameter.Template.UserInterface = Field.UserInterfaceOption.Editable AndAlso _
                         Not parameter.IsArbitraryRestrictionInputParameter Then
 
                         myInputParameters.Add(parameter)
@@ -153,7 +153,7 @@ Partial Public Class ProcedureInvocationDefinitionWizard
         Public Overrides Sub InitializeStep()
             MyBase.InitializeStep()
 
-            myUseAutoGenerationField = New EnumerationField("UseAutoGeneration")
+            myUseAutoGenerationField = New EnumerationField("UseAutoGeneration", False)
             With myUseAutoGenerationField
                 .FriendlyName = "Bitte wählen Sie:"
                 .Entries.Add("NoAutoGeneration", "Der Befehl soll nur ein Mal mit bestimmten Parametern gespeichert werden.").SetDefault()
