@@ -22,9 +22,6 @@ Namespace TableTypes
         Inherits Table
         Public Const DefaultAttachmentFieldFriendlyName As String = "Anhang"
 
-        ''' <summary>The friendly name the attachment tables give their attachment field.</summary>
-        Public Const DefaultAttachmentFieldFriendlyName As String = "Anlage"
-
 #Region "Constructors"
 
         ''' <summary>
