@@ -110,7 +110,7 @@ Partial Public Class ApplicationDescription
   ''' <summary>
   ''' IsReady is one-way. False to True is allowed once, and True to False throws.
   ''' </summary>
-  Public Property IsReady() As Boolean Implements ICheckable.IsReady
+  Public Property IsReady() As Boolean
     Get
       Return Me.myIsReady
     End Get

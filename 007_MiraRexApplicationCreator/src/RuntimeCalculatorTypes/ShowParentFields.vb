@@ -172,7 +172,7 @@ Namespace RuntimeCalculatorTypes
 				' Fields without a Parent are reached through a node for the parent reference.
 				If currentField.Parent Is Nothing Then
 					' Field belongs to parent reference
-					Dim parentNode As TableNodeBase = query.Root.Nodes(Me.myParentReference)
+					Dim parentNode As TableNodeBase = query.Root.Nodes.Item(Me.myParentReference)
 					' The reference node is created once and reused, so all such fields share a
 					' single join.
 					If parentNode Is Nothing Then
