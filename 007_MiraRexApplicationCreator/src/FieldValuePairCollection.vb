@@ -82,11 +82,11 @@ Public Class FieldValuePairCollection
     End Function
 
     ''' <summary>
-    ''' Resets every pair to its field's NullOrDefaultValue.
+    ''' Resets every pair to its field's NullOrDefaultValue, except the pairs of fieldsToSkip.
     ''' </summary>
-    Public Sub ResetValues()
+    Public Sub ResetValues(ByVal ParamArray fieldsToSkip() As Field)
         For Each pair As FieldValuePair In Me
-            pair.ResetValue()
+            If fieldsToSkip Is Nothing OrElse Array.IndexOf(fieldsToSkip, pair.Field) < 0 Then pair.ResetValue()
         Next
     End Sub
 
