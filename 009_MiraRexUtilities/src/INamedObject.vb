@@ -1,7 +1,8 @@
 ''' <summary>
-''' Implemented by objects that have a name, a name to show to users and a description.
+''' Implemented by objects that have a name, unique among its siblings, a name to show to users and a description.
 ''' </summary>
 Public Interface INamedObject
+    Inherits Collections.IUniqueProperty(Of String)
 
     ''' <summary>The (technical) name of the object</summary>
     Property Name() As String
