@@ -127,15 +127,16 @@ Partial Public Class RowMarker
 
     ''' <summary>
     ''' Clicking an edited row asks for saving but leaves State alone. The row stays Edited until
-    ''' someone sets State.
+    ''' someone sets State. Clicking any other row selects its record.
     ''' </summary>
     Private Sub RowMarker_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseDown
         Me.Focus()
         Select Case Me.myState
             Case RowMarkerState.Saved
                 Me.State = RowMarkerState.Marked
+                Me.OnSelectRecord()
             Case RowMarkerState.Marked
-                ' Do nothing
+                Me.OnSelectRecord()
             Case RowMarkerState.Edited
                 Me.OnSaveData()
         End Select
