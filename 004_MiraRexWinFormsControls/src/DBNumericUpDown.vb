@@ -20,6 +20,7 @@ Public Class DBNumericUpDown
 
     Public Property DBValue() As Object
         Get
+            If UserEdit Then ValidateEditText()
             If myIsNull Then Return DBNull.Value
             Return Value
         End Get
@@ -59,7 +60,10 @@ Public Class DBNumericUpDown
         If Text.Trim.Length = 0 Then
             DBValue = DBNull.Value
         ElseIf myIsNull Then
+            ' Value validates a pending edit itself, so it is read with UserEdit off.
+            UserEdit = False
             Dim oldValue As Decimal = Value
+            UserEdit = True
             myIsNull = False
             MyBase.ValidateEditText()
             If Value = oldValue Then RaiseChangeEvents()
@@ -70,11 +74,17 @@ Public Class DBNumericUpDown
 
     Protected Overrides Sub UpdateEditText()
         If myIsNull Then
-            ChangingText = True
-            Text = String.Empty
+            ' The user's edit is taken as settled, or the text change would validate it again.
+            UserEdit = False
+            ' An unchanged text raises no TextChanged, which would leave ChangingText set.
+            If Text.Length > 0 Then
+                ChangingText = True
+                Text = String.Empty
+            End If
         ElseIf String.IsNullOrEmpty(myFormatString) Then
             MyBase.UpdateEditText()
         Else
+            If UserEdit Then ParseEditText()
             ChangingText = True
             Text = Value.ToString(myFormatString)
         End If
