@@ -44,14 +44,14 @@ Public Class ApplicationMainForm
       Me.MenuItemMergeRow.Enabled = False
     ElseIf Me.ActiveMdiChild.Visible Then
       With DirectCast(Me.ActiveMdiChild, IDataDocument)
-        Me.MenuItemSave.Enabled = .Item(IDataDocument.DataDocumentCommand.Save)
-        Me.MenuItemCut.Enabled = .Item(IDataDocument.DataDocumentCommand.Cut)
-        Me.MenuItemCopy.Enabled = .Item(IDataDocument.DataDocumentCommand.Copy)
-        Me.MenuItemPaste.Enabled = .Item(IDataDocument.DataDocumentCommand.Paste)
-        Me.MenuItemDeleteRow.Enabled = .Item(IDataDocument.DataDocumentCommand.Delete)
-        Me.MenuItemReload.Enabled = .Item(IDataDocument.DataDocumentCommand.Reload)
-        Me.MenuItemDuplicateRow.Enabled = .Item(IDataDocument.DataDocumentCommand.Duplicate)
-        Me.MenuItemMergeRow.Enabled = .Item(IDataDocument.DataDocumentCommand.Merge)
+        Me.MenuItemSave.Enabled = .CommandAvailable(IDataDocument.DataDocumentCommand.Save)
+        Me.MenuItemCut.Enabled = .CommandAvailable(IDataDocument.DataDocumentCommand.Cut)
+        Me.MenuItemCopy.Enabled = .CommandAvailable(IDataDocument.DataDocumentCommand.Copy)
+        Me.MenuItemPaste.Enabled = .CommandAvailable(IDataDocument.DataDocumentCommand.Paste)
+        Me.MenuItemDeleteRow.Enabled = .CommandAvailable(IDataDocument.DataDocumentCommand.Delete)
+        Me.MenuItemReload.Enabled = .CommandAvailable(IDataDocument.DataDocumentCommand.Reload)
+        Me.MenuItemDuplicateRow.Enabled = .CommandAvailable(IDataDocument.DataDocumentCommand.Duplicate)
+        Me.MenuItemMergeRow.Enabled = .CommandAvailable(IDataDocument.DataDocumentCommand.Merge)
       End With
     End If
   End Sub

@@ -129,7 +129,7 @@ Public Class CheckableTabularDataCollectionWizardStepControl
     End Sub
 
     Private Sub SetupGrid()
-        Dim hint As CheckableTabularDataCollectionWizardStepHint = Me.myWizardStep.StepHints.FindFirst(Of CheckableTabularDataCollectionWizardStepHint)()
+        Dim hint As CheckableTabularDataCollectionWizardStepHint = Me.myWizardStep.Hints.FindFirst(Of CheckableTabularDataCollectionWizardStepHint)()
 
         myUseWholeSelectedRows = (hint IsNot Nothing AndAlso hint.Style = CheckableTabularDataCollectionWizardStepStyle.SelectedWholeRows)
 
