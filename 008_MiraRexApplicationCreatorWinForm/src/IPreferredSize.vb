@@ -3,4 +3,5 @@
 ''' </summary>
 Public Interface IPreferredSize
     ReadOnly Property PreferredHeight(ByVal realize As Boolean) As Integer
+    ReadOnly Property PreferredWidth(ByVal realize As Boolean) As Integer
 End Interface

@@ -1167,10 +1167,10 @@ Partial Public Class MasterFormEditor
 	''' Adds the row marker width to the frame width. A marker 20 wide and a border of 16 give
 	''' 36 before the child's width is added.
 	''' </summary>
-	Public ReadOnly Property PreferredWidth(ByVal realize As Boolean) As Integer
+	Public ReadOnly Property PreferredWidth(ByVal realize As Boolean) As Integer Implements IPreferredSize.PreferredWidth
 		Get
                Dim width As Integer = cRowMarker.Width + Me.Width - Me.ClientSize.Width
-               If cMainPanel.Controls.Count > 0 Then width += CType(cMainPanel.Controls(0), IPreferredSize)(realize)
+               If cMainPanel.Controls.Count > 0 Then width += CType(cMainPanel.Controls(0), IPreferredSize).PreferredWidth(realize)
                If realize Then Me.Width = width
                Return width
 		End Get

@@ -3,6 +3,7 @@ Partial Public MustInherit Class TableEditorBase
 
     'Ersatz für PreferedHeight
     Public MustOverride ReadOnly Property PreferredHeight(ByVal realize As Boolean) As Integer Implements IPreferredSize.PreferredHeight
+    Public MustOverride ReadOnly Property PreferredWidth(ByVal realize As Boolean) As Integer Implements IPreferredSize.PreferredWidth
     Public MustOverride Sub ReloadReferenceData() Implements ITableEditor.ReloadReferenceData
 
     ''' <summary>

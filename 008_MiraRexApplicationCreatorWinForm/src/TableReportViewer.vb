@@ -251,7 +251,7 @@ Public Class TableReportViewer
 	End Property
 
 
-	Public ReadOnly Property PreferredWidth(ByVal realize As Boolean) As Integer
+	Public ReadOnly Property PreferredWidth(ByVal realize As Boolean) As Integer Implements IPreferredSize.PreferredWidth
 		Get
 			Return 320
 		End Get
