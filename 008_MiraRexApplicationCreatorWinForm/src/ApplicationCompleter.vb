@@ -1125,8 +1125,8 @@ Public Class ApplicationCompleter
 		' Without Query permission the call does nothing. Adding new rows needs both the
 		' template's AllowAddNew and the Add permission.
 		Dim permissions As PermissionSet = searchTemplate.Parent.FirstViewTable.Table.EditView.GetCurrentUserPermissions(myRoleMemberShipChecker)
-		If permissions.IsGranted(Operations.Query) Then
-			HandleFindResult(searchTemplate.Parent.FirstViewTable.Table.MasterForm, FindDialog.FindPrimaryKeys(Me, searchTemplate, searchTemplate.AllowAddNew AndAlso permissions.IsGranted(Operations.Add), searchTemplate.AllowLoadAll))
+		If permissions.IsGranted(Operations.SelectFromAllTables) Then
+			HandleFindResult(searchTemplate.Parent.FirstViewTable.Table.MasterForm, FindDialog.FindPrimaryKeys(Me, searchTemplate, searchTemplate.AllowAddNew AndAlso permissions.IsGranted(Operations.InsertIntoFirstTable), searchTemplate.AllowLoadAll))
            End If
        End Sub
 

@@ -585,7 +585,7 @@ Public Class ApplicationMainForm
           templateTable.FindView IsNot Nothing AndAlso
           templateTable.FindView.SearchTemplates.Count > 0 AndAlso
           templateTable.EditView IsNot Nothing AndAlso
-          templateTable.EditView.GetCurrentUserPermissions(Me.myApplicationCompleter.RoleMembershipChecker).IsGranted(Operations.Create) Then
+          templateTable.EditView.GetCurrentUserPermissions(Me.myApplicationCompleter.RoleMembershipChecker).IsGranted(Operations.InsertIntoFirstTable) Then
 
         If othersItem Is Nothing Then
           othersItem = New ToolStripMenuItem("Vordefinierte Suche")
@@ -616,7 +616,7 @@ Public Class ApplicationMainForm
 
     For Each procedure In Me.ApplicationCompleter.ApplicationDescription.Database.Procedures
       If procedure.AutoOffer And
-          procedure.Permissions.GetCurrentUserPermissions.IsGranted(Operations.Create) Then
+          procedure.Permissions.GetCurrentUserPermissions.IsGranted(Operations.SelectFromAllTables) Then
 
         If procedure.Usage = ProcedureUsage.Report Then
           Me.MenuItemReports.Visible = True

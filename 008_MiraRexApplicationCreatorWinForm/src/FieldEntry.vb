@@ -453,7 +453,7 @@ Partial Public Class FieldEntry : Inherits UserControl : Implements IFieldValueR
 			' Non-reference fields always get a control. A reference field gets none when the user
 			' may not edit its master table; it stays in EntryFields without a control, so
 			' EntryControl returns Nothing and CheckValues skips it.
-			If rf Is Nothing OrElse rf.MasterTable.EditView.GetCurrentUserPermissions.IsGranted(Operations.Edit) Then
+			If rf Is Nothing OrElse rf.MasterTable.EditView.GetCurrentUserPermissions.IsGranted(Operations.UpdateFirstTable) Then
 				' Creators are asked in order, and the first one that sets info.Control wins (see
 				' Exit For below). A fresh ControlCreatorInfo for each creator keeps one creator's
 				' settings from carrying over to the next.

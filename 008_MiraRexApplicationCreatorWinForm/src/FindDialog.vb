@@ -123,7 +123,7 @@ Public Class FindDialog
             Else
                 ' New records require an edit view, Create permission for the current user, and
                 ' the Create flag in the table's MaxUIOperations.
-                allowNew = table.EditView.GetCurrentUserPermissions(applicationCompleter.RoleMembershipChecker).IsGranted(Operations.Create) AndAlso (table.MaxUIOperations And UIOperations.Create) = UIOperations.Create
+                allowNew = table.EditView.GetCurrentUserPermissions(applicationCompleter.RoleMembershipChecker).IsGranted(Operations.InsertIntoFirstTable) AndAlso (table.MaxUIOperations And Operations.InsertIntoFirstTable) = Operations.InsertIntoFirstTable
             End If
         End If
         cButtonAddNewRow.Enabled = allowNew

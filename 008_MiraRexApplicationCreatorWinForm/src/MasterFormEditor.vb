@@ -303,14 +303,14 @@ Partial Public Class MasterFormEditor
                If TypeOf place.Form Is ReportDetailForm Then
                    Dim reportDetailForm As ReportDetailForm = CType(place.Form, ReportDetailForm)
                    If Not reportDetailForm.Table.EditView Is Nothing Then
-                       If (reportDetailForm.Table.EditView.GetCurrentUserPermissions().Operations And place.Form.Table.MaxUIOperations And (Operations.Read Or Operations.Write)) <> 0 Then
-                           If reportDetailForm.ReportProcedure.Permissions.GetCurrentUserPermissions().IsGranted(Operations.Read) Then
+                       If (reportDetailForm.Table.EditView.GetCurrentUserPermissions().Operations And place.Form.Table.MaxUIOperations And (Operations.SelectFromAllTables Or Operations.UpdateFirstTable)) <> 0 Then
+                           If reportDetailForm.ReportProcedure.Permissions.GetCurrentUserPermissions().IsGranted(Operations.SelectFromAllTables) Then
                                editor = New TableReportViewer(myApplicationCompleter, reportDetailForm)
                            End If
                        End If
                    End If
                Else
-                   If (place.Form.View.GetCurrentUserPermissions().Operations And place.Form.Table.MaxUIOperations And (Operations.Read Or Operations.Write)) <> 0 Then
+                   If (place.Form.View.GetCurrentUserPermissions().Operations And place.Form.Table.MaxUIOperations And (Operations.SelectFromAllTables Or Operations.UpdateFirstTable)) <> 0 Then
                        place.Form.Table.InvalidateDynamicFieldCaches()
                        ' Detail editors load with an empty key, never the caller's key, and start
                        ' disabled. RequeryDetailForms loads and enables them once the master has

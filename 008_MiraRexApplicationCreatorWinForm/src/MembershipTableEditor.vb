@@ -24,8 +24,8 @@ Public Class MembershipTableEditor
     Private Sub EnableButtons()
         ' And evaluates both operands, so the permission is checked even when nothing is
         ' selected. Adding needs Reference rights and removing needs Delete rights.
-        cButtonAdd.Enabled = cListNonmembers.SelectedIndex >= 0 And CurrentUserPermissions.IsGranted(Operations.Reference)
-        cButtonRemove.Enabled = cListMembers.SelectedIndex >= 0 And CurrentUserPermissions.IsGranted(Operations.Delete)
+        cButtonAdd.Enabled = cListNonmembers.SelectedIndex >= 0 And CurrentUserPermissions.IsGranted(Operations.InsertIntoFirstTable)
+        cButtonRemove.Enabled = cListMembers.SelectedIndex >= 0 And CurrentUserPermissions.IsGranted(Operations.DeleteFromFirstTable)
     End Sub
 
     Private Class GuidCollection
@@ -90,7 +90,7 @@ Public Class MembershipTableEditor
 
     Private Sub AddMember()
         If cListNonmembers.SelectedIndex >= 0 And _
-            CurrentUserPermissions.IsGranted(Operations.Reference) Then
+            CurrentUserPermissions.IsGranted(Operations.InsertIntoFirstTable) Then
 
             ' The whole editor must validate before a new link row is added; invalid data
             ' leaves everything unchanged.
@@ -143,7 +143,7 @@ Public Class MembershipTableEditor
 
     Private Sub RemoveMember()
         If cListMembers.SelectedIndex >= 0 And _
-            CurrentUserPermissions.IsGranted(Operations.Delete) Then
+            CurrentUserPermissions.IsGranted(Operations.DeleteFromFirstTable) Then
 
             Dim deletingArgs As New ITableEditor.RowDeletingEventArgs
             ' Handlers can veto the removal through IsDeleteAllowed.

@@ -297,7 +297,7 @@ Public Class ProcedureDialog
             End If
           Next restriction
         End If
-        If refField.MasterTable.EditView.GetCurrentUserPermissions().IsGranted(Operations.Read) = False Then
+        If refField.MasterTable.EditView.GetCurrentUserPermissions().IsGranted(Operations.SelectFromAllTables) = False Then
           isInputParameter = False
         End If
       End If
@@ -914,7 +914,7 @@ Public Class ProcedureDialog
     MyBase.Height = Me.PreferredHeight()
 
     ' disable editing for controls if the user does not have rights to change the underlying table
-    If Not myProcedure.Permissions.GetCurrentUserPermissions().IsGranted(Operations.Execute) Then
+    If Not myProcedure.Permissions.GetCurrentUserPermissions().IsGranted(Operations.SelectFromAllTables) Then
       ' Without execute permission only a "close" button remains, moved to the OK position.
       cButtonOk.Visible = False
       cButtonCancel.Location = cButtonOk.Location

@@ -202,7 +202,7 @@ Public Class ReferenceBoxBase
             ' A new row is offered only when AddNewRowOnSearchAllowed is set and the current user
             ' may create rows in the master table's edit view.
             Dim r As FindResult = FindDialog.FindPrimaryKey(myApplicationCompleter, MasterTable, myAddNewRowOnSearchAllowed AndAlso _
-                MasterTable.EditView.GetCurrentUserPermissions(myApplicationCompleter.RoleMembershipChecker).IsGranted(Operations.Create))
+                MasterTable.EditView.GetCurrentUserPermissions(myApplicationCompleter.RoleMembershipChecker).IsGranted(Operations.InsertIntoFirstTable))
             If r.ResultType = FindResult.FindResultType.KeyFound Then
                 If Not Field.AreValuesEqual(DBValue, r.FoundPrimaryKey) Then
                     DBValue = r.FoundPrimaryKey

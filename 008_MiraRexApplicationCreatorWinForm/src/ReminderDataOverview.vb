@@ -221,7 +221,7 @@ Public Class ReminderDataOverview
                 If value IsNot Nothing Then
                     Dim tbl As Table = DefaultObjects.ApplicationDescription.Database.Tables(value.TableName)
                     If tbl IsNot Nothing AndAlso tbl.MasterForm IsNot Nothing _
-                            AndAlso tbl.EditView.Permissions.GetCurrentUserPermissions.IsGranted(Operations.Show) Then
+                            AndAlso tbl.EditView.Permissions.GetCurrentUserPermissions.IsGranted(Operations.SelectFromAllTables) Then
                         Return value
                     End If
                 End If

@@ -70,7 +70,7 @@ Public Partial Class ReportPreviewWindow
         Dim logTable As ProcedureInvocationLogTable = DefaultObjects.ApplicationDescription.Database.ProcedureInvocationLogTable
         ' Logs only when the log table exists, execution logging is enabled and the user may
         ' insert log rows.
-        If (Not logTable Is Nothing) AndAlso DefaultObjects.ApplicationDescription.ReportingServicesLogExecution AndAlso logTable.EditView.GetCurrentUserPermissions().IsGranted(Operations.Insert) Then
+        If (Not logTable Is Nothing) AndAlso DefaultObjects.ApplicationDescription.ReportingServicesLogExecution AndAlso logTable.EditView.GetCurrentUserPermissions().IsGranted(Operations.InsertIntoFirstTable) Then
             ' An entry still open from the previous run is closed with "Refresh" as its
             ' message, so each run gets its own entry.
             FinishLogging("Refresh")

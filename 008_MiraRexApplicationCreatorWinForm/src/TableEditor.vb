@@ -133,7 +133,7 @@ Public Class TableEditor
         ' Editing needs a current row, and either Update permission or a row that was added and
         ' not yet saved. The field's UserInterface option must also be Edit.
         enableEdit = _
-            (Me.CurrentUserPermissions.IsGranted(Operations.Update) Or _
+            (Me.CurrentUserPermissions.IsGranted(Operations.UpdateFirstTable) Or _
             Me.CurrentRow.RowState = DataRowState.Added)
       End If
     End With
@@ -230,7 +230,7 @@ Public Class TableEditor
       CreateDetailReferenceControl(dataTable)
 
       Dim args As New Hints.FillTableEditorArgs(dataTable, Me.DataForm, _
-          Me.DetailReferenceField, Me.CurrentUserPermissions.IsGranted(Operations.Update), _
+          Me.DetailReferenceField, Me.CurrentUserPermissions.IsGranted(Operations.UpdateFirstTable), _
           Me.Accessor.RuntimeCalculatedValues, _
           Me.myMaximumWidthControls, Me.myEditableControlsByField, _
           Me.myErrorProvidingControlsByEditableControl, sc, _
@@ -874,7 +874,7 @@ Public Class TableEditor
       DirectCast(Me.myEditableControlsByField.Item(e.ViewField.Field), IDataControl).NoEdit = _
           Not (Not e.ViewField.IsReadOnly) OrElse _
           Not e.Enable OrElse _
-          Not Me.CurrentUserPermissions.IsGranted(Operations.Update) OrElse _
+          Not Me.CurrentUserPermissions.IsGranted(Operations.UpdateFirstTable) OrElse _
           Not (CInt(Me.DataForm.Table.MaxUIOperations) And 4) <> 0
     End If
   End Sub
@@ -960,9 +960,9 @@ Public Class TableEditor
     ' Drag reordering needs a sequence field and Update permission. Inserting from the list also
     ' needs Add permission.
     Me.cRowSequenceList.SequencingEnabled = _
-        Me.DataForm.Table.HasRowSequenceField And Me.CurrentUserPermissions.IsGranted(Operations.Update)
+        Me.DataForm.Table.HasRowSequenceField And Me.CurrentUserPermissions.IsGranted(Operations.UpdateFirstTable)
     Me.cRowSequenceList.InsertItemEnabled = _
-        Me.cRowSequenceList.SequencingEnabled And Me.CurrentUserPermissions.IsGranted(Operations.Add)
+        Me.cRowSequenceList.SequencingEnabled And Me.CurrentUserPermissions.IsGranted(Operations.InsertIntoFirstTable)
     Me.cSplitter.Visible = Me.cRowSequenceList.Visible
 
     If (Me.myUseRowSequence Or Not parentIsTabPage) Then
@@ -1017,9 +1017,9 @@ Public Class TableEditor
     With Me.cRowNavigator
       .SetRowCountAndNumber(Me.MyBindingContext.Count, Me.MyBindingContext.Position)
 
-      .EnableNew = Me.CurrentUserPermissions.IsGranted(Operations.Add)
+      .EnableNew = Me.CurrentUserPermissions.IsGranted(Operations.InsertIntoFirstTable)
       .EnableFind = True
-      .EnableDelete = Me.CurrentUserPermissions.IsGranted(Operations.Delete)
+      .EnableDelete = Me.CurrentUserPermissions.IsGranted(Operations.DeleteFromFirstTable)
 
       .EnableTableActions(dataForm.View.FirstViewTable.Table, masterForm, masterEditor, dataForm, Me)
     End With
@@ -1126,7 +1126,7 @@ Public Class TableEditor
       With Me.MyBindingContext
         'Datei:UI:Benutzeroberfläche:Aktivierung:löschen
         Return (.Position >= 0 And .Position < .Count) AndAlso _
-            Me.CurrentUserPermissions.IsGranted(Operations.Delete)
+            Me.CurrentUserPermissions.IsGranted(Operations.DeleteFromFirstTable)
       End With
     End Get
   End Property
@@ -1275,7 +1275,7 @@ Public Class TableEditor
   ''' </summary>
   Public ReadOnly Property CanAddNewRow() As Boolean Implements IPositionedTableEditor.CanAddNewRow
     Get
-      Return Me.CurrentUserPermissions.IsGranted(Operations.Add) _
+      Return Me.CurrentUserPermissions.IsGranted(Operations.InsertIntoFirstTable) _
           And ((Me.myCurrentRowIsFilled And Not Me.IsOneToOneDetailForm) _
               OrElse Me.MyBindingContext.Position < 0)
     End Get

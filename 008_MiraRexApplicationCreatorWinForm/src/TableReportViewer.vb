@@ -272,7 +272,7 @@ Public Class TableReportViewer
 			Dim permissions As New PermissionSet()
 			' Only the Read bit of the edit view's permissions is granted; this editor never
 			' grants changes.
-			permissions.Grant(myForm.Table.EditView.GetCurrentUserPermissions(myApplicationCompleter.RoleMembershipChecker).Operations And Operations.Read)
+			permissions.Grant(myForm.Table.EditView.GetCurrentUserPermissions(myApplicationCompleter.RoleMembershipChecker).Operations And Operations.SelectFromAllTables)
 			Return permissions
 		End Get
 	End Property

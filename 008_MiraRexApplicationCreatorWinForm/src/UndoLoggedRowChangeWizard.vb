@@ -86,7 +86,7 @@ Public Class UndoLoggedRowChangeWizard
                 ' CanGoForward let the user continue.
                 Select Case ChangeType
                     Case RowChangeTypeFieldValue.Insert
-                        If (userOperations And Operations.Delete) = 0 Then
+                        If (userOperations And Operations.DeleteFromFirstTable) = 0 Then
                             Description =
                                 "Diese Hinzufügung kann nicht rückgängig gemacht werden, weil Sie die notwendigen Berechtigungen dafür nicht haben."
                         ElseIf TargetRowExists() Then
@@ -96,7 +96,7 @@ Public Class UndoLoggedRowChangeWizard
                                 "Diese Hinzufügung kann nicht mehr rückgängig gemacht werden, weil der betreffende Datensatz nicht mehr existiert."
                         End If
                     Case RowChangeTypeFieldValue.Update
-                        If (userOperations And Operations.Update) = 0 Then
+                        If (userOperations And Operations.UpdateFirstTable) = 0 Then
                             Description =
                                 "Diese Änderung kann nicht rückgängig gemacht werden, weil Sie die notwendigen Berechtigungen dafür nicht haben."
                         ElseIf TargetRowExists() Then
@@ -108,7 +108,7 @@ Public Class UndoLoggedRowChangeWizard
                     ' For a deletion the existence check is inverted: the row must be gone,
                     ' otherwise it has already been restored.
                     Case RowChangeTypeFieldValue.Delete
-                        If (userOperations And Operations.Insert) = 0 Then
+                        If (userOperations And Operations.InsertIntoFirstTable) = 0 Then
                             Description =
                                 "Diese Löschung kann nicht rückgängig gemacht werden, weil Sie die notwendigen Berechtigungen dafür nicht haben."
                         ElseIf TargetRowExists() Then

@@ -38,7 +38,7 @@ Namespace DataOverviewCommands
         Public Overrides Function CanExecute(args As DataOverviewCommandArgs) As Boolean
             ' Depends only on the current user's create permission on the table's EditView. The
             ' selection in args is not consulted.
-            Return myTable.EditView.GetCurrentUserPermissions().IsGranted(Operations.Create)
+            Return myTable.EditView.GetCurrentUserPermissions().IsGranted(Operations.InsertIntoFirstTable)
         End Function
 
         ''' <summary>

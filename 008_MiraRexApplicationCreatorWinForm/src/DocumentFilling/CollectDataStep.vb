@@ -169,8 +169,8 @@ Namespace DocumentFilling
                If ContinueCollecting AndAlso
                   (Not detailTable.IsSystemTable) AndAlso
                   (Not detailTable.IsInfrastructureTable) AndAlso
-                  (detailTable.MaxUIOperations And Operations.Read) = Operations.Read AndAlso
-                  detailTable.EditView.GetCurrentUserPermissions.IsGranted(Operations.Read) Then
+                  (detailTable.MaxUIOperations And Operations.SelectFromAllTables) = Operations.SelectFromAllTables AndAlso
+                  detailTable.EditView.GetCurrentUserPermissions.IsGranted(Operations.SelectFromAllTables) Then
                   ' Numbers the children of one detail reference from 1. Children skipped as
                   ' already visited still use up a number, so the numbers can have gaps.
                   Dim rowCount As Integer = 0

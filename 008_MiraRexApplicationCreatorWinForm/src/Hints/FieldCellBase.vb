@@ -32,7 +32,7 @@ Namespace Hints
                     If restriction.Table Is actReferenceField.MasterTable Then Return False
                 Next
             End If
-            Return actReferenceField.MasterTable.EditView.GetCurrentUserPermissions().IsGranted(Operations.RecordView)
+            Return actReferenceField.MasterTable.EditView.GetCurrentUserPermissions().IsGranted(Operations.SelectFromAllTables)
         End Function
     End Class
 
