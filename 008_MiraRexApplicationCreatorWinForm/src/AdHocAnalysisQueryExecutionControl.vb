@@ -513,7 +513,7 @@ Public Class AdHocAnalysisQueryExecutionControl
 				' Only actions flagged for silent execution that MayOffer for this record are
 				' listed. CanOffer only decides whether the item is enabled.
 				Dim tblActions As List(Of TableActionBase) = (From action As TableActionBase In table.TableActions Where _
-					action.AreOptionsSet(TableActionOptions.SilentExecution) AndAlso action.MayOffer(actionArgs)).ToList
+					action.AreOptionsSet(TableActionOptions.AllowedWithoutForm) AndAlso action.MayOffer(actionArgs)).ToList
 				' The menu is shown only when it has at least one entry, but its items were
 				' cleared either way.
 				If (EnableBrowsing = True AndAlso table.MasterForm IsNot Nothing) OrElse tblActions.Count > 0 Then
@@ -531,12 +531,12 @@ Public Class AdHocAnalysisQueryExecutionControl
 						For Each action As TableActionBase In tblActions
 							Dim item As ToolStripItem = Me.CContextMenuStrip.Items.Add( _
 								action.FriendlyName & _
-								CStr(If(action.AreOptionsSet(TableActionOptions.ConfirmationRequired), "...", String.Empty)), _
+								CStr(If(action.AreOptionsSet(TableActionOptions.AskBeforeInvocation), "...", String.Empty)), _
 								Nothing, _
 								Sub()
-									' Actions flagged ConfirmationRequired get an ellipsis in
+									' Actions flagged AskBeforeInvocation get an ellipsis in
 									' their caption and ask before running.
-									If action.AreOptionsSet(TableActionOptions.ConfirmationRequired) = False _
+									If action.AreOptionsSet(TableActionOptions.AskBeforeInvocation) = False _
 											OrElse MessageBox.Show(Me, action.FriendlyName + " ausführen?", Me.Text, _
 											MessageBoxButtons.OKCancel, MessageBoxIcon.Question) = DialogResult.OK Then
 

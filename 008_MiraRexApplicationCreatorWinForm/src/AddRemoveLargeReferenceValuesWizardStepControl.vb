@@ -37,7 +37,7 @@ Public Class AddRemoveLargeReferenceValuesWizardStepControl
             If Not tableAction.AreOptionsSet(TableActionOptions.RowInAddRemoveList) AndAlso Not tableAction.AreOptionsSet(TableActionOptions.DontShowInAddRemoveList) Then
                 CtlTableActions.MenuItems.Add( _
                     New TableActionToolStripMenuItem( _
-                        tableAction.FriendlyName.Replace("&", "&&") & If(tableAction.AreOptionsSet(TableActionOptions.LeadsToSubform), "...", String.Empty), _
+                        tableAction.FriendlyName.Replace("&", "&&") & If(tableAction.AreOptionsSet(TableActionOptions.WillOpenForm), "...", String.Empty), _
                         AddressOf TableActionHandler, _
                         "TableAction" & tableAction.Name, _
                         tableAction _
@@ -68,12 +68,12 @@ Public Class AddRemoveLargeReferenceValuesWizardStepControl
 
     Private Sub TableActionHandler(ByVal sender As Object, ByVal e As EventArgs)
         Dim eventTableAction = DirectCast(sender, TableActionToolStripMenuItem).TableAction
-        ' OrElse skips the confirmation prompt entirely for actions not marked ToBeConfirmed.
-        If Not eventTableAction.AreOptionsSet(TableActionOptions.ToBeConfirmed) OrElse (MessageBox.Show(Me, eventTableAction.FriendlyName + " ausführen?", Me.Text, MessageBoxButtons.OKCancel, MessageBoxIcon.Question) = System.Windows.Forms.DialogResult.OK) Then
+        ' OrElse skips the confirmation prompt entirely for actions not marked AskBeforeInvocation.
+        If Not eventTableAction.AreOptionsSet(TableActionOptions.AskBeforeInvocation) OrElse (MessageBox.Show(Me, eventTableAction.FriendlyName + " ausführen?", Me.Text, MessageBoxButtons.OKCancel, MessageBoxIcon.Question) = System.Windows.Forms.DialogResult.OK) Then
             ' These args are built when the menu drops down, and every item is disabled there
             ' while they are Nothing.
             eventTableAction.Action(mySelectedRowTableActionArgs)
-            If eventTableAction.AreOptionsSet(TableActionOptions.RefreshListAfterLeave) Then UpdateList()
+            If eventTableAction.AreOptionsSet(TableActionOptions.RefreshFormAfterExecution) Then UpdateList()
         End If
     End Sub
 

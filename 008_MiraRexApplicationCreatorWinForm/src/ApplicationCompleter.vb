@@ -682,7 +682,7 @@ Public Class ApplicationCompleter
                        rowChangeLogTable.ChangeLoggedRowField.MasterTable.TableActions.Add(New WinForms.TableActions.ShowRowChangeLogAction(rowChangeLogTable))
                    End If
 
-                   currentTable.TableActions.Add(New TableActions.InvokeWizardTableAction("FillDocumentUsingThisRow", TableActionOptions.Edit Or TableActionOptions.MultiRow Or TableActionOptions.SingleRow Or TableActionOptions.AllForms,
+                   currentTable.TableActions.Add(New TableActions.InvokeWizardTableAction("FillDocumentUsingThisRow", TableActionOptions.AllowedOnAnyAvailableRowOnAnyForm,
                        Function(args) New FillDocumentUsingThisRowWizard(args.Table, args.InvokingPrimaryKey)) With {
                            .FriendlyName = "Dokument mit diesem Datensatz ausfüllen", _
                            .Description = "Dieser Befehl füllt ein Dokument mit Platzhaltern aus allen Feldern dieses und seiner übergeordneten Datensätze aus."})

@@ -46,7 +46,7 @@ Public Class TableActionButton
 
         For Each action As TableActionBase In myButtonActions
             Dim name As String = action.FriendlyName
-            If action.AreOptionsSet(TableActionOptions.RequiresWizardInvocation) Then
+            If action.AreOptionsSet(TableActionOptions.WillOpenForm) Then
                 ' The trailing "..." marks actions that open a wizard.
                 name = name & "..."
             End If
@@ -62,14 +62,14 @@ Public Class TableActionButton
         ' myButtonActions.
         Dim action As TableActionBase = myButtonActions(e.Index)
 
-        If action.AreOptionsSet(TableActionOptions.RequiresConfirm) Then
+        If action.AreOptionsSet(TableActionOptions.AskBeforeInvocation) Then
             If Windows.Forms.MessageBox.Show(Me, action.FriendlyName & " ausführen?", Text, MessageBoxButtons.OKCancel, MessageBoxIcon.Question) <> System.Windows.Forms.DialogResult.OK Then
                 Exit Sub
             End If
         End If
 
         ' A save happens only when there are changes. If the save fails, the action is skipped.
-        If action.AreOptionsSet(TableActionOptions.RequiresEditorSave) _
+        If action.AreOptionsSet(TableActionOptions.SaveBeforeInvocation) _
           AndAlso myMasterEditor.HasChanges Then
             If Not myMasterEditor.PerformCommand(IDataDocument.DataDocumentCommand.Save, False) Then
                 Exit Sub
@@ -85,11 +85,11 @@ Public Class TableActionButton
         action.Action(args)
 
         ' If business rules changed any tables, the editor reloads and rechecks the current row.
-        ' Only otherwise does RequiresEditorReload cause a reload. Reload results are ignored.
+        ' Only otherwise does RefreshFormAfterExecution cause a reload. Reload results are ignored.
         If myEditor.Accessor.TablesModifiedByBusinessRules.Count > 0 Then
             myMasterEditor.PerformCommand(IDataDocument.DataDocumentCommand.Reload, False)
             myEditor.CheckCurrentRowDataIsValid()
-        ElseIf action.AreOptionsSet(TableActionOptions.RequiresEditorReload) Then
+        ElseIf action.AreOptionsSet(TableActionOptions.RefreshFormAfterExecution) Then
             myMasterEditor.PerformCommand(IDataDocument.DataDocumentCommand.Reload, False)
         End If
 

@@ -3,7 +3,7 @@ Public Class DataChangeRequestTableAction
    Inherits TableActionBase
 
    Public Sub New()
-      MyBase.New("DataChangeRequest", MiraRex.ApplicationCreator.TableActionOptions.DefaultOptions)
+      MyBase.New("DataChangeRequest", MiraRex.ApplicationCreator.TableActionOptions.AllowedOnAnyAvailableRowOnAnyForm)
       Me.FriendlyName = "Änderung vorschlagen"
    End Sub
 

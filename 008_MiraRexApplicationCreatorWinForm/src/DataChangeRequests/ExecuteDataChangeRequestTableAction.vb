@@ -5,7 +5,7 @@ Public Class ExecuteDataChangeRequestTableAction
    Public Sub New()
       ' Runs on a selected row, so CanOffer can read its State. The read and delete options are
       ' included along with it.
-      MyBase.New("ExecuteDataChangeRequest", MiraRex.ApplicationCreator.TableActionOptions.InvokeOnSelectedRow Or TableActionOptions.InvokeReadAction Or TableActionOptions.InvokeDeleteAction Or TableActionOptions.IsUntypical)
+      MyBase.New("ExecuteDataChangeRequest", MiraRex.ApplicationCreator.TableActionOptions.AllowedOnAnyAvailableRowOnAnyForm Or TableActionOptions.WillOpenForm)
       Me.FriendlyName = "Änderungsvorschlag bearbeiten"
    End Sub
 

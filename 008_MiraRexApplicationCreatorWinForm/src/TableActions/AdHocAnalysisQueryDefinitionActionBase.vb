@@ -32,11 +32,11 @@ Namespace TableActions
                       willOpenForm As Boolean)
       ' The action name is the prefix plus the field name, so "ExecuteQuery" and a field "Report"
       ' give "ExecuteQueryReport". Each subclass and field pair gets its own name.
-      ' AccessRowChangeLog is added only when willOpenForm is True; otherwise the zero value adds
+      ' WillOpenForm is added only when willOpenForm is True; otherwise the zero value adds
       ' no flag.
-      MyBase.New(namePrefix + field.Name, TableActionOptions.InForm Or TableActionOptions.InSearchForm _
-                 Or TableActionOptions.RequiresRow Or TableActionOptions.InSetting _
-                 Or LogicFunctions.IIf(willOpenForm, TableActionOptions.AccessRowChangeLog, CType(0, TableActionOptions)))
+      MyBase.New(namePrefix + field.Name, TableActionOptions.AllowedOnMasterForm Or TableActionOptions.AllowedWithoutForm _
+                 Or TableActionOptions.AllowedOnAnyAvailableRow Or TableActionOptions.AllowedOnDetailForm _
+                 Or LogicFunctions.IIf(willOpenForm, TableActionOptions.WillOpenForm, CType(0, TableActionOptions)))
 
       Me.myField = field
       ' Default caption; subclasses overwrite it after this constructor returns.
@@ -116,7 +116,7 @@ Namespace TableActions
     ''' </summary>
     ''' <param name="field">The field ocntaining the query definition.</param>
     Public Sub New(field As FieldTypes.AdHocAnalysisQueryDefinitionField)
-      ' False: showing a query result opens no form, so AccessRowChangeLog is not set.
+      ' False: showing a query result opens no form, so WillOpenForm is not set.
       MyBase.New(field, "ExecuteQuery", False)
       Me.FriendlyName = field.FriendlyName + " ausführen"
     End Sub
@@ -152,7 +152,7 @@ Namespace TableActions
     ''' </summary>
     ''' <param name="field">The field containing the query definition.</param>
     Public Sub New(field As FieldTypes.AdHocAnalysisQueryDefinitionField)
-      ' True: the wizard opens a form, so AccessRowChangeLog is added to the options.
+      ' True: the wizard opens a form, so WillOpenForm is added to the options.
       MyBase.New(field, "LiveLink", True)
       ' Replaces the base class caption.
       Me.FriendlyName = "Live-Verknüpfung für " & field.FriendlyName

@@ -11,13 +11,13 @@ Public Class InvokeWizardTableAction
     ''' Erstellt ein neue Instanz der <see cref="InvokeWizardTableAction"/>-Klasse.
     ''' </summary>
     ''' <param name="name">Interner Name der Aktion.</param>
-    ''' <param name="options">Optionen für die Aktion. Das Flag <see cref="TableActionOptions.RequiresWizardInvocation"/> wird 
+    ''' <param name="options">Optionen für die Aktion. Das Flag <see cref="TableActionOptions.WillOpenForm"/> wird 
     ''' hierbei berücksichtigt.</param>
     ''' <param name="creator">Ein Objekt, mit dessen Hilfe der Assistent generiert wird.</param>
     Public Sub New(ByVal name As String, ByVal options As TableActionOptions, ByVal creator As TableActionWizardCreator)
         ' The wizard flag is always added, so this action is shown with "..." even if the caller
         ' left the flag out.
-        MyBase.New(name, options Or TableActionOptions.RequiresWizardInvocation)
+        MyBase.New(name, options Or TableActionOptions.WillOpenForm)
 
         If creator Is Nothing Then Throw New ArgumentNullException("creator")
 

@@ -13,9 +13,9 @@ Namespace TableActions
         ''' <param name="table">The table this action should be associated with.</param>
         Friend Sub New(table As Table)
             ' RequiresRow because the invoking row's primary key selects the row to open;
-            ' AccessRowChangeLog is the flag this code also sets on actions that open a form.
-            MyBase.New("OpenRowInSeparateForm", TableActionOptions.AccessRowChangeLog _
-              Or TableActionOptions.InSetting Or TableActionOptions.RequiresRow)
+            ' WillOpenForm, because the row is opened in a form of its own.
+            MyBase.New("OpenRowInSeparateForm", TableActionOptions.WillOpenForm _
+              Or TableActionOptions.AllowedOnDetailForm Or TableActionOptions.AllowedOnAnyAvailableRow)
 
             Me.FriendlyName = table.FriendlyName + " in eigenem Fenster öffnen"
         End Sub

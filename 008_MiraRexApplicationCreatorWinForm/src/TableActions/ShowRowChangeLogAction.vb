@@ -25,8 +25,8 @@ Namespace TableActions
     ''' </summary>
     ''' <param name="linkTable">The link table for which to offer row change log data.</param>
     Friend Sub New(linkTable As TableTypes.RowChangeLogLinkTable)
-      MyBase.New("ShowRowChangeLog", TableActionOptions.InFindDialog Or TableActionOptions.InForm Or _
-                 TableActionOptions.InSetting Or TableActionOptions.RequiresRow)
+      MyBase.New("ShowRowChangeLog", TableActionOptions.AllowedWithoutForm Or TableActionOptions.AllowedOnMasterForm Or _
+                 TableActionOptions.AllowedOnDetailForm Or TableActionOptions.AllowedOnAnyAvailableRow)
 
       ' Checked here because MayOffer and Action both dereference the link table.
       If linkTable Is Nothing Then Throw New ArgumentNullException("linkTable")
