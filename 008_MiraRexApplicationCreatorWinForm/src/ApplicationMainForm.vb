@@ -44,14 +44,14 @@ Public Class ApplicationMainForm
       Me.MenuItemMergeRow.Enabled = False
     ElseIf Me.ActiveMdiChild.Visible Then
       With DirectCast(Me.ActiveMdiChild, IDataDocument)
-        Me.MenuItemSave.Enabled = .Item(IDataDocument.DataDocumentCommand.Save)
-        Me.MenuItemCut.Enabled = .Item(IDataDocument.DataDocumentCommand.Cut)
-        Me.MenuItemCopy.Enabled = .Item(IDataDocument.DataDocumentCommand.Copy)
-        Me.MenuItemPaste.Enabled = .Item(IDataDocument.DataDocumentCommand.Paste)
-        Me.MenuItemDeleteRow.Enabled = .Item(IDataDocument.DataDocumentCommand.Delete)
-        Me.MenuItemReload.Enabled = .Item(IDataDocument.DataDocumentCommand.Reload)
-        Me.MenuItemDuplicateRow.Enabled = .Item(IDataDocument.DataDocumentCommand.Duplicate)
-        Me.MenuItemMergeRow.Enabled = .Item(IDataDocument.DataDocumentCommand.Merge)
+        Me.MenuItemSave.Enabled = .CommandAvailable(IDataDocument.DataDocumentCommand.Save)
+        Me.MenuItemCut.Enabled = .CommandAvailable(IDataDocument.DataDocumentCommand.Cut)
+        Me.MenuItemCopy.Enabled = .CommandAvailable(IDataDocument.DataDocumentCommand.Copy)
+        Me.MenuItemPaste.Enabled = .CommandAvailable(IDataDocument.DataDocumentCommand.Paste)
+        Me.MenuItemDeleteRow.Enabled = .CommandAvailable(IDataDocument.DataDocumentCommand.Delete)
+        Me.MenuItemReload.Enabled = .CommandAvailable(IDataDocument.DataDocumentCommand.Reload)
+        Me.MenuItemDuplicateRow.Enabled = .CommandAvailable(IDataDocument.DataDocumentCommand.Duplicate)
+        Me.MenuItemMergeRow.Enabled = .CommandAvailable(IDataDocument.DataDocumentCommand.Merge)
       End With
     End If
   End Sub
@@ -585,7 +585,7 @@ Public Class ApplicationMainForm
           templateTable.FindView IsNot Nothing AndAlso
           templateTable.FindView.SearchTemplates.Count > 0 AndAlso
           templateTable.EditView IsNot Nothing AndAlso
-          templateTable.EditView.GetCurrentUserPermissions(Me.myApplicationCompleter.RoleMembershipChecker).IsGranted(Operations.Create) Then
+          templateTable.EditView.GetCurrentUserPermissions(Me.myApplicationCompleter.RoleMembershipChecker).IsGranted(Operations.InsertIntoFirstTable) Then
 
         If othersItem Is Nothing Then
           othersItem = New ToolStripMenuItem("Vordefinierte Suche")
@@ -616,7 +616,7 @@ Public Class ApplicationMainForm
 
     For Each procedure In Me.ApplicationCompleter.ApplicationDescription.Database.Procedures
       If procedure.AutoOffer And
-          procedure.Permissions.GetCurrentUserPermissions.IsGranted(Operations.Create) Then
+          procedure.Permissions.GetCurrentUserPermissions.IsGranted(Operations.SelectFromAllTables) Then
 
         If procedure.Usage = ProcedureUsage.Report Then
           Me.MenuItemReports.Visible = True
