@@ -136,7 +136,7 @@ Public Class DynamicFieldCollection
     ''' <summary>
     ''' Gets the DynamicField directly based on a field.
     ''' </summary>
-    Public ReadOnly Default Property Item(ByVal [field] As Field) As DynamicField
+    Public ReadOnly Default Overloads Property Item(ByVal [field] As Field) As DynamicField
         Get
             ' This is a linear scan that compares Field by reference, not by name. It returns
             ' Nothing when no entry matches.
