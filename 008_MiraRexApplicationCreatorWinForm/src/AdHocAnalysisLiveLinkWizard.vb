@@ -38,7 +38,7 @@ Public Class AdHocAnalysisLiveLinkWizard
         If useMinimalisticFieldNames Then Me.myQuery.SetMinimalAliasNamesForOutputFields() _
         Else Me.myQuery.SetFriendlyAliasNamesForOutputFields()
 
-        Return Me.myQuery.GetSqlStatement(SqlStatementStyles.SimplerNames Or _
+        Return Me.myQuery.GetSqlStatement(SqlStatementStyles.UseAsciiHumanReadableAliasNameSuffix Or _
                     Me.GetFirstStep(Of DocumentStepBase).ForcedSqlStatementStyles)
     End Function
 
@@ -616,7 +616,7 @@ Public Class AdHocAnalysisLiveLinkWizard
             ' Only fields that support statistics, or that count unique values, are offered for
             ' summing. If none qualify, GetNextStep skips SummableFieldsStep.
             For Each outputField As MiraRex.ApplicationCreator.AdHocAnalysis.FieldInfo In CType(Me.Parent, AdHocAnalysisLiveLinkWizard).Query.GetOutputFields
-                If outputField.SupportsStatisticalComputations OrElse outputField.GroupCalculation = AdHocAnalysis.FieldInfo.GroupCalculationType.UniqueCount Then
+                If outputField.SupportsStatisticalComputations OrElse outputField.GroupCalculation = AdHocAnalysis.FieldInfo.GroupCalculationType.Count Then
                     Me.myFormattableOutputFields.Add(outputField)
                 End If
             Next

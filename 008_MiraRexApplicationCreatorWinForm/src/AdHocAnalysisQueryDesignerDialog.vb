@@ -130,7 +130,7 @@ Public Class AdHocAnalysisQueryDesignerDialog
 
     Private Sub OptionItemCopyCodeSQL_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OptionItemCopyCodeSQL.Click
         System.Windows.Forms.Clipboard.Clear()
-        System.Windows.Forms.Clipboard.SetText(Me.QueryDefinition.GetSqlStatement(SqlStatementStyles.Compacted))
+        System.Windows.Forms.Clipboard.SetText(Me.QueryDefinition.GetSqlStatement(SqlStatementStyles.None))
     End Sub
 
     Private Sub OptionItemCopyCodeXML_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OptionItemCopyCodeXML.Click

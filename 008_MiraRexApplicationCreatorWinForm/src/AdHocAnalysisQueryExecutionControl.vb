@@ -925,14 +925,14 @@ Public Class AdHocAnalysisQueryExecutionControl
 
 					If myExecutedQuery IsNot Nothing AndAlso DisplayMaxRowsSettings Then
 						Select Case myExecutedQuery.TopClause
-							Case ApplicationCreator.AdHocAnalysis.TopClauseStyle.Rows
+							Case ApplicationCreator.AdHocAnalysis.TopClauseStyle.TopNRows
 								' For example, with a limit of 100 rows the note is added when
 								' 100 rows come back but not when 99 do. A percent limit is
 								' always noted.
 								If myQueryResult.RowCount >= myExecutedQuery.TopClauseNumber Then
 									statisticsText &= String.Format(" (die Abfrage ist auf {0:N0} Datensätze begrenzt)", myExecutedQuery.TopClauseNumber)
 								End If
-							Case ApplicationCreator.AdHocAnalysis.TopClauseStyle.Percent
+							Case ApplicationCreator.AdHocAnalysis.TopClauseStyle.TopNPercent
 								statisticsText &= String.Format(" (die Abfrage ist auf {0:N0} % der Daten begrenzt)", myExecutedQuery.TopClauseNumber)
 						End Select
 					End If

@@ -1029,17 +1029,17 @@ Public Class ApplicationCompleter
                        parametersDialog = Nothing
                    End If
                    Select Case reportOption
-                       Case ReportExecutionOption.ShowPreview
+                       Case ReportExecutionOption.DisplayPreview
                            ShowReportPreview(procedure, parameterValues)
-                       Case ReportExecutionOption.Print
+                       Case ReportExecutionOption.PrintToDefaultPrinter
                            Using publisher As New ReportPrinter
                                publisher.PrintReport(procedure, numberOfPrintCopies, parameterValues)
                            End Using
-                       Case ReportExecutionOption.PDF
+                       Case ReportExecutionOption.ExportToPdf
                            ExportReport(procedure, parameterValues, targetFileName, "PDF")
-                       Case ReportExecutionOption.Excel
+                       Case ReportExecutionOption.ExportToMicrosoftExcel
                            ExportReport(procedure, parameterValues, targetFileName, "Excel")
-                       Case ReportExecutionOption.Image
+                       Case ReportExecutionOption.ExportToImage
                            ExportReport(procedure, parameterValues, targetFileName, "Image")
                    End Select
                    If Not procedure.KeepDialogOpen AndAlso Not parametersDialog Is Nothing Then
@@ -1167,9 +1167,9 @@ Public Class ApplicationCompleter
                    ' With the ReminderCheckOnStartCreator option above zero, reminders of all
                    ' users count. Otherwise only reminders created by the current user count.
                    If DefaultObjects.ApplicationDescription.UserOptions.GetValue(Of Integer)("ReminderCheckOnStartCreator", -1) > 0 Then
-                       mustShow = reminders.FindPrimaryKeys(New Field() {reminders.ReminderDateField, reminders.IsResolvedField}, New ComparisonType() {ComparisonType.Lesser, ComparisonType.Equals}, New Object() {reminderDate, False}, 1, False).Length > 0
+                       mustShow = reminders.FindPrimaryKeys(New Field() {reminders.ReminderDateField, reminders.IsResolvedField}, New ComparisonType() {ComparisonType.SmallerThan, ComparisonType.Equals}, New Object() {reminderDate, False}, 1, False).Length > 0
                    Else
-                       mustShow = reminders.FindPrimaryKeys(New Field() {reminders.CreationUserField, reminders.ReminderDateField, reminders.IsResolvedField}, New ComparisonType() {ComparisonType.Equals, ComparisonType.Lesser, ComparisonType.Equals}, New Object() {FieldTypes.SystemUserNameField.GetCurrentUserName, reminderDate, False}, 1, False).Length > 0
+                       mustShow = reminders.FindPrimaryKeys(New Field() {reminders.CreationUserField, reminders.ReminderDateField, reminders.IsResolvedField}, New ComparisonType() {ComparisonType.Equals, ComparisonType.SmallerThan, ComparisonType.Equals}, New Object() {FieldTypes.SystemUserNameField.GetCurrentUserName, reminderDate, False}, 1, False).Length > 0
                    End If
                    If mustShow Then ShowDataOverview(New ReminderDataOverview)
                End If

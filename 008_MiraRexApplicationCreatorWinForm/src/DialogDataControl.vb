@@ -36,7 +36,7 @@ Public Class DialogDataControl
 			' With no field name, a combo reference to the template table itself is used, so the
 			' user picks a row of that table.
 			If myTemplateFieldName.Length = 0 Then
-				templateField = New FieldTypes.ReferenceField(templateTable, myIsNullable, FieldTypes.ReferenceField.ReferenceType.Combo, False)
+				templateField = New FieldTypes.ReferenceField(templateTable, myIsNullable, FieldTypes.ReferenceField.ReferenceType.OneToMany, False)
 			Else
 				templateField = templateTable.Fields(myTemplateFieldName).Clone(myIsNullable)
 			End If

@@ -50,7 +50,7 @@ Partial Class EmailTextBox
         'EMailTextBox
         '
         Me.BrowseEnabled = False
-        Me.BrowseSymbol = MiraRex.WinForms.Controls.ReferenceBox.BrowseSymbolStyle.EMailSymbol
+        Me.BrowseSymbol = MiraRex.WinForms.Controls.ReferenceBox.BrowseSymbolStyle.Mail
         Me.Name = "EMailTextBox"
         Me.SearchEnabled = False
         Me.SearchVisible = False

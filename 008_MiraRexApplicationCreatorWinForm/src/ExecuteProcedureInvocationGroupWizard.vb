@@ -164,9 +164,9 @@ Public Class ExecuteProcedureInvocationGroupWizard
         ' Display Report parameters if needed
         UIEnableField(myReportOptionField, myIsReportOptionNeeded)
         UIEnableField(myReportPrintCopiesField, myIsReportOptionNeeded AndAlso ReportOption.HasValue AndAlso
-                      ReportOption.Value = ReportExecutionOption.Print)
+                      ReportOption.Value = ReportExecutionOption.PrintToDefaultPrinter)
         ' Every report option except Preview and Print writes a file, so a folder is needed.
-        If myIsReportOptionNeeded AndAlso ReportOption.HasValue AndAlso ReportOption.Value <> ReportExecutionOption.Print AndAlso ReportOption.Value <> ReportExecutionOption.Preview Then myIsReportOrExportFolderNeeded = True
+        If myIsReportOptionNeeded AndAlso ReportOption.HasValue AndAlso ReportOption.Value <> ReportExecutionOption.PrintToDefaultPrinter AndAlso ReportOption.Value <> ReportExecutionOption.DisplayPreview Then myIsReportOrExportFolderNeeded = True
         UIEnableField(myReportOrExportFolderField, myIsReportOrExportFolderNeeded)
       End If
     End Sub
@@ -202,7 +202,7 @@ Public Class ExecuteProcedureInvocationGroupWizard
       Get
         Dim reportOptionValue = ReportOption
         If reportOptionValue Is Nothing Then
-          Return ReportExecutionOption.Preview
+          Return ReportExecutionOption.DisplayPreview
         Else
           Return reportOptionValue.Value
         End If
@@ -376,7 +376,7 @@ Public Class ExecuteProcedureInvocationGroupWizard
             Dim outputFileSuffix As String
             ' Print commands take their file extension from the first file name specification, or
             ' fall back to ".csv".
-            If procedure.Usage = ProcedureUsage.Print Then
+            If procedure.Usage = ProcedureUsage.ActionReturningData Then
               ' Use the first file name specification if the invocation is a print command
               Dim fileNameHint = procedure.Hints.FindFirst(Of ProcedureHint)()
               If fileNameHint Is Nothing OrElse fileNameHint.FileNameSpecifications.Count = 0 Then
@@ -403,10 +403,10 @@ Public Class ExecuteProcedureInvocationGroupWizard
             ' no option gives Nothing rather than False, and GetValueOrDefault below then treats
             ' it as False. Print commands always write a file. Reports write one only for the
             ' export options, not for Preview or Print.
-            performAction = procedure.Usage = ProcedureUsage.Print OrElse
+            performAction = procedure.Usage = ProcedureUsage.ActionReturningData OrElse
                             (procedure.Usage = ProcedureUsage.Report AndAlso
-                             introductionStep.ReportOption <> ReportExecutionOption.Preview AndAlso
-                             introductionStep.ReportOption <> ReportExecutionOption.Print)
+                             introductionStep.ReportOption <> ReportExecutionOption.DisplayPreview AndAlso
+                             introductionStep.ReportOption <> ReportExecutionOption.PrintToDefaultPrinter)
             If performAction.GetValueOrDefault Then
               ' If the name is taken, numbered names are tried from 2 upwards. For example, if
               ' "Umsatz.pdf" exists, "Umsatz (2).pdf" is tried, then "Umsatz (3).pdf", until a
@@ -430,10 +430,10 @@ Public Class ExecuteProcedureInvocationGroupWizard
             ' AndAlso binds tighter than OrElse. So this means: any special action, or a report in
             ' preview mode. Both run on the main form's thread through Invoke, while all other
             ' commands run on this background thread.
-            If procedure.SpecialAction IsNot Nothing OrElse introductionStep.ReportOptionFilled = ReportExecutionOption.Preview AndAlso
+            If procedure.SpecialAction IsNot Nothing OrElse introductionStep.ReportOptionFilled = ReportExecutionOption.DisplayPreview AndAlso
                procedure.Usage = ProcedureUsage.Report Then
               ' Execute the command here
-              ApplicationCompleter.DefaultApplicationCompleter.MainForm.Invoke(Sub() ApplicationCompleter.DefaultApplicationCompleter.ExecuteProcedureNonInteractively(New ProcedureExecutionArguments(procedure, ReportExecutionOption.Preview, 1, outputFileNameTmp, Nothing, parameters)))
+              ApplicationCompleter.DefaultApplicationCompleter.MainForm.Invoke(Sub() ApplicationCompleter.DefaultApplicationCompleter.ExecuteProcedureNonInteractively(New ProcedureExecutionArguments(procedure, ReportExecutionOption.DisplayPreview, 1, outputFileNameTmp, Nothing, parameters)))
               Threading.Thread.Sleep(100)
             Else
               ' The copy count is passed for every command, but it is only editable when Print is

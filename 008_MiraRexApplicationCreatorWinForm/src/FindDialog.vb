@@ -737,12 +737,12 @@ Public Class FindDialog
                                 ' maps to the To control. An Equal criterion on a range field is
                                 ' therefore never shown in a control.
                                 If TypeOf (c.Field) Is RangeValidatingField AndAlso Not TypeOf (c.Field) Is EnumerationField Then
-                                    If nvfc.Comparison = ComparisonType.EqualOrGreater AndAlso CType(c, Control).Name.EndsWith("From") Then
+                                    If nvfc.Comparison = ComparisonType.GreaterOrEqual AndAlso CType(c, Control).Name.EndsWith("From") Then
                                         suffice = True
-                                    ElseIf nvfc.Comparison = ComparisonType.EqualOrSmaller AndAlso CType(c, Control).Name.EndsWith("To") Then
+                                    ElseIf nvfc.Comparison = ComparisonType.SmallerOrEqual AndAlso CType(c, Control).Name.EndsWith("To") Then
                                         suffice = True
                                     End If
-                                ElseIf nvfc.Comparison = ComparisonType.Like AndAlso TypeOf (c.Field) Is StringField Then
+                                ElseIf nvfc.Comparison = ComparisonType.StringLike AndAlso TypeOf (c.Field) Is StringField Then
                                     suffice = True
                                 ElseIf nvfc.Comparison = ComparisonType.Equal Then
                                     suffice = True
@@ -825,12 +825,12 @@ Public Class FindDialog
                     Else
                         If TypeOf (.Field) Is RangeValidatingField AndAlso Not TypeOf (.Field) Is EnumerationField Then
                             If CType(fltr, Control).Name.EndsWith("From") Then
-                                filterComparison = ComparisonType.EqualOrGreater
+                                filterComparison = ComparisonType.GreaterOrEqual
                             Else
-                                filterComparison = ComparisonType.EqualOrSmaller
+                                filterComparison = ComparisonType.SmallerOrEqual
                             End If
                         ElseIf TypeOf (.Field) Is StringField Then
-                            filterComparison = ComparisonType.Like
+                            filterComparison = ComparisonType.StringLike
                         Else
                             filterComparison = ComparisonType.Equal
                         End If

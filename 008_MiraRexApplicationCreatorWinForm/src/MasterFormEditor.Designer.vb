@@ -39,7 +39,7 @@ Partial Class MasterFormEditor
            Me.cRowMarker.Location = New System.Drawing.Point(0, 0)
            Me.cRowMarker.Name = "cRowMarker"
            Me.cRowMarker.Size = New System.Drawing.Size(20, 260)
-           Me.cRowMarker.State = MiraRex.WinForms.Controls.RowMarker.RowMarkerState.None
+           Me.cRowMarker.State = MiraRex.WinForms.Controls.RowMarker.RowMarkerState.Saved
            Me.cRowMarker.TabIndex = 0
            Me.cRowMarker.TabStop = False
            Me.cRowMarker.Text = "RowMarker1"

@@ -707,7 +707,7 @@ Partial Public Class MasterFormEditor
            If HasChanges() Then
                cRowMarker.State = RowMarker.RowMarkerState.Modified
            Else
-               cRowMarker.State = RowMarker.RowMarkerState.None
+               cRowMarker.State = RowMarker.RowMarkerState.Saved
            End If
        End Sub
 
@@ -991,7 +991,7 @@ Partial Public Class MasterFormEditor
        Private Sub MasterFormEditorLoadPrimaryKeyEventHandler(ByVal sender As Object, ByVal e As IPositionedTableEditor.LoadPrimaryKeyEventArgs)
            If CheckUnsavedData() Then
                e.Allowed = True
-               cRowMarker.State = RowMarker.RowMarkerState.None
+               cRowMarker.State = RowMarker.RowMarkerState.Saved
            Else
                e.Allowed = False
            End If
@@ -1071,7 +1071,7 @@ Partial Public Class MasterFormEditor
                            Finally
                                Me.Cursor = Cursors.Default
                            End Try
-                           cRowMarker.State = RowMarker.RowMarkerState.None
+                           cRowMarker.State = RowMarker.RowMarkerState.Saved
                            DefaultFocus()
                            Return True
                        Else

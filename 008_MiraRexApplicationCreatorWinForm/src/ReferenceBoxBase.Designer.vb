@@ -47,7 +47,7 @@ Partial Class ReferenceBoxBase
         '
         Me.AllowDrop = True
         Me.Name = "ReferenceBoxBase"
-        Me.SearchSymbol = MiraRex.WinForms.Controls.ReferenceBox.SearchSymbolStyle.Folder
+        Me.SearchSymbol = MiraRex.WinForms.Controls.ReferenceBox.SearchSymbolStyle.Open
         Me.ResumeLayout(False)
 
     End Sub

@@ -355,7 +355,7 @@ Public Class TableEditor
     Me.myIgnoreRowSequenceEvent = False
 
     Select Case action
-      Case RowValidatorAction.Stop
+      Case RowValidatorAction.Abort
         MessageBox.Show(errorMessage, Me.MessageBoxCaption, MessageBoxButtons.OK, _
             MessageBoxIcon.Error)
         Return False
@@ -368,7 +368,7 @@ Public Class TableEditor
   End Function
 
   Private Sub DisplayErrorMessage(ByVal errorMessage As String)
-    Me.DisplayErrorMessage(errorMessage, RowValidatorAction.Stop)
+    Me.DisplayErrorMessage(errorMessage, RowValidatorAction.Abort)
   End Sub
 
   Private Sub SetNavigatorProperties()
@@ -380,7 +380,7 @@ Public Class TableEditor
   End Sub
 
   ''' <summary>
-  ''' The order is: key change to listeners, then saved-state check, then AfterLoad calculators for
+  ''' The order is: key change to listeners, then saved-state check, then OnNavigatingToRow calculators for
   ''' the current row, which can be Nothing.
   ''' </summary>
   Private Sub RaiseOnCurrentPrimaryKeyChanged()
@@ -390,7 +390,7 @@ Public Class TableEditor
     Me.OnCheckSavedState(EventArgs.Empty)
 
     Me.Accessor.InvokeRuntimeCalculators(Nothing, _
-        RuntimeCalculatorInvocations.AfterLoad, Me.CurrentRow)
+        RuntimeCalculatorInvocations.OnNavigatingToRow, Me.CurrentRow)
   End Sub
 
   Private Sub ResetErrorProviders()
@@ -1103,9 +1103,9 @@ Public Class TableEditor
         Me.FillRowSequenceList()
         Return True
       Else
-        ' Only InvalidData shows RowError here. Other failing results return False without this
+        ' Only ErrorInData shows RowError here. Other failing results return False without this
         ' message.
-        If result = DataCheckResult.InvalidData Then
+        If result = DataCheckResult.ErrorInData Then
           Me.DisplayErrorMessage(tempRow.RowError)
         End If
         'Datei:Benutzerinnenführung:Felder bedienen:Fokus
@@ -1186,7 +1186,7 @@ Public Class TableEditor
       Me.EndCurrentEdit()
       With Me.MyBindingContext
         Return ((.Position >= 0 AndAlso .Position < .Count AndAlso _
-            RowDuplicator.CurrentUserMayDuplicateRow(Me.DataForm.Table, RowDuplicatorPermissionMode.Simulated)))
+            RowDuplicator.CurrentUserMayDuplicateRow(Me.DataForm.Table, RowDuplicatorPermissionMode.RespectMaxUIPermissionsAndHints)))
       End With
     End Get
   End Property
@@ -1621,17 +1621,17 @@ Public Class TableEditor
     MyBase.FinishSaving(transaction, tablesModifiedByBusinessRules)
 
     Me.Accessor.InvokeRuntimeCalculators(transaction, _
-        RuntimeCalculatorInvocations.AfterSave, Me.CurrentRow)
+        RuntimeCalculatorInvocations.AfterSaveInTransaction, Me.CurrentRow)
   End Sub
 
   ''' <summary>
-  ''' AfterCommit calculators run whether or not exception is set, without a transaction.
+  ''' AfterSaveAfterTransaction calculators run whether or not exception is set, without a transaction.
   ''' </summary>
   Public Overrides Sub FinishSavingAfterTransaction(ByVal tablesModifiedByBusinessRules As ObjectSet(Of Table), ByVal exception As System.Exception)
     MyBase.FinishSavingAfterTransaction(tablesModifiedByBusinessRules, exception)
 
     Me.Accessor.InvokeRuntimeCalculators(Nothing, _
-        RuntimeCalculatorInvocations.AfterCommit, Me.CurrentRow)
+        RuntimeCalculatorInvocations.AfterSaveAfterTransaction, Me.CurrentRow)
   End Sub
 
   Public Overrides Sub ReloadReferenceData()

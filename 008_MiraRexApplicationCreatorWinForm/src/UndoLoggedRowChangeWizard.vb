@@ -327,9 +327,9 @@ Public Class UndoLoggedRowChangeWizard
             If MyBase.CommitStep Then
                 Dim trans As IDbTransaction = Parent.GetFirstStep(Of IntroStep).Transaction
                 'Check for errors.
-                If TargetAccessor.CheckRowDataIsValid(myChangeLoggedRow, False, trans) <> DataCheckResult.Success Then
+                If TargetAccessor.CheckRowDataIsValid(myChangeLoggedRow, False, trans) <> DataCheckResult.OK Then
                     DisplayErrorMessage(myChangeLoggedRow.RowError)
-                ElseIf TargetAccessor.CheckRowDataIsValid(myChangeLoggedRow, True, trans) = DataCheckResult.Success Then
+                ElseIf TargetAccessor.CheckRowDataIsValid(myChangeLoggedRow, True, trans) = DataCheckResult.OK Then
                     'No errors at all. Save changes.
                     Return SaveChanges(False)
                 ElseIf QueryWarningMessage(myChangeLoggedRow.RowError) Then

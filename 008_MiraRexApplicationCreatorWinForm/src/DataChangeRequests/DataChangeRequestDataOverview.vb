@@ -70,12 +70,12 @@ Partial Public Class DataChangeRequestDataOverview
 
       Public Overrides Function CanExecute(ByVal args As DataOverviewCommandArgs) As Boolean
          If MyBase.CanExecute(args) Then
-            ' If the state cannot be read, the fallback Processed makes the command unavailable
+            ' If the state cannot be read, the fallback Realized makes the command unavailable
             ' rather than letting it run.
-            Dim state = args.FieldValueTyped(Of TableTypes.DataChangeRequestTable.StateValue)(args.Query.FindFieldInfo(ApplicationDescription.Database.DataChangeRequestTable.StateField).Field, TableTypes.DataChangeRequestTable.StateValue.Processed)
+            Dim state = args.FieldValueTyped(Of TableTypes.DataChangeRequestTable.StateValue)(args.Query.FindFieldInfo(ApplicationDescription.Database.DataChangeRequestTable.StateField).Field, TableTypes.DataChangeRequestTable.StateValue.Realized)
             ' Only requests waiting for a first run or for reprocessing can be processed; this
             ' must match ExecuteDataChangeRequestTableAction.CanOffer.
-            Return state = TableTypes.DataChangeRequestTable.StateValue.WaitFirstTime Or state = TableTypes.DataChangeRequestTable.StateValue.WaitReprocess
+            Return state = TableTypes.DataChangeRequestTable.StateValue.NewRequest Or state = TableTypes.DataChangeRequestTable.StateValue.Failed
          Else
             Return False
          End If

@@ -13,7 +13,7 @@ Public Class ExecuteDataChangeRequestTableAction
       ' CanOffer reads State from the invoking row and needs a row to exist. Its accepted states
       ' must match ProcessRequestCommand.CanExecute.
       Dim state = CType(args.InvokingRow("State"), TableTypes.DataChangeRequestTable.StateValue)
-      Return state = TableTypes.DataChangeRequestTable.StateValue.WaitFirstTime Or state = TableTypes.DataChangeRequestTable.StateValue.WaitReprocess
+      Return state = TableTypes.DataChangeRequestTable.StateValue.NewRequest Or state = TableTypes.DataChangeRequestTable.StateValue.Failed
    End Function
 
    Public Overrides Sub Action(ByVal args As TableActionArgs)

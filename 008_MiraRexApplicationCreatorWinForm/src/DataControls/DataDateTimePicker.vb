@@ -94,11 +94,11 @@ Public Class DataDateTimePicker
             ' characters.
             CDateTimePicker.Format = DateTimePickerFormat.Custom
             Select Case myUsage
-                Case DateTimeUsage.Date
+                Case DateTimeUsage.DateOnly
                     CDateTimePicker.CustomFormat = "dd'.'MM'.'yyyy"
-                Case DateTimeUsage.Minutes
+                Case DateTimeUsage.DateAndHourMinute
                     CDateTimePicker.CustomFormat = "dd'.'MM'.'yyyy HH':'mm"
-                Case DateTimeUsage.Seconds
+                Case DateTimeUsage.DateAndTime
                     CDateTimePicker.CustomFormat = "dd'.'MM'.'yyyy HH':'mm':'ss"
             End Select
         End Set
@@ -177,7 +177,7 @@ Public Class DataDateTimePicker
             If (Value Is Nothing) OrElse (TypeOf (Value) Is DateTimeField) Then
                 myField = Value
                 If Value Is Nothing Then
-                    Usage = DateTimeUsage.Date
+                    Usage = DateTimeUsage.DateOnly
                 Else
                     Usage = myField.Usage
                 End If

@@ -21,7 +21,7 @@ Public Class FileNameFieldModeHint
 	''' </summary>
 	Public Sub New(ByVal mode As MiraRex.WinForms.Controls.FileNameBox.FileMode)
 		myMode = mode
-		If mode = MiraRex.WinForms.Controls.FileNameBox.FileMode.SaveFile Then
+		If mode = MiraRex.WinForms.Controls.FileNameBox.FileMode.Save Then
 			myCheckFileExists = False
 			myOverwritePrompt = True
 		End If

@@ -139,9 +139,9 @@ Partial Class JetDataMigrationDialog
                     Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.cSourceDatabaseName.BrowseDialogTitle = ""
         Me.cSourceDatabaseName.BrowseEnabled = True
-        Me.cSourceDatabaseName.BrowseSymbol = MiraRex.WinForms.Controls.ReferenceBox.BrowseSymbolStyle.OpenFolder
+        Me.cSourceDatabaseName.BrowseSymbol = MiraRex.WinForms.Controls.ReferenceBox.BrowseSymbolStyle.Follow
         Me.cSourceDatabaseName.BrowseVisible = True
-        Me.cSourceDatabaseName.ButtonDirection = MiraRex.WinForms.Controls.ReferenceBox.ButtonDirectionStyle.Left
+        Me.cSourceDatabaseName.ButtonDirection = MiraRex.WinForms.Controls.ReferenceBox.ButtonDirectionStyle.Horizontal
         Me.cSourceDatabaseName.CheckFileExists = True
         Me.cSourceDatabaseName.CheckPathExists = True
         Me.cSourceDatabaseName.ClearEnabled = False
@@ -151,11 +151,11 @@ Partial Class JetDataMigrationDialog
         Me.cSourceDatabaseName.Filter = "Access MDB Datenbanken|*.mdb|Access ACCDB Datenbanken|*.accdb|Alle Dateien|*.*"
         Me.cSourceDatabaseName.InitialDirectory = ""
         Me.cSourceDatabaseName.Location = New System.Drawing.Point(159, 16)
-        Me.cSourceDatabaseName.Mode = MiraRex.WinForms.Controls.FileNameBox.FileMode.Any
+        Me.cSourceDatabaseName.Mode = MiraRex.WinForms.Controls.FileNameBox.FileMode.Open
         Me.cSourceDatabaseName.Name = "cSourceDatabaseName"
         Me.cSourceDatabaseName.OverwritePrompt = True
         Me.cSourceDatabaseName.SearchEnabled = True
-        Me.cSourceDatabaseName.SearchSymbol = MiraRex.WinForms.Controls.ReferenceBox.SearchSymbolStyle.Magnifier
+        Me.cSourceDatabaseName.SearchSymbol = MiraRex.WinForms.Controls.ReferenceBox.SearchSymbolStyle.Search
         Me.cSourceDatabaseName.SearchVisible = True
         Me.cSourceDatabaseName.Size = New System.Drawing.Size(362, 24)
         Me.cSourceDatabaseName.TabIndex = 1
@@ -176,9 +176,9 @@ Partial Class JetDataMigrationDialog
                     Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.cSystemDatabaseName.BrowseDialogTitle = ""
         Me.cSystemDatabaseName.BrowseEnabled = True
-        Me.cSystemDatabaseName.BrowseSymbol = MiraRex.WinForms.Controls.ReferenceBox.BrowseSymbolStyle.OpenFolder
+        Me.cSystemDatabaseName.BrowseSymbol = MiraRex.WinForms.Controls.ReferenceBox.BrowseSymbolStyle.Follow
         Me.cSystemDatabaseName.BrowseVisible = True
-        Me.cSystemDatabaseName.ButtonDirection = MiraRex.WinForms.Controls.ReferenceBox.ButtonDirectionStyle.Left
+        Me.cSystemDatabaseName.ButtonDirection = MiraRex.WinForms.Controls.ReferenceBox.ButtonDirectionStyle.Horizontal
         Me.cSystemDatabaseName.CheckFileExists = True
         Me.cSystemDatabaseName.CheckPathExists = True
         Me.cSystemDatabaseName.ClearEnabled = False
@@ -188,11 +188,11 @@ Partial Class JetDataMigrationDialog
         Me.cSystemDatabaseName.Filter = "Systemdatenbanken|*.mdw|Alle Dateien|*.*"
         Me.cSystemDatabaseName.InitialDirectory = ""
         Me.cSystemDatabaseName.Location = New System.Drawing.Point(159, 48)
-        Me.cSystemDatabaseName.Mode = MiraRex.WinForms.Controls.FileNameBox.FileMode.Any
+        Me.cSystemDatabaseName.Mode = MiraRex.WinForms.Controls.FileNameBox.FileMode.Open
         Me.cSystemDatabaseName.Name = "cSystemDatabaseName"
         Me.cSystemDatabaseName.OverwritePrompt = True
         Me.cSystemDatabaseName.SearchEnabled = True
-        Me.cSystemDatabaseName.SearchSymbol = MiraRex.WinForms.Controls.ReferenceBox.SearchSymbolStyle.Magnifier
+        Me.cSystemDatabaseName.SearchSymbol = MiraRex.WinForms.Controls.ReferenceBox.SearchSymbolStyle.Search
         Me.cSystemDatabaseName.SearchVisible = True
         Me.cSystemDatabaseName.Size = New System.Drawing.Size(362, 24)
         Me.cSystemDatabaseName.TabIndex = 3

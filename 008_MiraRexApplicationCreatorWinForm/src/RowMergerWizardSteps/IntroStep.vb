@@ -53,18 +53,18 @@ Namespace RowMergerWizardSteps
 
       ' The source field is prefilled with the given key, while the target field starts empty for
       ' the user to choose.
-      mySourcePrimaryKeyField = New MiraRex.ApplicationCreator.FieldTypes.ReferenceField("SourcePrimaryKey", False, Table, MiraRex.ApplicationCreator.FieldTypes.ReferenceField.ReferenceType.Normal, False)
+      mySourcePrimaryKeyField = New MiraRex.ApplicationCreator.FieldTypes.ReferenceField("SourcePrimaryKey", False, Table, MiraRex.ApplicationCreator.FieldTypes.ReferenceField.ReferenceType.OneToMany, False)
       mySourcePrimaryKeyField.FriendlyName = "Ursprungs-" & Table.FriendlyName
       mySourcePrimaryKeyField.UserInterface = MiraRex.ApplicationCreator.Field.UserInterfaceOption.GridColumnsAndCriterionControl
       Data.Add(mySourcePrimaryKeyField, SourcePrimaryKey)
 
-      myTargetPrimaryKeyField = New MiraRex.ApplicationCreator.FieldTypes.ReferenceField("TargetPrimaryKey", False, Table, MiraRex.ApplicationCreator.FieldTypes.ReferenceField.ReferenceType.Normal, False)
+      myTargetPrimaryKeyField = New MiraRex.ApplicationCreator.FieldTypes.ReferenceField("TargetPrimaryKey", False, Table, MiraRex.ApplicationCreator.FieldTypes.ReferenceField.ReferenceType.OneToMany, False)
       myTargetPrimaryKeyField.FriendlyName = "Ziel-" & Table.FriendlyName
       Data.Add(myTargetPrimaryKeyField)
 
       myLogFileNameField = New MiraRex.ApplicationCreator.FieldTypes.FileNameField("LogFileName", True, "*.txt", "Textdatei")
       myLogFileNameField.FriendlyName = "Optional: Ausführliches Protokoll erzeugen"
-      myLogFileNameField.Hints.Add(New MiraRex.ApplicationCreator.WinForms.Hints.FileNameFieldModeHint(MiraRex.WinForms.Controls.FileNameBox.FileMode.FileSave))
+      myLogFileNameField.Hints.Add(New MiraRex.ApplicationCreator.WinForms.Hints.FileNameFieldModeHint(MiraRex.WinForms.Controls.FileNameBox.FileMode.Save))
       Data.Add(myLogFileNameField)
 
       mySkipSimulationField = New MiraRex.ApplicationCreator.FieldTypes.BooleanField("SkipSimulation", False)

@@ -12,7 +12,7 @@ Namespace TableActions
         ''' </summary>
         ''' <param name="table">The table this action should be associated with.</param>
         Friend Sub New(table As Table)
-            ' RequiresRow because the invoking row's primary key selects the row to open;
+            ' AllowedOnAnyAvailableRow, because the invoking row's primary key selects the row to open;
             ' WillOpenForm, because the row is opened in a form of its own.
             MyBase.New("OpenRowInSeparateForm", TableActionOptions.WillOpenForm _
               Or TableActionOptions.AllowedOnDetailForm Or TableActionOptions.AllowedOnAnyAvailableRow)
