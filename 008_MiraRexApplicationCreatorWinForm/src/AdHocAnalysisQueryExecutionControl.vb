@@ -269,11 +269,11 @@ Public Class AdHocAnalysisQueryExecutionControl
 
 								Else
 									Select Case fieldInfo.Field.Alignment
-										Case ApplicationCreator.FieldAlignment.Near
+										Case ApplicationCreator.FieldAlignment.Left
 											If .HeaderCell.Style IsNot defaultStyle Then .HeaderCell.Style = defaultStyle
 											If .DefaultCellStyle IsNot defaultStyle Then .DefaultCellStyle = defaultStyle
 
-										Case ApplicationCreator.FieldAlignment.Far
+										Case ApplicationCreator.FieldAlignment.Right
 											If .HeaderCell.Style IsNot myCenterCellStyle Then .HeaderCell.Style = myCenterCellStyle
 											If .DefaultCellStyle IsNot myRightCellStyle Then .DefaultCellStyle = myRightCellStyle
 
@@ -287,11 +287,11 @@ Public Class AdHocAnalysisQueryExecutionControl
 									OrElse fieldInfo.GroupCalculation = ApplicationCreator.AdHocAnalysis.FieldInfo.GroupCalculationType.Percent Then
 
 								Select Case fieldInfo.Field.Alignment
-									Case ApplicationCreator.FieldAlignment.Near
+									Case ApplicationCreator.FieldAlignment.Left
 										If .HeaderCell.Style IsNot defaultStyle Then .HeaderCell.Style = defaultStyle
 										If .DefaultCellStyle IsNot defaultStyle Then .DefaultCellStyle = defaultStyle
 
-									Case ApplicationCreator.FieldAlignment.Far
+									Case ApplicationCreator.FieldAlignment.Right
 										If .HeaderCell.Style IsNot myCenterCellStyle Then .HeaderCell.Style = myCenterCellStyle
 										If .DefaultCellStyle IsNot myRightCellStyle Then .DefaultCellStyle = myRightCellStyle
 

@@ -604,10 +604,10 @@ Public Class ApplicationCompleter
 		' Every branch that does not return shows its reason and falls through to the implicit
 		' False, which ends startup.
 		Select Case versionAccessor.DatabaseState
-			Case DatabaseVersionAccessor.DatabaseVersionState.NotAccessible
+			Case DatabaseVersionAccessor.DatabaseVersionState.DatabaseNotAccessible
 				DisplayNotification(dialogParent, "Die Datenbank ist nicht erreichbar " & _
 				   "oder existiert nicht, oder Sie haben keinen Zugriff darauf. Die Anwendung kann nicht gestartet werden.", ExitCode.DatabaseNotReachable)
-			Case DatabaseVersionAccessor.DatabaseVersionState.Updated
+			Case DatabaseVersionAccessor.DatabaseVersionState.DatabaseIsOlderThanApplication
 				If GetUserApproval(dialogParent, "Die Datenbank muss aktualisiert werden." & _
 				 ControlChars.NewLine & _
 				 ControlChars.NewLine & _
@@ -625,12 +625,12 @@ Public Class ApplicationCompleter
                    Else
                        DisplayNotification(dialogParent, "Ohne Aktualisierung der Datenbank kann die Anwendung nicht gestartet werden.", ExitCode.UserDeniedDatabaseUpdate)
                    End If
-               Case DatabaseVersionAccessor.DatabaseVersionState.Current
+               Case DatabaseVersionAccessor.DatabaseVersionState.DatabaseIsOK
                    ' An absent or declined /FORCEDB counts as success. Only a failed rebuild
                    ' stops startup.
                    Return (ForcedRebuildOk(versionAccessor, dialogParent) <> ForcedRebuildStatus.Failed) AndAlso _
                     PublishReportsOk(dialogParent, False)
-               Case DatabaseVersionAccessor.DatabaseVersionState.Newer
+               Case DatabaseVersionAccessor.DatabaseVersionState.DatabaseIsNewerThanApplication
                    DisplayNotification(dialogParent, "Die Datenbank liegt in einer neueren Version als diese Anwendung vor. Bitte aktualisieren Sie zunächst die Anwendung.", ExitCode.DatabaseIsNewerThanApplication)
            End Select
        End Function
@@ -916,12 +916,12 @@ Public Class ApplicationCompleter
            If parameterValues.Length <> procedure.Parameters.Count Then Throw New ArgumentException("parameterValues must contain as many elements as the procedure has parameters.")
            procedure.FillReportParameterDescription(parameterValues)
            Select Case DefaultObjects.ApplicationDescription.ReportingServicesExecutionMethod
-               Case ApplicationDescription.ReportExecutionMethod.NativeWindow
+               Case ApplicationDescription.ReportExecutionMethod.MdiChild
                    Dim report As New ReportPreviewWindow
                    report.MdiParent = MainForm
                    report.DisplayReport(procedure, parameterValues)
                    report.Show()
-               Case ApplicationDescription.ReportExecutionMethod.Browser
+               Case ApplicationDescription.ReportExecutionMethod.WebBrowser
                    Dim uriString As New StringBuilder
                    uriString.Append(DefaultObjects.ApplicationDescription.GetReportingServicesWebServiceUri.ToString)
                    uriString.Append("?"c)
@@ -1023,7 +1023,7 @@ Public Class ApplicationCompleter
                ElseIf procedure.Usage = ProcedureUsage.Report Then
                    ' With the native window method the parameter dialog closes before the report
                    ' runs, regardless of KeepDialogOpen.
-                   If DefaultObjects.ApplicationDescription.ReportingServicesExecutionMethod = ApplicationDescription.ReportExecutionMethod.NativeWindow _
+                   If DefaultObjects.ApplicationDescription.ReportingServicesExecutionMethod = ApplicationDescription.ReportExecutionMethod.MdiChild _
                     AndAlso Not parametersDialog Is Nothing Then
                        parametersDialog.Close()
                        parametersDialog = Nothing

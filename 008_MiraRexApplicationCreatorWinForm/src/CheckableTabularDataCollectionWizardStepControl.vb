@@ -335,14 +335,14 @@ Public Class CheckableTabularDataCollectionWizardStepControl
         ' The terms are joined with AND, and within each term the columns are joined with OR. So
         ' every term must appear in at least one non-bitmap column; "AB CD" matches a row with AB
         ' in one column and CD in another.
-        Dim filterExpression As New ConditionBuilder(ConditionBuilder.ConnectingOperator.AndOp)
+        Dim filterExpression As New ConditionBuilder(ConditionBuilder.ConnectingOperator.ConnectWithAnd)
 
         If filterOnlyActive Then
             filterExpression.AddExpression(Me.CheckedColumnName & "=True")
         End If
 
         For Each filterText As String In filterTexts
-            Dim cb As New ConditionBuilder(ConditionBuilder.ConnectingOperator.OrOp)
+            Dim cb As New ConditionBuilder(ConditionBuilder.ConnectingOperator.ConnectWithOr)
 
             For Each field As Field In Me.myWizardStep.ColumnFields
                 If Not TypeOf field Is BitmapAttachmentField Then

@@ -67,7 +67,7 @@ Public Class ExecuteProcedureInvocationGroupWizard
       End If
 
       myCommentsField = DirectCast(DefaultObjects.ApplicationDescription.Database.ProcedureInvocationGroupTable.CommentsField.Clone(True), StringField)
-      myCommentsField.UserInterface = Field.UserInterfaceOption.ReadOnly
+      myCommentsField.UserInterface = Field.UserInterfaceOption.VisibleReadOnly
       Data.Add(myCommentsField)
 
       myReportOptionField = New EnumerationField("ReportOption", True)
@@ -88,7 +88,7 @@ Public Class ExecuteProcedureInvocationGroupWizard
 
       myReportOrExportFolderField = New FileNameField("ReportOrExportFolder", True)
       myReportOrExportFolderField.FriendlyName = "Ordner für Dateiausgabe"
-      myReportOrExportFolderField.Hints.Add(New FileNameFieldModeHint(FileNameBox.FileMode.Folder))
+      myReportOrExportFolderField.Hints.Add(New FileNameFieldModeHint(FileNameBox.FileMode.FindFolder))
       ' The Documents folder is the default. If the path is empty, no default is set and the user
       ' must enter one.
       Dim fileFolder = Environment.GetFolderPath(Environment.SpecialFolder.Personal)
@@ -357,7 +357,7 @@ Public Class ExecuteProcedureInvocationGroupWizard
               End If
               parameters(i) = value
 
-              If parameter.Template.UserInterface = Field.UserInterfaceOption.Normal Then
+              If parameter.Template.UserInterface = Field.UserInterfaceOption.Editable Then
                 If parameterDescriptions.Length > 0 Then parameterDescriptions.Append(";"c)
                 parameterDescriptions.Append(parameter.Template.FormatValue(value))
               End If

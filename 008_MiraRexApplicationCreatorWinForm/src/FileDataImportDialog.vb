@@ -39,7 +39,7 @@ Partial Public Class FileDataImportDialog
 
         myFolderNameField = New ApplicationCreator.FieldTypes.FileNameField("StartFolderName", False)
         myFolderNameField.FriendlyName = "Ordner"
-        myFolderNameField.Hints.Add(New Hints.FileNameFieldModeHint(Global.MiraRex.WinForms.Controls.FileNameBox.FileMode.SelectDirectory))
+        myFolderNameField.Hints.Add(New Hints.FileNameFieldModeHint(Global.MiraRex.WinForms.Controls.FileNameBox.FileMode.FindFolder))
         Fields.Add(myFolderNameField, True)
 
         myIncludeSubfoldersField = New ApplicationCreator.FieldTypes.BooleanField("IncludeSubfolders", True)

@@ -368,7 +368,7 @@ Public Class FindDialog
 
         Dim top As Integer
 
-        If Not vf.IsUserField OrElse Not vf.Field.IsSearchable OrElse Not vf.Field.UseForSearching OrElse vf.Field.UserInterface = Field.UserInterfaceOption.Invisible Then Return
+        If Not vf.IsUserField OrElse Not vf.Field.IsSearchable OrElse Not vf.Field.UseForSearching OrElse vf.Field.UserInterface = Field.UserInterfaceOption.Hidden Then Return
 
         Dim isDetailReferenceField As Boolean = vf.Field Is detailReferenceField
         ' With detailReferenceOnly True, only the detail reference field is created; with False,
@@ -1127,7 +1127,7 @@ Public Class FindDialog
         Return vf.IsUserField _
           AndAlso vf.Field.DisplayInSearchResults AndAlso vf.Field.VisibleInSearchResults _
           AndAlso vf IsNot myTable.FindView.FirstViewTable.DisplayFields.Find(myTable.PrimaryKeyField) _
-          AndAlso vf.Field.UserInterface <> Field.UserInterfaceOption.Invisible
+          AndAlso vf.Field.UserInterface <> Field.UserInterfaceOption.Hidden
     End Function
 
     Private Function IsDisplayFieldFormatted(ByVal vf As ViewField) As Boolean

@@ -705,7 +705,7 @@ Partial Public Class MasterFormEditor
 
        Private Sub SetRowMarkerState()
            If HasChanges() Then
-               cRowMarker.State = RowMarker.RowMarkerState.Modified
+               cRowMarker.State = RowMarker.RowMarkerState.Edited
            Else
                cRowMarker.State = RowMarker.RowMarkerState.Saved
            End If
@@ -899,7 +899,7 @@ Partial Public Class MasterFormEditor
        ''' Any edit marks the row as modified without checking whether the value really changed.
        ''' </summary>
        Private Sub EditorDataChangedEventHandler(ByVal sender As Object, ByVal e As System.EventArgs)
-           cRowMarker.State = RowMarker.RowMarkerState.Modified
+           cRowMarker.State = RowMarker.RowMarkerState.Edited
        End Sub
        Private Sub EditorCurrentPrimaryKeyChangedEventHandler(ByVal sender As Object, ByVal e As IPositionedTableEditor.CurrentPrimaryKeyChangedEventArgs)
            RequeryDetailForms(CType(sender, TableEditor))

@@ -312,7 +312,7 @@ Public Class ProcedureDialog
         For Each fac As ControlCreatorBase In ApplicationCompleter.DefaultApplicationCompleter.ControlCreators
           ' Editable only for input or input/output parameters whose field asks for input; other
           ' controls show values read-only.
-          controlInfo = New ControlCreatorInfo(workingField, (para.Direction = ParameterDirection.Input Or para.Direction = ParameterDirection.InputOutput) And workingField.UserInterface() = Field.UserInterfaceOption.Input, False)
+          controlInfo = New ControlCreatorInfo(workingField, (para.Direction = ParameterDirection.Input Or para.Direction = ParameterDirection.InputOutput) And workingField.UserInterface() = Field.UserInterfaceOption.Editable, False)
           controlInfo.Usage = ControlUsage.UnboundDialog
           fac.CreateControl(controlInfo)
 
@@ -1047,7 +1047,7 @@ Public Class ProcedureDialog
 
         ElseIf Me.myProcedure.Usage = ProcedureUsage.Report Then
           ' special case: Reporting Services report
-          If ApplicationCreator.DefaultObjects.ApplicationDescription.ReportingServicesExecutionMethod = ApplicationDescription.ReportExecutionMethod.DirectExecution AndAlso Not isClosed Then
+          If ApplicationCreator.DefaultObjects.ApplicationDescription.ReportingServicesExecutionMethod = ApplicationDescription.ReportExecutionMethod.WebBrowser AndAlso Not isClosed Then
             MyBase.Close()
             isClosed = True
           End If

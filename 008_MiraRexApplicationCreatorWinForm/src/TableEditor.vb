@@ -143,7 +143,7 @@ Public Class TableEditor
           If Me.myEditableControlsByField.ContainsKey(.Field) Then
             DirectCast(Me.myEditableControlsByField.Item(.Field), IDataControl).NoEdit = _
                 Not (enableEdit And _
-                (.Field.UserInterface = Field.UserInterfaceOption.Edit))
+                (.Field.UserInterface = Field.UserInterfaceOption.Editable))
           End If
         End With
       Next

@@ -128,9 +128,9 @@ Public Class UndoLoggedRowChangeWizard
                             Environment.NewLine)
                     For Each logField As Field In myRowChangeLogTable.Fields
                         If Not logField.IsSystemField _
-                            AndAlso logField.UserInterface <> Field.UserInterfaceOption.NeverShownOnUI Then
+                            AndAlso logField.UserInterface <> Field.UserInterfaceOption.Hidden Then
                             Dim newField As Field = logField.Clone(logField.IsNullable)
-                            newField.UserInterface = Field.UserInterfaceOption.OnlyReadableOnUI
+                            newField.UserInterface = Field.UserInterfaceOption.VisibleReadOnly
                             Data.Add(newField,
                                      myRowChangeLogTableRow(newField.Name))
                         End If
@@ -249,10 +249,10 @@ Public Class UndoLoggedRowChangeWizard
             Else
                 For Each loggedField As Field In intro.LoggedTable.Fields
                     If Not loggedField.IsSystemField _
-                        AndAlso loggedField.UserInterface <> Field.UserInterfaceOption.NeverShownOnUI Then
+                        AndAlso loggedField.UserInterface <> Field.UserInterfaceOption.Hidden Then
                         Dim editField As Field = loggedField.Clone(loggedField.IsNullable)
                         If ReadonlyRow Then
-                            editField.UserInterface = Field.UserInterfaceOption.OnlyReadableOnUI
+                            editField.UserInterface = Field.UserInterfaceOption.VisibleReadOnly
                         End If
                         Data.Add(editField,
                                  myChangeLoggedRow(loggedField.Name))

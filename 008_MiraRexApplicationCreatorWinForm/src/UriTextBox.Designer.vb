@@ -53,7 +53,7 @@ Partial Class UriTextBox
 		'UriTextBox
 		'
 		Me.BrowseEnabled = False
-		Me.BrowseSymbol = Global.MiraRex.WinForms.Controls.ReferenceBox.BrowseSymbolStyle.Filled
+		Me.BrowseSymbol = Global.MiraRex.WinForms.Controls.ReferenceBox.BrowseSymbolStyle.Uri
 		Me.Name = "UriTextBox"
 		Me.SearchEnabled = False
 		Me.SearchVisible = False

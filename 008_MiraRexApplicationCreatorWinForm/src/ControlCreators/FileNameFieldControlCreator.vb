@@ -14,11 +14,11 @@ Namespace ControlCreators
         Inherits ControlCreatorBase
 
         ''' <summary>
-        ''' Only Load and Save get a default title; any other mode leaves the title as it is.
+        ''' Only Open and Save get a default title; any other mode leaves the title as it is.
         ''' </summary>
         Private Sub SetDefaultTitle(ByVal info As ControlCreatorInfo, ByVal fileNameBox As FileNameBox)
             Select Case fileNameBox.Mode
-                Case FileNameBox.FileMode.Load
+                Case FileNameBox.FileMode.Open
                     fileNameBox.BrowseDialogTitle = info.Field.FriendlyName & " öffnen"
                 Case FileNameBox.FileMode.Save
                     fileNameBox.BrowseDialogTitle = info.Field.FriendlyName & " speichern"

@@ -174,14 +174,14 @@ Namespace DataChangeRequests
 
                 Dim requestDescriptionField As New StringField("Request", True, 0, Integer.MaxValue)
                 requestDescriptionField.FriendlyName = "Kurzinfo"
-                requestDescriptionField.UserInterface = Field.UserInterfaceOption.InputDisabled
+                requestDescriptionField.UserInterface = Field.UserInterfaceOption.VisibleReadOnly
                 requestDescriptionField.Hints.Add(New StringFieldLayoutHint(6, True, True, True))
                 MyBase.Data.Add(requestDescriptionField, Me.myRequest.GetDescription)
 
                 Dim sourceField As StringField = DefaultObjects.ApplicationDescription.Database.DataChangeRequestTable.RemarksOrReasonField
                 Me.myRemarksOrReasonField = New StringField("RemarksOrReason", True, 0, sourceField.MaxLength)
                 Me.myRemarksOrReasonField.FriendlyName = sourceField.FriendlyName
-                Me.myRemarksOrReasonField.UserInterface = Field.UserInterfaceOption.InputDisabled
+                Me.myRemarksOrReasonField.UserInterface = Field.UserInterfaceOption.VisibleReadOnly
                 sourceField = Nothing
                 Me.myRemarksOrReasonField.Hints.Add(New StringFieldLayoutHint(2, True, False, True))
                 MyBase.Data.Add(Me.myRemarksOrReasonField, remarksOrReason)
@@ -259,7 +259,7 @@ Namespace DataChangeRequests
                     'There are values to access
                     For Each fieldRequest As FieldRequest In r.FieldRequests
                         Dim clonedField As Field = fieldRequest.Field(r.Table).Clone(fieldRequest.Field(r.Table).IsNullable)
-                        clonedField.UserInterface = Field.UserInterfaceOption.InputDisabled
+                        clonedField.UserInterface = Field.UserInterfaceOption.VisibleReadOnly
                         MyBase.Data.Add(clonedField, fieldRequest.Value)
                     Next
                 End If
@@ -343,7 +343,7 @@ Namespace DataChangeRequests
 
                 Me.myReasonForRefuse = DirectCast(DefaultObjects.ApplicationDescription.Database.DataChangeRequestTable.ReasonForStatusField.Clone(False), StringField)
                 Me.myReasonForRefuse.FriendlyName = "Grund für die Ablehnung"
-                Me.myReasonForRefuse.UserInterface = Field.UserInterfaceOption.InputEnabled
+                Me.myReasonForRefuse.UserInterface = Field.UserInterfaceOption.Editable
                 MyBase.Data.Add(Me.myReasonForRefuse)
 
                 MyBase.CanGoForward = True

@@ -60,7 +60,7 @@ Namespace DocumentFilling
             'field: Placeholders
             myPlaceholdersField = New StringField("Placeholders", True, 1, 10000000)
             myPlaceholdersField.FriendlyName = "Platzhalter"
-            myPlaceholdersField.UserInterface = Field.UserInterfaceOption.IsSubordinatedToPreviousField
+            myPlaceholdersField.UserInterface = Field.UserInterfaceOption.VisibleReadOnly
             myPlaceholdersField.Hints.Add(New StringFieldLayoutHint(10, True, False, False))
             ' Lists one placeholder per line. The text is trimmed to the field maximum of
             ' 10,000,000 characters so a very large set still fits.

@@ -63,7 +63,7 @@ Public Class LayoutTable
 
 		Dim found As Boolean
 
-		For Each fld As Field In Table.Fields.Where(Function(f) Not f.IsSystemField AndAlso f.UserInterface <> Field.UserInterfaceOption.WebDebug)
+		For Each fld As Field In Table.Fields.Where(Function(f) Not f.IsSystemField AndAlso f.UserInterface <> Field.UserInterfaceOption.Hidden)
 			If fld Is upToField Then
 				If including Then
 					AddField(fld, result)

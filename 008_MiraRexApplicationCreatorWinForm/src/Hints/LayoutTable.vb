@@ -271,7 +271,7 @@ Namespace Hints
                 Return True
             Else
                 Me.ControlCreatorInfo = New ControlCreatorInfo(field,
-                                                               Me.IsEditable AndAlso field.UserInterface = Field.UserInterfaceOption.Undefined AndAlso field.Parent IsNot Nothing, False, False)
+                                                               Me.IsEditable AndAlso field.UserInterface = Field.UserInterfaceOption.Editable AndAlso field.Parent IsNot Nothing, False, False)
                 Me.Control = ApplicationCompleter.CreateControlUsingDefaultCreators(Me.ControlCreatorInfo)
 
                 If Me.Control Is Nothing Then

@@ -63,7 +63,7 @@ Public Class KeyFieldsStep
                     Next
                 End With
             End If
-            If containsadminfields And fld.UserInterface = Field.UserInterfaceOption.None Then
+            If containsadminfields And fld.UserInterface = Field.UserInterfaceOption.Editable Then
                 Dim key As Object = sourcerow.Item(fld.Name)
                 ' Old values are added in the same order as Data, because CommitStep pairs them by
                 ' index.

@@ -55,7 +55,7 @@ Namespace RowMergerWizardSteps
       ' the user to choose.
       mySourcePrimaryKeyField = New MiraRex.ApplicationCreator.FieldTypes.ReferenceField("SourcePrimaryKey", False, Table, MiraRex.ApplicationCreator.FieldTypes.ReferenceField.ReferenceType.OneToMany, False)
       mySourcePrimaryKeyField.FriendlyName = "Ursprungs-" & Table.FriendlyName
-      mySourcePrimaryKeyField.UserInterface = MiraRex.ApplicationCreator.Field.UserInterfaceOption.GridColumnsAndCriterionControl
+      mySourcePrimaryKeyField.UserInterface = MiraRex.ApplicationCreator.Field.UserInterfaceOption.Editable
       Data.Add(mySourcePrimaryKeyField, SourcePrimaryKey)
 
       myTargetPrimaryKeyField = New MiraRex.ApplicationCreator.FieldTypes.ReferenceField("TargetPrimaryKey", False, Table, MiraRex.ApplicationCreator.FieldTypes.ReferenceField.ReferenceType.OneToMany, False)
