@@ -269,11 +269,11 @@ Public Class AdHocAnalysisQueryExecutionControl
 
 								Else
 									Select Case fieldInfo.Field.Alignment
-										Case ApplicationCreator.FieldAlignment.Near
+										Case ApplicationCreator.FieldAlignment.Left
 											If .HeaderCell.Style IsNot defaultStyle Then .HeaderCell.Style = defaultStyle
 											If .DefaultCellStyle IsNot defaultStyle Then .DefaultCellStyle = defaultStyle
 
-										Case ApplicationCreator.FieldAlignment.Far
+										Case ApplicationCreator.FieldAlignment.Right
 											If .HeaderCell.Style IsNot myCenterCellStyle Then .HeaderCell.Style = myCenterCellStyle
 											If .DefaultCellStyle IsNot myRightCellStyle Then .DefaultCellStyle = myRightCellStyle
 
@@ -287,11 +287,11 @@ Public Class AdHocAnalysisQueryExecutionControl
 									OrElse fieldInfo.GroupCalculation = ApplicationCreator.AdHocAnalysis.FieldInfo.GroupCalculationType.Percent Then
 
 								Select Case fieldInfo.Field.Alignment
-									Case ApplicationCreator.FieldAlignment.Near
+									Case ApplicationCreator.FieldAlignment.Left
 										If .HeaderCell.Style IsNot defaultStyle Then .HeaderCell.Style = defaultStyle
 										If .DefaultCellStyle IsNot defaultStyle Then .DefaultCellStyle = defaultStyle
 
-									Case ApplicationCreator.FieldAlignment.Far
+									Case ApplicationCreator.FieldAlignment.Right
 										If .HeaderCell.Style IsNot myCenterCellStyle Then .HeaderCell.Style = myCenterCellStyle
 										If .DefaultCellStyle IsNot myRightCellStyle Then .DefaultCellStyle = myRightCellStyle
 
@@ -925,14 +925,14 @@ Public Class AdHocAnalysisQueryExecutionControl
 
 					If myExecutedQuery IsNot Nothing AndAlso DisplayMaxRowsSettings Then
 						Select Case myExecutedQuery.TopClause
-							Case ApplicationCreator.AdHocAnalysis.TopClauseStyle.Rows
+							Case ApplicationCreator.AdHocAnalysis.TopClauseStyle.TopNRows
 								' For example, with a limit of 100 rows the note is added when
 								' 100 rows come back but not when 99 do. A percent limit is
 								' always noted.
 								If myQueryResult.RowCount >= myExecutedQuery.TopClauseNumber Then
 									statisticsText &= String.Format(" (die Abfrage ist auf {0:N0} Datensätze begrenzt)", myExecutedQuery.TopClauseNumber)
 								End If
-							Case ApplicationCreator.AdHocAnalysis.TopClauseStyle.Percent
+							Case ApplicationCreator.AdHocAnalysis.TopClauseStyle.TopNPercent
 								statisticsText &= String.Format(" (die Abfrage ist auf {0:N0} % der Daten begrenzt)", myExecutedQuery.TopClauseNumber)
 						End Select
 					End If

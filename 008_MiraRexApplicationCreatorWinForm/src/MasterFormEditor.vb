@@ -705,9 +705,9 @@ Partial Public Class MasterFormEditor
 
        Private Sub SetRowMarkerState()
            If HasChanges() Then
-               cRowMarker.State = RowMarker.RowMarkerState.Modified
+               cRowMarker.State = RowMarker.RowMarkerState.Edited
            Else
-               cRowMarker.State = RowMarker.RowMarkerState.None
+               cRowMarker.State = RowMarker.RowMarkerState.Saved
            End If
        End Sub
 
@@ -899,7 +899,7 @@ Partial Public Class MasterFormEditor
        ''' Any edit marks the row as modified without checking whether the value really changed.
        ''' </summary>
        Private Sub EditorDataChangedEventHandler(ByVal sender As Object, ByVal e As System.EventArgs)
-           cRowMarker.State = RowMarker.RowMarkerState.Modified
+           cRowMarker.State = RowMarker.RowMarkerState.Edited
        End Sub
        Private Sub EditorCurrentPrimaryKeyChangedEventHandler(ByVal sender As Object, ByVal e As IPositionedTableEditor.CurrentPrimaryKeyChangedEventArgs)
            RequeryDetailForms(CType(sender, TableEditor))
@@ -991,7 +991,7 @@ Partial Public Class MasterFormEditor
        Private Sub MasterFormEditorLoadPrimaryKeyEventHandler(ByVal sender As Object, ByVal e As IPositionedTableEditor.LoadPrimaryKeyEventArgs)
            If CheckUnsavedData() Then
                e.Allowed = True
-               cRowMarker.State = RowMarker.RowMarkerState.None
+               cRowMarker.State = RowMarker.RowMarkerState.Saved
            Else
                e.Allowed = False
            End If
@@ -1071,7 +1071,7 @@ Partial Public Class MasterFormEditor
                            Finally
                                Me.Cursor = Cursors.Default
                            End Try
-                           cRowMarker.State = RowMarker.RowMarkerState.None
+                           cRowMarker.State = RowMarker.RowMarkerState.Saved
                            DefaultFocus()
                            Return True
                        Else
