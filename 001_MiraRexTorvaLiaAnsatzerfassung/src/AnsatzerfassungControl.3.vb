@@ -180,7 +180,7 @@ Partial Public Class AnsatzerfassungControl
 		End Select
 	End Function
 
-	Public ReadOnly Property HasChangesNotSavedInDatabase() As Boolean Implements IDataDocument.HasChangesNotSavedInDatabase
+	Public ReadOnly Property HasChangesNotSavedInDatabase() As Boolean
 		Get
 			EndEdit()
 			Return myStore.Data.HasChanges()
