@@ -215,11 +215,11 @@ Public Interface ITableEditor
         ''' <summary>
         ''' The form that gives reasons for not deleting the row, or Nothing.
         ''' </summary>
-        Public Property ErrorForm() As WinForms.DetailForm
+        Public Property ErrorForm() As DetailForm
             Get
                 Return myErrorForm
             End Get
-            Set(ByVal value As WinForms.DetailForm)
+            Set(ByVal value As DetailForm)
                 myErrorForm = value
             End Set
         End Property

@@ -47,7 +47,7 @@ Namespace DocumentFilling
 
             Description = "Dieser Assistent kann ein vorhandenes, als " &
                "Vorlage dienendes Dokument, mit Platzhaltern des folgenden Datensatzes ausfüllen:" & Environment.NewLine & Environment.NewLine &
-               collectDataStep.Table.FriendlyName & ": " & collectDataStep.Table.RowDescription(Parent.GetCast(Of IUnitTestTransacted).UnitTestTransaction, collectDataStep.PrimaryKey) & Environment.NewLine & Environment.NewLine &
+               collectDataStep.Table.FriendlyName & ": " & collectDataStep.Table.RowDescription(UnitTestTransaction, collectDataStep.PrimaryKey) & Environment.NewLine & Environment.NewLine &
                "Bitte wählen Sie das als Vorlage dienende Dokument (welches selbst nicht verändert " &
                "wird): " & Environment.NewLine & providerNames & Environment.NewLine & Environment.NewLine &
                "Im Dokument werden Platzhalter in der Form {Platzhaltername} durch die unten angezeigten Inhalte ersetzt."

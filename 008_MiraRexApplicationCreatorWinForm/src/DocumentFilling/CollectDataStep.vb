@@ -194,7 +194,7 @@ Namespace DocumentFilling
                         FillChildAndParentPlaceholders(detailTable, childPrimaryKey, prefixForDetailRowReferences, visitedPrimaryKeysByTable, False)
 
                         ' Example: detail table "Pos" with row description "A" gives "Pos_[A]_".
-                        Dim prefixForDetailRowValues As String = additionalPrefix & "[" & detailTable.RowDescription(Parent.GetCast(Of IUnitTestTransacted).UnitTestTransaction, childPrimaryKey, detailReferences) & "]_"
+                        Dim prefixForDetailRowValues As String = additionalPrefix & "[" & detailTable.RowDescription(UnitTestTransaction, childPrimaryKey, detailReferences) & "]_"
                         ' Only the top level marks rows in the shared dictionary. Deeper levels
                         ' use fresh dictionaries, so a master row can repeat under each child.
                         If markRowsAsVisited Then
