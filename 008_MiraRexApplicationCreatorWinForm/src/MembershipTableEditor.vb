@@ -330,7 +330,7 @@ Public Class MembershipTableEditor
 #End Region
 
 #Region "IReferenceControl"
-    Public ReadOnly Property MasterTable() As Table
+    Public ReadOnly Property MasterTable() As Table Implements IReferenceControl.MasterTable
         Get
             Return myDataSourceField.MasterTable
         End Get

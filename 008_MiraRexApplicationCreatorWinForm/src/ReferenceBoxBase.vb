@@ -152,7 +152,7 @@ Public Class ReferenceBoxBase
 #End Region
 
 #Region "Property: MasterTable"
-    Public ReadOnly Property MasterTable() As Table
+    Public ReadOnly Property MasterTable() As Table Implements IReferenceControl.MasterTable
         Get
             Return myField.MasterTable
         End Get
