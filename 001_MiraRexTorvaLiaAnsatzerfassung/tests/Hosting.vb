@@ -1,0 +1,83 @@
+Imports System.IO
+Imports Xunit
+
+' The controls share one display and one message loop, so the tests run one after another.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>Opens a planning file as the offline client's MainForm does.</summary>
+Friend Module Hosting
+
+    ''' <summary>A copy of the sample planning file, so that a test may save into it.</summary>
+    Function CopyOfSample() As String
+        Dim fileName As String = Path.Combine(Path.GetTempPath(), "Ansatzerfassung" & Guid.NewGuid().ToString("N") & ".SFBPO")
+        File.Copy(SampleFile.SamplePath, fileName)
+        Return fileName
+    End Function
+
+    Function Open(ByVal fileName As String) As AnsatzerfassungControl
+        Dim form As New Form With {.Size = New Size(1200, 800), .Text = "Ansatzerfassung"}
+        Dim erfassung As New AnsatzerfassungControl
+        erfassung.ReconnectToDatabaseVisible = False
+        erfassung.EditCommentsVisible = True
+        erfassung.BrowseHaushaltsstelleVisible = False
+        erfassung.Dock = DockStyle.Fill
+        erfassung.Store = New Store(fileName)
+        form.Controls.Add(erfassung)
+        form.Show()
+        Application.DoEvents()
+        Return erfassung
+    End Function
+
+    Sub Close(ByVal erfassung As AnsatzerfassungControl)
+        Dim form As Form = erfassung.ParentForm
+        form.Close()
+        form.Dispose()
+    End Sub
+
+    Function Find(Of T As Control)(ByVal parent As Control, ByVal name As String) As T
+        Return DirectCast(parent.Controls.Find(name, True)(0), T)
+    End Function
+
+    ''' <summary>The rows the grid shows.</summary>
+    Function Shown(ByVal erfassung As AnsatzerfassungControl) As List(Of AnsatzerfassungDataSet.AnsatzerfassungSelectRow)
+        Return Find(Of DataGridView)(erfassung, "cMainGrid").Rows.Cast(Of DataGridViewRow)().
+            Select(Function(r) DirectCast(DirectCast(r.DataBoundItem, DataRowView).Row, AnsatzerfassungDataSet.AnsatzerfassungSelectRow)).ToList()
+    End Function
+
+    Function Row(ByVal erfassung As AnsatzerfassungControl, ByVal nummer As String) As AnsatzerfassungDataSet.AnsatzerfassungSelectRow
+        Return erfassung.Store.Data.AnsatzerfassungSelect.Single(Function(r) r.HaushaltsstelleNummer = nummer)
+    End Function
+
+    ''' <summary>Makes the grid row of a Haushaltsstelle current, as a click on it does.</summary>
+    Sub MakeCurrent(ByVal erfassung As AnsatzerfassungControl, ByVal nummer As String, Optional ByVal column As String = "Ansatz2")
+        Dim grid As DataGridView = Find(Of DataGridView)(erfassung, "cMainGrid")
+        Dim index As Integer = Shown(erfassung).FindIndex(Function(r) r.HaushaltsstelleNummer = nummer)
+        grid.CurrentCell = grid.Rows(index).Cells(column)
+        Application.DoEvents()
+    End Sub
+
+    ''' <summary>A value of the totals grid: row 0 the current Haushaltsstelle, 1 income, 2 spending, 3 balance.</summary>
+    Function Total(ByVal erfassung As AnsatzerfassungControl, ByVal rowIndex As Integer, ByVal column As String) As Decimal
+        Dim grid As DataGridView = Find(Of DataGridView)(erfassung, "cTotalsGrid")
+        Return CDec(DirectCast(grid.Rows(rowIndex).DataBoundItem, DataRowView)(column))
+    End Function
+
+    ''' <summary>
+    ''' Answers the next modal window (a message box, the print preview, a wizard) once it shows:
+    ''' answer gets the form and closes it.
+    ''' </summary>
+    Sub AnswerNextDialog(ByVal answer As Action(Of Form))
+        Dim timer As New Timer With {.Interval = 50}
+        Dim known As Form() = Application.OpenForms.Cast(Of Form)().ToArray()
+        AddHandler timer.Tick, Sub()
+                                   Dim dialog As Form = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) Not known.Contains(f) AndAlso f.Visible)
+                                   If dialog IsNot Nothing Then
+                                       timer.Stop()
+                                       timer.Dispose()
+                                       answer(dialog)
+                                   End If
+                               End Sub
+        timer.Start()
+    End Sub
+
+End Module
