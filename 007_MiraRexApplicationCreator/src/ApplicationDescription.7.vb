@@ -169,7 +169,7 @@ Partial Public Class ApplicationDescription
          DiagramFileName = DiagramFileName & ".gif"
          ' The bitmap is disposed once it has been saved.
          Using GifImage = CD.ToBitmap()
-            GifImage.Save(IO.Path.Combine(folderName & "\Content", DiagramFileName), System.Drawing.Imaging.ImageFormat.Gif)
+            GifImage.Save(IO.Path.Combine(folderName, "Content", DiagramFileName), System.Drawing.Imaging.ImageFormat.Gif)
          End Using
          CD.Document(doc, "DatabaseDiagram" & diagramFileNameSuffix, heading, "DatabaseDiagramMap" & diagramFileNameSuffix, DiagramFileName, "./content/")
          ' Document has already run, so the placeholder text follows whatever it wrote.

@@ -1,12 +1,17 @@
 Imports MiraRex.ApplicationCreator.FieldTypes
 
+' The descriptions share DefaultObjects, which a program sets once at its start: the tests run one at a time.
+<Assembly: Xunit.CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' A small application description shared by the tests: customers, orders referencing them, a view,
 ''' a procedure, two roles and their permissions.
 ''' </summary>
 Public Module SampleDescription
 
+  ''' <summary>Each call starts like a program: DefaultObjects is cleared, and the new description becomes its default.</summary>
   Public Function Create() As ApplicationDescription
+    DefaultObjects.Reset()
     Dim application As New ApplicationDescription("SampleShop")
     application.Database = New DatabaseDefinition("SampleShopDb")
     Dim clerk As Role = application.Roles.Add("Clerk", "Sales clerk")

@@ -18,6 +18,7 @@ Namespace VBCoding
                     code.Intro("Public Class " & t.Name)
                     For Each f As Field In t.Fields
                         code.Indent()
+                        code.Append("Public ")
                         code.Append(f.Name)
                         code.Append(" As ")
                         code.Append(f.VbTypeName)
