@@ -828,7 +828,7 @@ Namespace SqlServer
                         AppendPermission(first, rolePermission.PermissionSet, Operations.InsertIntoFirstTable, "INSERT")
                         AppendPermission(first, rolePermission.PermissionSet, Operations.UpdateFirstTable, "UPDATE")
                         AppendPermission(first, rolePermission.PermissionSet, Operations.DeleteFromFirstTable, "DELETE")
-                        Line(" TO " & rolePermission.Role.Name & ";")
+                        Line(" ON " & SqlScriptCreator.GetStoredProcedureName(proc) & " TO " & rolePermission.Role.Name & ";")
                     End If
                 Next
             Else
