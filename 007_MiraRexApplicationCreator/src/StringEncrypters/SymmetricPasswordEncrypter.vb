@@ -29,7 +29,7 @@ Namespace StringEncrypters
                 'too long password:
                 Size = sizes.MaxSize \ 8
             Else
-                Size = Bytes.Length \ (sizes.SkipSize \ 8) * (sizes.SkipSize \ 8)
+                Size = (Bytes.Length \ (sizes.SkipSize \ 8)) * (sizes.SkipSize \ 8)
             End If
             If Size * 8 < sizes.MinSize Then Throw New ArgumentException("password is too short.", "password")
             Dim adjusted_password(Size - 1) As Byte

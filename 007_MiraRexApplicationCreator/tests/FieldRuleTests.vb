@@ -1,0 +1,133 @@
+Imports MiraRex.ApplicationCreator.FieldTypes
+Imports MiraRex.ApplicationCreator.RowBasedBusinessRuleTypes
+Imports MiraRex.ApplicationCreator.RowValidatorTypes
+Imports MiraRex.ApplicationCreator.SqlServer
+Imports MiraRex.ApplicationCreator.StringEncrypters
+Imports MiraRex.ApplicationCreator.UpdateActions
+Imports Xunit
+
+''' <summary>
+''' Field types, rules and validators at work in a DataAccessor row, as the data forms use it
+''' (a SqlFactory that is never opened: no row is loaded or saved).
+''' </summary>
+Public Class FieldRuleTests
+
+  Private Shared Function ContactAccessor() As DataAccessor
+    Dim contact As Table = New DatabaseDefinition("RuleDb").Tables.Add("Contact")
+    contact.Fields.Add(New StringField("ContactName", False, 1, 80)).CreateIndex(True, True).SetRowDescribing()
+    contact.Fields.Add(New IbanBankingField(True))
+    contact.Fields.Add(New BicBankingField(True))
+    contact.Fields.Add(New EmailField(True))
+    contact.Fields.Add(New PhoneNumberField("Phone", True, 1, 30))
+    contact.Fields.Add(New MonthField("Month", True))
+    contact.Fields.Add(New HourField("Hour", True))
+    contact.Fields.Add(New DayOfWeekField("Weekday", True))
+    contact.Fields.Add(New EncryptedStringField("Secret", True, 4, 20, New SymmetricPasswordEncrypter("sixteen byte key")))
+    contact.Fields.Add(New DateTimeField("ValidFrom", True))
+    contact.Fields.Add(New DateTimeField("ValidTo", True))
+    contact.AddEditView()
+    Return New DataAccessor(New SqlFactory(New ConstantConnectionStringGetter("Data Source=localhost")), contact.EditView)
+  End Function
+
+  Private Shared Function RowWith(accessor As DataAccessor, column As String, value As Object) As DataRow
+    Dim row As DataRow = accessor.AddNewRow()
+    row("ContactName") = "Muster"
+    row(column) = value
+    Return row
+  End Function
+
+  <Theory>
+  <InlineData("Iban", "DE89 3704 0044 0532 0130 00", True)>
+  <InlineData("Iban", "1234 5678 9012 3456 7890 12", False)>
+  <InlineData("Bic", "COBADEFFXXX", True)>
+  <InlineData("Bic", "COBA1234", False)>
+  Public Sub BankingFieldsValidateIbanAndBicOnEntry(column As String, value As String, valid As Boolean)
+    Dim row As DataRow = RowWith(ContactAccessor(), column, value)
+    Assert.Equal(valid, row.GetColumnError(column).Length = 0)
+  End Sub
+
+  <Theory>
+  <InlineData("EMail", "Max Muster <max@example.com>", "max@example.com", True)>
+  <InlineData("EMail", "no address", "no address", False)>
+  <InlineData("Phone", "+49 (0)30 1234567", "+49 30 1234567", True)>
+  Public Sub EmailAndPhoneNumberRulesParseTheEnteredText(column As String, entered As String, stored As String, valid As Boolean)
+    Dim row As DataRow = RowWith(ContactAccessor(), column, entered)
+    Assert.Equal(stored, row(column))
+    Assert.Equal(valid, row.GetColumnError(column).Length = 0)
+  End Sub
+
+  <Theory>
+  <InlineData("Month", 3, "03", True)>
+  <InlineData("Month", 13, "13", False)>
+  <InlineData("Hour", 24, "24", False)>
+  <InlineData("Weekday", 1, "Montag", True)>
+  <InlineData("Weekday", 7, "", False)>
+  Public Sub DatePartAndEnumerationFieldsFormatAndCheckTheirRange(column As String, value As Integer, formatted As String, valid As Boolean)
+    Dim accessor As DataAccessor = ContactAccessor()
+    Dim row As DataRow = RowWith(accessor, column, value)
+    Assert.Equal(valid, row.GetColumnError(column).Length = 0)
+    If valid Then Assert.Equal(formatted, accessor.Table.Fields(column).FormatValue(row(column)))
+  End Sub
+
+  <Fact>
+  Public Sub EncryptedStringIsStoredEncryptedAndReadBackDecrypted()
+    Dim accessor As DataAccessor = ContactAccessor()
+    Dim secret As EncryptedStringField = DirectCast(accessor.Table.Fields("Secret"), EncryptedStringField)
+    Dim row As DataRow = RowWith(accessor, "Secret", secret.ConvertToPoor("Geheim 42"))
+    Assert.NotEqual("Geheim 42", row("Secret"))
+    Assert.Equal("", row.GetColumnError("Secret"))
+    Assert.Equal("Geheim 42", secret.ConvertToRich(CStr(row("Secret"))))
+    secret.FormatDecrypted = True
+    Assert.Equal("Geheim 42", secret.FormatValue(row("Secret")))
+    row("Secret") = secret.Encrypt("abc")
+    Assert.Contains("zwischen 4 und 20 Zeichen", row.GetColumnError("Secret"))
+  End Sub
+
+  <Fact>
+  Public Sub RowValidatorsReportTheFirstFailingRule()
+    Dim accessor As DataAccessor = ContactAccessor()
+    Dim table As Table = accessor.Table
+    table.RowValidators.Add(New CheckIbanBankingField(RowValidatorAction.Abort, DirectCast(table.Fields("Iban"), IbanBankingField)))
+    table.RowValidators.Add(New DateTimeSmallerRowValidator(RowValidatorAction.Abort, DirectCast(table.Fields("ValidFrom"), DateTimeField), DirectCast(table.Fields("ValidTo"), DateTimeField)))
+    Dim row As DataRow = RowWith(accessor, "Iban", "DE89 3704 0044 0532 0130 00")
+    row("ValidFrom") = #2024-01-02#
+    row("ValidTo") = #2024-01-01#
+    Assert.Equal(DataCheckResult.ErrorInData, accessor.CheckRowDataIsValid(row, True, Nothing))
+    Assert.Equal("", row.GetColumnError("Iban"))
+    Assert.NotEqual("", row.GetColumnError("ValidFrom") & row.GetColumnError("ValidTo"))
+
+    row("ValidTo") = #2024-02-01#
+    row("Iban") = "DE88 3704 0044 0532 0130 00"
+    Assert.Equal(DataCheckResult.ErrorInData, accessor.CheckRowDataIsValid(row, True, Nothing))
+    Assert.Equal("Diese IBAN konnte nicht erfolgreich überprüft werden.", row.GetColumnError("Iban"))
+    row("Iban") = DBNull.Value
+    Assert.Equal(DataCheckResult.OK, accessor.CheckRowDataIsValid(row, True, Nothing))
+  End Sub
+
+  <Fact>
+  Public Sub RowBasedRuleFillsAnEmptyFieldOfTheRowsToSave()
+    Dim accessor As DataAccessor = ContactAccessor()
+    Dim table As Table = accessor.Table
+    Dim rule As New CopyFieldIntoEmptyField(table.Fields("ValidFrom"), table.Fields("ValidTo"))
+    table.RowBasedBusinessRules.Add(rule)
+    RowWith(accessor, "ValidFrom", #2024-03-01#)
+    RowWith(accessor, "ValidTo", #2024-04-01#)("ValidFrom") = #2024-03-15#
+    Dim changes As DataSet = accessor.Data.GetChanges()
+    rule.InterceptBeforeSave(New RowBasedBusinessRuleBase.InterceptionArgs(accessor, table, changes, New ReadOnlyRowCache(accessor.DbFactory)))
+    Assert.Equal(#2024-03-01#, changes.Tables(0).Rows(0)("ValidTo"))
+    Assert.Equal(#2024-04-01#, changes.Tables(0).Rows(1)("ValidTo"))
+  End Sub
+
+  <Fact>
+  Public Sub UpdateActionsWriteTheirSqlServerStatements()
+    Dim customer As Table = SampleDescription.Create().Database.Tables("Customer")
+    Dim rename As String = New RenameField(customer.Fields("Email"), "MailAddress").SqlServerUpdateStatement
+    Assert.StartsWith("ALTER TABLE dbo.Customer DROP CONSTRAINT CK_Customer_Email;", rename)
+    Assert.Contains("EXECUTE sp_rename 'dbo.Customer.Email', 'MailAddress', 'COLUMN';", rename)
+    Assert.Contains("ADD CONSTRAINT CK_Customer_MailAddress CHECK (", rename)
+    Assert.Contains("MailAddress LIKE '_%@_%._%'", rename)
+    Dim widen As String = New ChangeStringFieldMaxLength(DirectCast(customer.Fields("CustomerName"), StringField), 120).SqlServerUpdateStatement
+    Assert.Contains("ALTER TABLE dbo.Customer ALTER COLUMN CustomerName NVARCHAR(120) NOT NULL;", widen)
+  End Sub
+
+End Class
