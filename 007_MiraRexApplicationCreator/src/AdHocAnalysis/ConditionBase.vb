@@ -56,6 +56,7 @@ Public MustInherit Class ConditionBase
     End Sub
     <NonSerialized()> _
     Private myParent As FieldInfo
+    <XmlIgnore()> _
     Public Property Parent() As FieldInfo Implements IParented(Of FieldInfo).Parent
         Get
             Return myParent

@@ -837,7 +837,7 @@ Namespace AdHocAnalysis
     ''' Only fields of the parent table's supplement field views are searched. The first reference
     ''' field with the name decides the result.
     ''' </summary>
-    Default Public ReadOnly Property ItemBySupplementalReferenceFieldName(ByVal supplementalReferenceFieldName As String) As ReferenceNodeBase
+    Public ReadOnly Property ItemBySupplementalReferenceFieldName(ByVal supplementalReferenceFieldName As String) As ReferenceNodeBase
       Get
         For Each svw As SupplementFieldView In Me.Parent.Table.SupplementFieldViews
           For Each fld As Field In svw.ResultFields

@@ -294,6 +294,7 @@ Namespace AdHocAnalysis
 			RaiseEvent ParentChanged(Me, e)
 		End Sub
 
+		<XmlIgnore()> _
 		Public Property Parent() As TableNodeBase Implements IParented(Of TableNodeBase).Parent
 			Get
 				Return Me.myParent

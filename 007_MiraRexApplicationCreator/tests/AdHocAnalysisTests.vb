@@ -1,0 +1,81 @@
+Imports MiraRex.ApplicationCreator.AdHocAnalysis
+Imports MiraRex.ApplicationCreator.SqlServer
+Imports Xunit
+
+Public Class AdHocAnalysisTests
+
+  ''' <summary>
+  ''' Orders of customer "Muster" from the first of the month (calculated at run time), the name asked
+  ''' for at run time where the caller wants it, largest amount first.
+  ''' </summary>
+  Private Shared Function OrdersQuery(askForCustomerName As Boolean) As QueryDefinition
+    Dim application As ApplicationDescription = SampleDescription.Create()
+    application.Check()
+    DefaultObjects.ApplicationDescription = application
+    DefaultObjects.DBFactory = New SqlFactory(New ConstantConnectionStringGetter("Data Source=localhost"))
+    Dim order As Table = application.Database.Tables("SalesOrder")
+    Dim query As New QueryDefinition(order)
+    query.EnsureFieldInfo(order.Fields("OrderNumber"), False).DisplayValue = True
+    query.EnsureFieldInfo(order.Fields("Amount"), False).SortDirection = FieldInfo.SortDirectionType.Descending
+
+    Dim fromDate As New RangeCondition()
+    query.EnsureFieldInfo(order.Fields("OrderDate"), False).Conditions.Add(fromDate)
+    Dim firstOfMonth As New DateRuntimeParameterCalculator(#2024-05-17#) With {.StartPoint = DateRuntimeParameterCalculatorStartPoint.FirstInMonth}
+    fromDate.RuntimeParameterDefinitions.Add(New RuntimeParameterDefinition() With {.InputFieldName = fromDate.FromInputField.Name, .Calculator = firstOfMonth})
+
+    Dim name As New EqualsCondition("Muster")
+    query.EnsureFieldInfo(application.Database.Tables("Customer").Fields("CustomerName"), False).Conditions.Add(name)
+    If askForCustomerName Then name.RuntimeParameterDefinitions.Add(New RuntimeParameterDefinition() With {.InputFieldName = name.InputField.Name, .QueryAtRuntime = True})
+    Return query
+  End Function
+
+  <Fact>
+  Public Sub QueryDefinitionWritesItsSelectStatement()
+    Assert.Equal("SELECT T0.SalesOrderOrderNumber AS [SalesOrder.OrderNumber], T0.SalesOrderAmount AS [SalesOrder.Amount] " &
+                 "FROM dbo.SalesOrderFind AS T0 INNER JOIN dbo.CustomerFind AS T1 ON T1.ID = T0.SalesOrderCustomer " &
+                 "WHERE ((T0.SalesOrderOrderDate >= CONVERT(DATETIME, '2024-05-01 00:00:00', 121))) AND ((T1.CustomerName = N'Muster')) " &
+                 "ORDER BY T0.SalesOrderAmount DESC",
+                 OrdersQuery(False).GetSqlStatement(SqlStatementStyles.UseLiteralValuesForParameters))
+  End Sub
+
+  <Fact>
+  Public Sub RuntimeParametersAreAskedForAndPassedAsCommandParameters()
+    Dim query As QueryDefinition = OrdersQuery(True)
+    Dim asked As Integer
+    AddHandler query.QueryRuntimeParameterValues,
+      Sub(sender, e)
+        asked = e.RuntimeParameterValues.Count
+        e.RuntimeParameterValues(0).Value = "Beispiel"
+      End Sub
+    Using command As New SqlClient.SqlCommand()
+      query.FillCommand(command, SqlStatementStyles.None)
+      Assert.Equal(1, asked)
+      Assert.Contains("WHERE ((T0.SalesOrderOrderDate >= @P0)) AND ((T1.CustomerName = @P1))", command.CommandText)
+      Assert.Equal(#2024-05-01#, command.Parameters("P0").Value)
+      Assert.Equal("Beispiel", command.Parameters("P1").Value)
+    End Using
+
+    query.ResetActualParameters()
+    AddHandler query.QueryRuntimeParameterValues, Sub(sender, e) e.Cancel = True
+    Assert.Equal("", query.GetSqlStatement(SqlStatementStyles.None))
+  End Sub
+
+  <Theory>
+  <InlineData(DateRuntimeParameterCalculatorStartPoint.Day, -1, "2024-05-17")>
+  <InlineData(DateRuntimeParameterCalculatorStartPoint.FirstInQuarter, DayOfWeek.Wednesday, "2024-04-03")>
+  <InlineData(DateRuntimeParameterCalculatorStartPoint.LastInMonth, DayOfWeek.Thursday, "2024-05-30")>
+  <InlineData(DateRuntimeParameterCalculatorStartPoint.LastInTwoYearPeriod, -1, "2025-12-31")>
+  Public Sub DateCalculatorFindsThePeriodBoundaryAndWeekday(startPoint As DateRuntimeParameterCalculatorStartPoint, weekday As Integer, expected As String)
+    Dim calculator As New DateRuntimeParameterCalculator(#2024-05-17#) With {.StartPoint = startPoint}
+    If weekday >= 0 Then calculator.OnlyThisDayOfWeek = CType(weekday, DayOfWeek)
+    Assert.Equal(Date.Parse(expected), calculator.Calculate())
+  End Sub
+
+  <Theory>
+  <InlineData(IntegerRuntimeParameterCalculatorStartPoint.CurrentYearMonthInYYYYDDFormat, 1, 202406)>
+  <InlineData(IntegerRuntimeParameterCalculatorStartPoint.CurrentStartOfQuarterMonth, 0, 4)>
+  Public Sub IntegerCalculatorDerivesNumbersFromTheDate(startPoint As IntegerRuntimeParameterCalculatorStartPoint, offset As Integer, expected As Integer)
+    Assert.Equal(expected, New IntegerRuntimeParameterCalculator(#2024-05-17#) With {.StartPoint = startPoint, .Offset = offset}.Calculate())
+  End Sub
+
+End Class
