@@ -12,7 +12,7 @@ Imports Xunit
 ''' </summary>
 Public Class FieldRuleTests
 
-  Private Shared Function ContactAccessor() As DataAccessor
+  Friend Shared Function ContactAccessor() As DataAccessor
     Dim contact As Table = New DatabaseDefinition("RuleDb").Tables.Add("Contact")
     contact.Fields.Add(New StringField("ContactName", False, 1, 80)).CreateIndex(True, True).SetRowDescribing()
     contact.Fields.Add(New IbanBankingField(True))
