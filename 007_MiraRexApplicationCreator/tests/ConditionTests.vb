@@ -30,20 +30,19 @@ Public Class ConditionTests
   End Sub
 
   <Fact>
-  Public Sub LogicalExpressionsAndConditionBuilderCombineConditions()
-    Dim customer As Table = CustomerTable()
-    Dim active As New BooleanFieldHasValueExpression(DirectCast(customer.Fields("IsActive"), BooleanField), True)
-    Dim either As New OrExpression(active, New NotExpression(New IsNullExpression(New FieldTerm(customer.Fields("CustomerName")))))
-    Dim both As New AndExpression(either, New CurrentUserIsInRoleExpression(New Role("Clerk")))
-    Assert.Equal("(((dbo.Customer.IsActive = 1) OR NOT((dbo.Customer.CustomerName IS NULL))) AND (IS_MEMBER('Clerk') = 1))",
-                 both.GetSqlServerCondition(NativeArgs))
+  Public Sub RestrictionTextBuildsLogicalSqlAndConditionBuilderJoinsConditions()
+    DefaultObjects.ApplicationDescription = SampleDescription.Create()
+    Dim restriction As New RowRestrictionBuilder("AND(OR(ISTRUE(Customer.IsActive), NOT(ISNULL(Customer.Email))), ROLE(Clerk), ISSTRING(Customer.CustomerName, 'Muster'))")
+    Dim sql As String = restriction.GetSqlServerCondition(NativeArgs)
+    Assert.Equal("(((dbo.Customer.IsActive = 1) OR NOT((dbo.Customer.Email IS NULL))) AND (IS_MEMBER('Clerk') = 1) AND (dbo.Customer.CustomerName = N'Muster'))", sql)
+    Assert.Throws(Of ArgumentException)(Sub() Call New RowRestrictionBuilder("ISTRUE(Customer.Missing)", True).Check())
 
     Dim builder As New ConditionBuilder(ConditionBuilder.ConnectingOperator.ConnectWithOr)
     builder.AddExpression("a=1 AND b=2")
     Assert.Equal("a=1 AND b=2", builder.ToString())
     builder.AddExpression(String.Empty)
-    builder.AddExpression(active.GetSqlServerCondition(NativeArgs))
-    Assert.Equal("(a=1 AND b=2) OR ((dbo.Customer.IsActive = 1))", builder.ToString())
+    builder.AddExpression(sql)
+    Assert.Equal("(a=1 AND b=2) OR (" & sql & ")", builder.ToString())
   End Sub
 
 End Class
