@@ -84,6 +84,11 @@ Namespace DataOverview
     ''' </summary>
     Function QueryYesNoCancelMessage(ByVal message As String) As YesNoCancelValue
 
+    ''' <summary>
+    ''' Reloads the reference data shown in the filter fields.
+    ''' </summary>
+    Sub ReloadReferenceData()
+
   End Interface
 
 End Namespace
