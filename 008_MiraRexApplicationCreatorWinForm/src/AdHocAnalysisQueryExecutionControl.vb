@@ -269,11 +269,11 @@ Public Class AdHocAnalysisQueryExecutionControl
 
 								Else
 									Select Case fieldInfo.Field.Alignment
-										Case ApplicationCreator.FieldAlignment.Near
+										Case ApplicationCreator.FieldAlignment.Left
 											If .HeaderCell.Style IsNot defaultStyle Then .HeaderCell.Style = defaultStyle
 											If .DefaultCellStyle IsNot defaultStyle Then .DefaultCellStyle = defaultStyle
 
-										Case ApplicationCreator.FieldAlignment.Far
+										Case ApplicationCreator.FieldAlignment.Right
 											If .HeaderCell.Style IsNot myCenterCellStyle Then .HeaderCell.Style = myCenterCellStyle
 											If .DefaultCellStyle IsNot myRightCellStyle Then .DefaultCellStyle = myRightCellStyle
 
@@ -287,11 +287,11 @@ Public Class AdHocAnalysisQueryExecutionControl
 									OrElse fieldInfo.GroupCalculation = ApplicationCreator.AdHocAnalysis.FieldInfo.GroupCalculationType.Percent Then
 
 								Select Case fieldInfo.Field.Alignment
-									Case ApplicationCreator.FieldAlignment.Near
+									Case ApplicationCreator.FieldAlignment.Left
 										If .HeaderCell.Style IsNot defaultStyle Then .HeaderCell.Style = defaultStyle
 										If .DefaultCellStyle IsNot defaultStyle Then .DefaultCellStyle = defaultStyle
 
-									Case ApplicationCreator.FieldAlignment.Far
+									Case ApplicationCreator.FieldAlignment.Right
 										If .HeaderCell.Style IsNot myCenterCellStyle Then .HeaderCell.Style = myCenterCellStyle
 										If .DefaultCellStyle IsNot myRightCellStyle Then .DefaultCellStyle = myRightCellStyle
 
@@ -513,7 +513,7 @@ Public Class AdHocAnalysisQueryExecutionControl
 				' Only actions flagged for silent execution that MayOffer for this record are
 				' listed. CanOffer only decides whether the item is enabled.
 				Dim tblActions As List(Of TableActionBase) = (From action As TableActionBase In table.TableActions Where _
-					action.AreOptionsSet(TableActionOptions.SilentExecution) AndAlso action.MayOffer(actionArgs)).ToList
+					action.AreOptionsSet(TableActionOptions.AllowedWithoutForm) AndAlso action.MayOffer(actionArgs)).ToList
 				' The menu is shown only when it has at least one entry, but its items were
 				' cleared either way.
 				If (EnableBrowsing = True AndAlso table.MasterForm IsNot Nothing) OrElse tblActions.Count > 0 Then
@@ -531,12 +531,12 @@ Public Class AdHocAnalysisQueryExecutionControl
 						For Each action As TableActionBase In tblActions
 							Dim item As ToolStripItem = Me.CContextMenuStrip.Items.Add( _
 								action.FriendlyName & _
-								CStr(If(action.AreOptionsSet(TableActionOptions.ConfirmationRequired), "...", String.Empty)), _
+								CStr(If(action.AreOptionsSet(TableActionOptions.AskBeforeInvocation), "...", String.Empty)), _
 								Nothing, _
 								Sub()
-									' Actions flagged ConfirmationRequired get an ellipsis in
+									' Actions flagged AskBeforeInvocation get an ellipsis in
 									' their caption and ask before running.
-									If action.AreOptionsSet(TableActionOptions.ConfirmationRequired) = False _
+									If action.AreOptionsSet(TableActionOptions.AskBeforeInvocation) = False _
 											OrElse MessageBox.Show(Me, action.FriendlyName + " ausführen?", Me.Text, _
 											MessageBoxButtons.OKCancel, MessageBoxIcon.Question) = DialogResult.OK Then
 
@@ -925,14 +925,14 @@ Public Class AdHocAnalysisQueryExecutionControl
 
 					If myExecutedQuery IsNot Nothing AndAlso DisplayMaxRowsSettings Then
 						Select Case myExecutedQuery.TopClause
-							Case ApplicationCreator.AdHocAnalysis.TopClauseStyle.Rows
+							Case ApplicationCreator.AdHocAnalysis.TopClauseStyle.TopNRows
 								' For example, with a limit of 100 rows the note is added when
 								' 100 rows come back but not when 99 do. A percent limit is
 								' always noted.
 								If myQueryResult.RowCount >= myExecutedQuery.TopClauseNumber Then
 									statisticsText &= String.Format(" (die Abfrage ist auf {0:N0} Datensätze begrenzt)", myExecutedQuery.TopClauseNumber)
 								End If
-							Case ApplicationCreator.AdHocAnalysis.TopClauseStyle.Percent
+							Case ApplicationCreator.AdHocAnalysis.TopClauseStyle.TopNPercent
 								statisticsText &= String.Format(" (die Abfrage ist auf {0:N0} % der Daten begrenzt)", myExecutedQuery.TopClauseNumber)
 						End Select
 					End If

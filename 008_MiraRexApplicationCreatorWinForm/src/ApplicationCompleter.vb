@@ -604,10 +604,10 @@ Public Class ApplicationCompleter
 		' Every branch that does not return shows its reason and falls through to the implicit
 		' False, which ends startup.
 		Select Case versionAccessor.DatabaseState
-			Case DatabaseVersionAccessor.DatabaseVersionState.NotAccessible
+			Case DatabaseVersionAccessor.DatabaseVersionState.DatabaseNotAccessible
 				DisplayNotification(dialogParent, "Die Datenbank ist nicht erreichbar " & _
 				   "oder existiert nicht, oder Sie haben keinen Zugriff darauf. Die Anwendung kann nicht gestartet werden.", ExitCode.DatabaseNotReachable)
-			Case DatabaseVersionAccessor.DatabaseVersionState.Updated
+			Case DatabaseVersionAccessor.DatabaseVersionState.DatabaseIsOlderThanApplication
 				If GetUserApproval(dialogParent, "Die Datenbank muss aktualisiert werden." & _
 				 ControlChars.NewLine & _
 				 ControlChars.NewLine & _
@@ -625,12 +625,12 @@ Public Class ApplicationCompleter
                    Else
                        DisplayNotification(dialogParent, "Ohne Aktualisierung der Datenbank kann die Anwendung nicht gestartet werden.", ExitCode.UserDeniedDatabaseUpdate)
                    End If
-               Case DatabaseVersionAccessor.DatabaseVersionState.Current
+               Case DatabaseVersionAccessor.DatabaseVersionState.DatabaseIsOK
                    ' An absent or declined /FORCEDB counts as success. Only a failed rebuild
                    ' stops startup.
                    Return (ForcedRebuildOk(versionAccessor, dialogParent) <> ForcedRebuildStatus.Failed) AndAlso _
                     PublishReportsOk(dialogParent, False)
-               Case DatabaseVersionAccessor.DatabaseVersionState.Newer
+               Case DatabaseVersionAccessor.DatabaseVersionState.DatabaseIsNewerThanApplication
                    DisplayNotification(dialogParent, "Die Datenbank liegt in einer neueren Version als diese Anwendung vor. Bitte aktualisieren Sie zunächst die Anwendung.", ExitCode.DatabaseIsNewerThanApplication)
            End Select
        End Function
@@ -682,7 +682,7 @@ Public Class ApplicationCompleter
                        rowChangeLogTable.ChangeLoggedRowField.MasterTable.TableActions.Add(New WinForms.TableActions.ShowRowChangeLogAction(rowChangeLogTable))
                    End If
 
-                   currentTable.TableActions.Add(New TableActions.InvokeWizardTableAction("FillDocumentUsingThisRow", TableActionOptions.Edit Or TableActionOptions.MultiRow Or TableActionOptions.SingleRow Or TableActionOptions.AllForms,
+                   currentTable.TableActions.Add(New TableActions.InvokeWizardTableAction("FillDocumentUsingThisRow", TableActionOptions.AllowedOnAnyAvailableRowOnAnyForm,
                        Function(args) New FillDocumentUsingThisRowWizard(args.Table, args.InvokingPrimaryKey)) With {
                            .FriendlyName = "Dokument mit diesem Datensatz ausfüllen", _
                            .Description = "Dieser Befehl füllt ein Dokument mit Platzhaltern aus allen Feldern dieses und seiner übergeordneten Datensätze aus."})
@@ -916,12 +916,12 @@ Public Class ApplicationCompleter
            If parameterValues.Length <> procedure.Parameters.Count Then Throw New ArgumentException("parameterValues must contain as many elements as the procedure has parameters.")
            procedure.FillReportParameterDescription(parameterValues)
            Select Case DefaultObjects.ApplicationDescription.ReportingServicesExecutionMethod
-               Case ApplicationDescription.ReportExecutionMethod.NativeWindow
+               Case ApplicationDescription.ReportExecutionMethod.MdiChild
                    Dim report As New ReportPreviewWindow
                    report.MdiParent = MainForm
                    report.DisplayReport(procedure, parameterValues)
                    report.Show()
-               Case ApplicationDescription.ReportExecutionMethod.Browser
+               Case ApplicationDescription.ReportExecutionMethod.WebBrowser
                    Dim uriString As New StringBuilder
                    uriString.Append(DefaultObjects.ApplicationDescription.GetReportingServicesWebServiceUri.ToString)
                    uriString.Append("?"c)
@@ -1023,23 +1023,23 @@ Public Class ApplicationCompleter
                ElseIf procedure.Usage = ProcedureUsage.Report Then
                    ' With the native window method the parameter dialog closes before the report
                    ' runs, regardless of KeepDialogOpen.
-                   If DefaultObjects.ApplicationDescription.ReportingServicesExecutionMethod = ApplicationDescription.ReportExecutionMethod.NativeWindow _
+                   If DefaultObjects.ApplicationDescription.ReportingServicesExecutionMethod = ApplicationDescription.ReportExecutionMethod.MdiChild _
                     AndAlso Not parametersDialog Is Nothing Then
                        parametersDialog.Close()
                        parametersDialog = Nothing
                    End If
                    Select Case reportOption
-                       Case ReportExecutionOption.ShowPreview
+                       Case ReportExecutionOption.DisplayPreview
                            ShowReportPreview(procedure, parameterValues)
-                       Case ReportExecutionOption.Print
+                       Case ReportExecutionOption.PrintToDefaultPrinter
                            Using publisher As New ReportPrinter
                                publisher.PrintReport(procedure, numberOfPrintCopies, parameterValues)
                            End Using
-                       Case ReportExecutionOption.PDF
+                       Case ReportExecutionOption.ExportToPdf
                            ExportReport(procedure, parameterValues, targetFileName, "PDF")
-                       Case ReportExecutionOption.Excel
+                       Case ReportExecutionOption.ExportToMicrosoftExcel
                            ExportReport(procedure, parameterValues, targetFileName, "Excel")
-                       Case ReportExecutionOption.Image
+                       Case ReportExecutionOption.ExportToImage
                            ExportReport(procedure, parameterValues, targetFileName, "Image")
                    End Select
                    If Not procedure.KeepDialogOpen AndAlso Not parametersDialog Is Nothing Then
@@ -1125,8 +1125,8 @@ Public Class ApplicationCompleter
 		' Without Query permission the call does nothing. Adding new rows needs both the
 		' template's AllowAddNew and the Add permission.
 		Dim permissions As PermissionSet = searchTemplate.Parent.FirstViewTable.Table.EditView.GetCurrentUserPermissions(myRoleMemberShipChecker)
-		If permissions.IsGranted(Operations.Query) Then
-			HandleFindResult(searchTemplate.Parent.FirstViewTable.Table.MasterForm, FindDialog.FindPrimaryKeys(Me, searchTemplate, searchTemplate.AllowAddNew AndAlso permissions.IsGranted(Operations.Add), searchTemplate.AllowLoadAll))
+		If permissions.IsGranted(Operations.SelectFromAllTables) Then
+			HandleFindResult(searchTemplate.Parent.FirstViewTable.Table.MasterForm, FindDialog.FindPrimaryKeys(Me, searchTemplate, searchTemplate.AllowAddNew AndAlso permissions.IsGranted(Operations.InsertIntoFirstTable), searchTemplate.AllowLoadAll))
            End If
        End Sub
 
@@ -1167,9 +1167,9 @@ Public Class ApplicationCompleter
                    ' With the ReminderCheckOnStartCreator option above zero, reminders of all
                    ' users count. Otherwise only reminders created by the current user count.
                    If DefaultObjects.ApplicationDescription.UserOptions.GetValue(Of Integer)("ReminderCheckOnStartCreator", -1) > 0 Then
-                       mustShow = reminders.FindPrimaryKeys(New Field() {reminders.ReminderDateField, reminders.IsResolvedField}, New ComparisonType() {ComparisonType.Lesser, ComparisonType.Equals}, New Object() {reminderDate, False}, 1, False).Length > 0
+                       mustShow = reminders.FindPrimaryKeys(New Field() {reminders.ReminderDateField, reminders.IsResolvedField}, New ComparisonType() {ComparisonType.SmallerThan, ComparisonType.Equals}, New Object() {reminderDate, False}, 1, False).Length > 0
                    Else
-                       mustShow = reminders.FindPrimaryKeys(New Field() {reminders.CreationUserField, reminders.ReminderDateField, reminders.IsResolvedField}, New ComparisonType() {ComparisonType.Equals, ComparisonType.Lesser, ComparisonType.Equals}, New Object() {FieldTypes.SystemUserNameField.GetCurrentUserName, reminderDate, False}, 1, False).Length > 0
+                       mustShow = reminders.FindPrimaryKeys(New Field() {reminders.CreationUserField, reminders.ReminderDateField, reminders.IsResolvedField}, New ComparisonType() {ComparisonType.Equals, ComparisonType.SmallerThan, ComparisonType.Equals}, New Object() {FieldTypes.SystemUserNameField.GetCurrentUserName, reminderDate, False}, 1, False).Length > 0
                    End If
                    If mustShow Then ShowDataOverview(New ReminderDataOverview)
                End If

@@ -123,7 +123,7 @@ Public Class FindDialog
             Else
                 ' New records require an edit view, Create permission for the current user, and
                 ' the Create flag in the table's MaxUIOperations.
-                allowNew = table.EditView.GetCurrentUserPermissions(applicationCompleter.RoleMembershipChecker).IsGranted(Operations.Create) AndAlso (table.MaxUIOperations And UIOperations.Create) = UIOperations.Create
+                allowNew = table.EditView.GetCurrentUserPermissions(applicationCompleter.RoleMembershipChecker).IsGranted(Operations.InsertIntoFirstTable) AndAlso (table.MaxUIOperations And Operations.InsertIntoFirstTable) = Operations.InsertIntoFirstTable
             End If
         End If
         cButtonAddNewRow.Enabled = allowNew
@@ -368,7 +368,7 @@ Public Class FindDialog
 
         Dim top As Integer
 
-        If Not vf.IsUserField OrElse Not vf.Field.IsSearchable OrElse Not vf.Field.UseForSearching OrElse vf.Field.UserInterface = Field.UserInterfaceOption.Invisible Then Return
+        If Not vf.IsUserField OrElse Not vf.Field.IsSearchable OrElse Not vf.Field.UseForSearching OrElse vf.Field.UserInterface = Field.UserInterfaceOption.Hidden Then Return
 
         Dim isDetailReferenceField As Boolean = vf.Field Is detailReferenceField
         ' With detailReferenceOnly True, only the detail reference field is created; with False,
@@ -737,12 +737,12 @@ Public Class FindDialog
                                 ' maps to the To control. An Equal criterion on a range field is
                                 ' therefore never shown in a control.
                                 If TypeOf (c.Field) Is RangeValidatingField AndAlso Not TypeOf (c.Field) Is EnumerationField Then
-                                    If nvfc.Comparison = ComparisonType.EqualOrGreater AndAlso CType(c, Control).Name.EndsWith("From") Then
+                                    If nvfc.Comparison = ComparisonType.GreaterOrEqual AndAlso CType(c, Control).Name.EndsWith("From") Then
                                         suffice = True
-                                    ElseIf nvfc.Comparison = ComparisonType.EqualOrSmaller AndAlso CType(c, Control).Name.EndsWith("To") Then
+                                    ElseIf nvfc.Comparison = ComparisonType.SmallerOrEqual AndAlso CType(c, Control).Name.EndsWith("To") Then
                                         suffice = True
                                     End If
-                                ElseIf nvfc.Comparison = ComparisonType.Like AndAlso TypeOf (c.Field) Is StringField Then
+                                ElseIf nvfc.Comparison = ComparisonType.StringLike AndAlso TypeOf (c.Field) Is StringField Then
                                     suffice = True
                                 ElseIf nvfc.Comparison = ComparisonType.Equal Then
                                     suffice = True
@@ -825,12 +825,12 @@ Public Class FindDialog
                     Else
                         If TypeOf (.Field) Is RangeValidatingField AndAlso Not TypeOf (.Field) Is EnumerationField Then
                             If CType(fltr, Control).Name.EndsWith("From") Then
-                                filterComparison = ComparisonType.EqualOrGreater
+                                filterComparison = ComparisonType.GreaterOrEqual
                             Else
-                                filterComparison = ComparisonType.EqualOrSmaller
+                                filterComparison = ComparisonType.SmallerOrEqual
                             End If
                         ElseIf TypeOf (.Field) Is StringField Then
-                            filterComparison = ComparisonType.Like
+                            filterComparison = ComparisonType.StringLike
                         Else
                             filterComparison = ComparisonType.Equal
                         End If
@@ -1127,7 +1127,7 @@ Public Class FindDialog
         Return vf.IsUserField _
           AndAlso vf.Field.DisplayInSearchResults AndAlso vf.Field.VisibleInSearchResults _
           AndAlso vf IsNot myTable.FindView.FirstViewTable.DisplayFields.Find(myTable.PrimaryKeyField) _
-          AndAlso vf.Field.UserInterface <> Field.UserInterfaceOption.Invisible
+          AndAlso vf.Field.UserInterface <> Field.UserInterfaceOption.Hidden
     End Function
 
     Private Function IsDisplayFieldFormatted(ByVal vf As ViewField) As Boolean

@@ -303,14 +303,14 @@ Partial Public Class MasterFormEditor
                If TypeOf place.Form Is ReportDetailForm Then
                    Dim reportDetailForm As ReportDetailForm = CType(place.Form, ReportDetailForm)
                    If Not reportDetailForm.Table.EditView Is Nothing Then
-                       If (reportDetailForm.Table.EditView.GetCurrentUserPermissions().Operations And place.Form.Table.MaxUIOperations And (Operations.Read Or Operations.Write)) <> 0 Then
-                           If reportDetailForm.ReportProcedure.Permissions.GetCurrentUserPermissions().IsGranted(Operations.Read) Then
+                       If (reportDetailForm.Table.EditView.GetCurrentUserPermissions().Operations And place.Form.Table.MaxUIOperations And (Operations.SelectFromAllTables Or Operations.UpdateFirstTable)) <> 0 Then
+                           If reportDetailForm.ReportProcedure.Permissions.GetCurrentUserPermissions().IsGranted(Operations.SelectFromAllTables) Then
                                editor = New TableReportViewer(myApplicationCompleter, reportDetailForm)
                            End If
                        End If
                    End If
                Else
-                   If (place.Form.View.GetCurrentUserPermissions().Operations And place.Form.Table.MaxUIOperations And (Operations.Read Or Operations.Write)) <> 0 Then
+                   If (place.Form.View.GetCurrentUserPermissions().Operations And place.Form.Table.MaxUIOperations And (Operations.SelectFromAllTables Or Operations.UpdateFirstTable)) <> 0 Then
                        place.Form.Table.InvalidateDynamicFieldCaches()
                        ' Detail editors load with an empty key, never the caller's key, and start
                        ' disabled. RequeryDetailForms loads and enables them once the master has
@@ -705,9 +705,9 @@ Partial Public Class MasterFormEditor
 
        Private Sub SetRowMarkerState()
            If HasChanges() Then
-               cRowMarker.State = RowMarker.RowMarkerState.Modified
+               cRowMarker.State = RowMarker.RowMarkerState.Edited
            Else
-               cRowMarker.State = RowMarker.RowMarkerState.None
+               cRowMarker.State = RowMarker.RowMarkerState.Saved
            End If
        End Sub
 
@@ -899,7 +899,7 @@ Partial Public Class MasterFormEditor
        ''' Any edit marks the row as modified without checking whether the value really changed.
        ''' </summary>
        Private Sub EditorDataChangedEventHandler(ByVal sender As Object, ByVal e As System.EventArgs)
-           cRowMarker.State = RowMarker.RowMarkerState.Modified
+           cRowMarker.State = RowMarker.RowMarkerState.Edited
        End Sub
        Private Sub EditorCurrentPrimaryKeyChangedEventHandler(ByVal sender As Object, ByVal e As IPositionedTableEditor.CurrentPrimaryKeyChangedEventArgs)
            RequeryDetailForms(CType(sender, TableEditor))
@@ -991,7 +991,7 @@ Partial Public Class MasterFormEditor
        Private Sub MasterFormEditorLoadPrimaryKeyEventHandler(ByVal sender As Object, ByVal e As IPositionedTableEditor.LoadPrimaryKeyEventArgs)
            If CheckUnsavedData() Then
                e.Allowed = True
-               cRowMarker.State = RowMarker.RowMarkerState.None
+               cRowMarker.State = RowMarker.RowMarkerState.Saved
            Else
                e.Allowed = False
            End If
@@ -1071,7 +1071,7 @@ Partial Public Class MasterFormEditor
                            Finally
                                Me.Cursor = Cursors.Default
                            End Try
-                           cRowMarker.State = RowMarker.RowMarkerState.None
+                           cRowMarker.State = RowMarker.RowMarkerState.Saved
                            DefaultFocus()
                            Return True
                        Else
@@ -1167,10 +1167,10 @@ Partial Public Class MasterFormEditor
 	''' Adds the row marker width to the frame width. A marker 20 wide and a border of 16 give
 	''' 36 before the child's width is added.
 	''' </summary>
-	Public ReadOnly Property PreferredWidth(ByVal realize As Boolean) As Integer
+	Public ReadOnly Property PreferredWidth(ByVal realize As Boolean) As Integer Implements IPreferredSize.PreferredWidth
 		Get
                Dim width As Integer = cRowMarker.Width + Me.Width - Me.ClientSize.Width
-               If cMainPanel.Controls.Count > 0 Then width += CType(cMainPanel.Controls(0), IPreferredSize)(realize)
+               If cMainPanel.Controls.Count > 0 Then width += CType(cMainPanel.Controls(0), IPreferredSize).PreferredWidth(realize)
                If realize Then Me.Width = width
                Return width
 		End Get

@@ -297,7 +297,7 @@ Public Class ProcedureDialog
             End If
           Next restriction
         End If
-        If refField.MasterTable.EditView.GetCurrentUserPermissions().IsGranted(Operations.Read) = False Then
+        If refField.MasterTable.EditView.GetCurrentUserPermissions().IsGranted(Operations.SelectFromAllTables) = False Then
           isInputParameter = False
         End If
       End If
@@ -312,7 +312,7 @@ Public Class ProcedureDialog
         For Each fac As ControlCreatorBase In ApplicationCompleter.DefaultApplicationCompleter.ControlCreators
           ' Editable only for input or input/output parameters whose field asks for input; other
           ' controls show values read-only.
-          controlInfo = New ControlCreatorInfo(workingField, (para.Direction = ParameterDirection.Input Or para.Direction = ParameterDirection.InputOutput) And workingField.UserInterface() = Field.UserInterfaceOption.Input, False)
+          controlInfo = New ControlCreatorInfo(workingField, (para.Direction = ParameterDirection.Input Or para.Direction = ParameterDirection.InputOutput) And workingField.UserInterface() = Field.UserInterfaceOption.Editable, False)
           controlInfo.Usage = ControlUsage.UnboundDialog
           fac.CreateControl(controlInfo)
 
@@ -914,7 +914,7 @@ Public Class ProcedureDialog
     MyBase.Height = Me.PreferredHeight()
 
     ' disable editing for controls if the user does not have rights to change the underlying table
-    If Not myProcedure.Permissions.GetCurrentUserPermissions().IsGranted(Operations.Execute) Then
+    If Not myProcedure.Permissions.GetCurrentUserPermissions().IsGranted(Operations.SelectFromAllTables) Then
       ' Without execute permission only a "close" button remains, moved to the OK position.
       cButtonOk.Visible = False
       cButtonCancel.Location = cButtonOk.Location
@@ -1047,7 +1047,7 @@ Public Class ProcedureDialog
 
         ElseIf Me.myProcedure.Usage = ProcedureUsage.Report Then
           ' special case: Reporting Services report
-          If ApplicationCreator.DefaultObjects.ApplicationDescription.ReportingServicesExecutionMethod = ApplicationDescription.ReportExecutionMethod.DirectExecution AndAlso Not isClosed Then
+          If ApplicationCreator.DefaultObjects.ApplicationDescription.ReportingServicesExecutionMethod = ApplicationDescription.ReportExecutionMethod.WebBrowser AndAlso Not isClosed Then
             MyBase.Close()
             isClosed = True
           End If

@@ -133,7 +133,7 @@ Public Class TableEditor
         ' Editing needs a current row, and either Update permission or a row that was added and
         ' not yet saved. The field's UserInterface option must also be Edit.
         enableEdit = _
-            (Me.CurrentUserPermissions.IsGranted(Operations.Update) Or _
+            (Me.CurrentUserPermissions.IsGranted(Operations.UpdateFirstTable) Or _
             Me.CurrentRow.RowState = DataRowState.Added)
       End If
     End With
@@ -143,7 +143,7 @@ Public Class TableEditor
           If Me.myEditableControlsByField.ContainsKey(.Field) Then
             DirectCast(Me.myEditableControlsByField.Item(.Field), IDataControl).NoEdit = _
                 Not (enableEdit And _
-                (.Field.UserInterface = Field.UserInterfaceOption.Edit))
+                (.Field.UserInterface = Field.UserInterfaceOption.Editable))
           End If
         End With
       Next
@@ -230,7 +230,7 @@ Public Class TableEditor
       CreateDetailReferenceControl(dataTable)
 
       Dim args As New Hints.FillTableEditorArgs(dataTable, Me.DataForm, _
-          Me.DetailReferenceField, Me.CurrentUserPermissions.IsGranted(Operations.Update), _
+          Me.DetailReferenceField, Me.CurrentUserPermissions.IsGranted(Operations.UpdateFirstTable), _
           Me.Accessor.RuntimeCalculatedValues, _
           Me.myMaximumWidthControls, Me.myEditableControlsByField, _
           Me.myErrorProvidingControlsByEditableControl, sc, _
@@ -355,7 +355,7 @@ Public Class TableEditor
     Me.myIgnoreRowSequenceEvent = False
 
     Select Case action
-      Case RowValidatorAction.Stop
+      Case RowValidatorAction.Abort
         MessageBox.Show(errorMessage, Me.MessageBoxCaption, MessageBoxButtons.OK, _
             MessageBoxIcon.Error)
         Return False
@@ -368,7 +368,7 @@ Public Class TableEditor
   End Function
 
   Private Sub DisplayErrorMessage(ByVal errorMessage As String)
-    Me.DisplayErrorMessage(errorMessage, RowValidatorAction.Stop)
+    Me.DisplayErrorMessage(errorMessage, RowValidatorAction.Abort)
   End Sub
 
   Private Sub SetNavigatorProperties()
@@ -380,7 +380,7 @@ Public Class TableEditor
   End Sub
 
   ''' <summary>
-  ''' The order is: key change to listeners, then saved-state check, then AfterLoad calculators for
+  ''' The order is: key change to listeners, then saved-state check, then OnNavigatingToRow calculators for
   ''' the current row, which can be Nothing.
   ''' </summary>
   Private Sub RaiseOnCurrentPrimaryKeyChanged()
@@ -390,7 +390,7 @@ Public Class TableEditor
     Me.OnCheckSavedState(EventArgs.Empty)
 
     Me.Accessor.InvokeRuntimeCalculators(Nothing, _
-        RuntimeCalculatorInvocations.AfterLoad, Me.CurrentRow)
+        RuntimeCalculatorInvocations.OnNavigatingToRow, Me.CurrentRow)
   End Sub
 
   Private Sub ResetErrorProviders()
@@ -874,7 +874,7 @@ Public Class TableEditor
       DirectCast(Me.myEditableControlsByField.Item(e.ViewField.Field), IDataControl).NoEdit = _
           Not (Not e.ViewField.IsReadOnly) OrElse _
           Not e.Enable OrElse _
-          Not Me.CurrentUserPermissions.IsGranted(Operations.Update) OrElse _
+          Not Me.CurrentUserPermissions.IsGranted(Operations.UpdateFirstTable) OrElse _
           Not (CInt(Me.DataForm.Table.MaxUIOperations) And 4) <> 0
     End If
   End Sub
@@ -960,9 +960,9 @@ Public Class TableEditor
     ' Drag reordering needs a sequence field and Update permission. Inserting from the list also
     ' needs Add permission.
     Me.cRowSequenceList.SequencingEnabled = _
-        Me.DataForm.Table.HasRowSequenceField And Me.CurrentUserPermissions.IsGranted(Operations.Update)
+        Me.DataForm.Table.HasRowSequenceField And Me.CurrentUserPermissions.IsGranted(Operations.UpdateFirstTable)
     Me.cRowSequenceList.InsertItemEnabled = _
-        Me.cRowSequenceList.SequencingEnabled And Me.CurrentUserPermissions.IsGranted(Operations.Add)
+        Me.cRowSequenceList.SequencingEnabled And Me.CurrentUserPermissions.IsGranted(Operations.InsertIntoFirstTable)
     Me.cSplitter.Visible = Me.cRowSequenceList.Visible
 
     If (Me.myUseRowSequence Or Not parentIsTabPage) Then
@@ -1017,9 +1017,9 @@ Public Class TableEditor
     With Me.cRowNavigator
       .SetRowCountAndNumber(Me.MyBindingContext.Count, Me.MyBindingContext.Position)
 
-      .EnableNew = Me.CurrentUserPermissions.IsGranted(Operations.Add)
+      .EnableNew = Me.CurrentUserPermissions.IsGranted(Operations.InsertIntoFirstTable)
       .EnableFind = True
-      .EnableDelete = Me.CurrentUserPermissions.IsGranted(Operations.Delete)
+      .EnableDelete = Me.CurrentUserPermissions.IsGranted(Operations.DeleteFromFirstTable)
 
       .EnableTableActions(dataForm.View.FirstViewTable.Table, masterForm, masterEditor, dataForm, Me)
     End With
@@ -1103,9 +1103,9 @@ Public Class TableEditor
         Me.FillRowSequenceList()
         Return True
       Else
-        ' Only InvalidData shows RowError here. Other failing results return False without this
+        ' Only ErrorInData shows RowError here. Other failing results return False without this
         ' message.
-        If result = DataCheckResult.InvalidData Then
+        If result = DataCheckResult.ErrorInData Then
           Me.DisplayErrorMessage(tempRow.RowError)
         End If
         'Datei:Benutzerinnenführung:Felder bedienen:Fokus
@@ -1126,7 +1126,7 @@ Public Class TableEditor
       With Me.MyBindingContext
         'Datei:UI:Benutzeroberfläche:Aktivierung:löschen
         Return (.Position >= 0 And .Position < .Count) AndAlso _
-            Me.CurrentUserPermissions.IsGranted(Operations.Delete)
+            Me.CurrentUserPermissions.IsGranted(Operations.DeleteFromFirstTable)
       End With
     End Get
   End Property
@@ -1186,7 +1186,7 @@ Public Class TableEditor
       Me.EndCurrentEdit()
       With Me.MyBindingContext
         Return ((.Position >= 0 AndAlso .Position < .Count AndAlso _
-            RowDuplicator.CurrentUserMayDuplicateRow(Me.DataForm.Table, RowDuplicatorPermissionMode.Simulated)))
+            RowDuplicator.CurrentUserMayDuplicateRow(Me.DataForm.Table, RowDuplicatorPermissionMode.RespectMaxUIPermissionsAndHints)))
       End With
     End Get
   End Property
@@ -1275,7 +1275,7 @@ Public Class TableEditor
   ''' </summary>
   Public ReadOnly Property CanAddNewRow() As Boolean Implements IPositionedTableEditor.CanAddNewRow
     Get
-      Return Me.CurrentUserPermissions.IsGranted(Operations.Add) _
+      Return Me.CurrentUserPermissions.IsGranted(Operations.InsertIntoFirstTable) _
           And ((Me.myCurrentRowIsFilled And Not Me.IsOneToOneDetailForm) _
               OrElse Me.MyBindingContext.Position < 0)
     End Get
@@ -1621,17 +1621,17 @@ Public Class TableEditor
     MyBase.FinishSaving(transaction, tablesModifiedByBusinessRules)
 
     Me.Accessor.InvokeRuntimeCalculators(transaction, _
-        RuntimeCalculatorInvocations.AfterSave, Me.CurrentRow)
+        RuntimeCalculatorInvocations.AfterSaveInTransaction, Me.CurrentRow)
   End Sub
 
   ''' <summary>
-  ''' AfterCommit calculators run whether or not exception is set, without a transaction.
+  ''' AfterSaveAfterTransaction calculators run whether or not exception is set, without a transaction.
   ''' </summary>
   Public Overrides Sub FinishSavingAfterTransaction(ByVal tablesModifiedByBusinessRules As ObjectSet(Of Table), ByVal exception As System.Exception)
     MyBase.FinishSavingAfterTransaction(tablesModifiedByBusinessRules, exception)
 
     Me.Accessor.InvokeRuntimeCalculators(Nothing, _
-        RuntimeCalculatorInvocations.AfterCommit, Me.CurrentRow)
+        RuntimeCalculatorInvocations.AfterSaveAfterTransaction, Me.CurrentRow)
   End Sub
 
   Public Overrides Sub ReloadReferenceData()

@@ -86,7 +86,7 @@ Public Class UndoLoggedRowChangeWizard
                 ' CanGoForward let the user continue.
                 Select Case ChangeType
                     Case RowChangeTypeFieldValue.Insert
-                        If (userOperations And Operations.Delete) = 0 Then
+                        If (userOperations And Operations.DeleteFromFirstTable) = 0 Then
                             Description =
                                 "Diese Hinzufügung kann nicht rückgängig gemacht werden, weil Sie die notwendigen Berechtigungen dafür nicht haben."
                         ElseIf TargetRowExists() Then
@@ -96,7 +96,7 @@ Public Class UndoLoggedRowChangeWizard
                                 "Diese Hinzufügung kann nicht mehr rückgängig gemacht werden, weil der betreffende Datensatz nicht mehr existiert."
                         End If
                     Case RowChangeTypeFieldValue.Update
-                        If (userOperations And Operations.Update) = 0 Then
+                        If (userOperations And Operations.UpdateFirstTable) = 0 Then
                             Description =
                                 "Diese Änderung kann nicht rückgängig gemacht werden, weil Sie die notwendigen Berechtigungen dafür nicht haben."
                         ElseIf TargetRowExists() Then
@@ -108,7 +108,7 @@ Public Class UndoLoggedRowChangeWizard
                     ' For a deletion the existence check is inverted: the row must be gone,
                     ' otherwise it has already been restored.
                     Case RowChangeTypeFieldValue.Delete
-                        If (userOperations And Operations.Insert) = 0 Then
+                        If (userOperations And Operations.InsertIntoFirstTable) = 0 Then
                             Description =
                                 "Diese Löschung kann nicht rückgängig gemacht werden, weil Sie die notwendigen Berechtigungen dafür nicht haben."
                         ElseIf TargetRowExists() Then
@@ -128,9 +128,9 @@ Public Class UndoLoggedRowChangeWizard
                             Environment.NewLine)
                     For Each logField As Field In myRowChangeLogTable.Fields
                         If Not logField.IsSystemField _
-                            AndAlso logField.UserInterface <> Field.UserInterfaceOption.NeverShownOnUI Then
+                            AndAlso logField.UserInterface <> Field.UserInterfaceOption.Hidden Then
                             Dim newField As Field = logField.Clone(logField.IsNullable)
-                            newField.UserInterface = Field.UserInterfaceOption.OnlyReadableOnUI
+                            newField.UserInterface = Field.UserInterfaceOption.VisibleReadOnly
                             Data.Add(newField,
                                      myRowChangeLogTableRow(newField.Name))
                         End If
@@ -249,10 +249,10 @@ Public Class UndoLoggedRowChangeWizard
             Else
                 For Each loggedField As Field In intro.LoggedTable.Fields
                     If Not loggedField.IsSystemField _
-                        AndAlso loggedField.UserInterface <> Field.UserInterfaceOption.NeverShownOnUI Then
+                        AndAlso loggedField.UserInterface <> Field.UserInterfaceOption.Hidden Then
                         Dim editField As Field = loggedField.Clone(loggedField.IsNullable)
                         If ReadonlyRow Then
-                            editField.UserInterface = Field.UserInterfaceOption.OnlyReadableOnUI
+                            editField.UserInterface = Field.UserInterfaceOption.VisibleReadOnly
                         End If
                         Data.Add(editField,
                                  myChangeLoggedRow(loggedField.Name))
@@ -327,9 +327,9 @@ Public Class UndoLoggedRowChangeWizard
             If MyBase.CommitStep Then
                 Dim trans As IDbTransaction = Parent.GetFirstStep(Of IntroStep).Transaction
                 'Check for errors.
-                If TargetAccessor.CheckRowDataIsValid(myChangeLoggedRow, False, trans) <> DataCheckResult.Success Then
+                If TargetAccessor.CheckRowDataIsValid(myChangeLoggedRow, False, trans) <> DataCheckResult.OK Then
                     DisplayErrorMessage(myChangeLoggedRow.RowError)
-                ElseIf TargetAccessor.CheckRowDataIsValid(myChangeLoggedRow, True, trans) = DataCheckResult.Success Then
+                ElseIf TargetAccessor.CheckRowDataIsValid(myChangeLoggedRow, True, trans) = DataCheckResult.OK Then
                     'No errors at all. Save changes.
                     Return SaveChanges(False)
                 ElseIf QueryWarningMessage(myChangeLoggedRow.RowError) Then

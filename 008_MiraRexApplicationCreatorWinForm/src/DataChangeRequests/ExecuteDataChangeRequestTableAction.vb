@@ -5,7 +5,7 @@ Public Class ExecuteDataChangeRequestTableAction
    Public Sub New()
       ' Runs on a selected row, so CanOffer can read its State. The read and delete options are
       ' included along with it.
-      MyBase.New("ExecuteDataChangeRequest", MiraRex.ApplicationCreator.TableActionOptions.InvokeOnSelectedRow Or TableActionOptions.InvokeReadAction Or TableActionOptions.InvokeDeleteAction Or TableActionOptions.IsUntypical)
+      MyBase.New("ExecuteDataChangeRequest", MiraRex.ApplicationCreator.TableActionOptions.AllowedOnAnyAvailableRowOnAnyForm Or TableActionOptions.WillOpenForm)
       Me.FriendlyName = "Änderungsvorschlag bearbeiten"
    End Sub
 
@@ -13,7 +13,7 @@ Public Class ExecuteDataChangeRequestTableAction
       ' CanOffer reads State from the invoking row and needs a row to exist. Its accepted states
       ' must match ProcessRequestCommand.CanExecute.
       Dim state = CType(args.InvokingRow("State"), TableTypes.DataChangeRequestTable.StateValue)
-      Return state = TableTypes.DataChangeRequestTable.StateValue.WaitFirstTime Or state = TableTypes.DataChangeRequestTable.StateValue.WaitReprocess
+      Return state = TableTypes.DataChangeRequestTable.StateValue.NewRequest Or state = TableTypes.DataChangeRequestTable.StateValue.Failed
    End Function
 
    Public Overrides Sub Action(ByVal args As TableActionArgs)

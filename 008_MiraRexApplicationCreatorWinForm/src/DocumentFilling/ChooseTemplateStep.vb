@@ -47,7 +47,7 @@ Namespace DocumentFilling
 
             Description = "Dieser Assistent kann ein vorhandenes, als " &
                "Vorlage dienendes Dokument, mit Platzhaltern des folgenden Datensatzes ausfüllen:" & Environment.NewLine & Environment.NewLine &
-               collectDataStep.Table.FriendlyName & ": " & collectDataStep.Table.RowDescription(Parent.GetCast(Of IUnitTestTransacted).UnitTestTransaction, collectDataStep.PrimaryKey) & Environment.NewLine & Environment.NewLine &
+               collectDataStep.Table.FriendlyName & ": " & collectDataStep.Table.RowDescription(UnitTestTransaction, collectDataStep.PrimaryKey) & Environment.NewLine & Environment.NewLine &
                "Bitte wählen Sie das als Vorlage dienende Dokument (welches selbst nicht verändert " &
                "wird): " & Environment.NewLine & providerNames & Environment.NewLine & Environment.NewLine &
                "Im Dokument werden Platzhalter in der Form {Platzhaltername} durch die unten angezeigten Inhalte ersetzt."
@@ -60,7 +60,7 @@ Namespace DocumentFilling
             'field: Placeholders
             myPlaceholdersField = New StringField("Placeholders", True, 1, 10000000)
             myPlaceholdersField.FriendlyName = "Platzhalter"
-            myPlaceholdersField.UserInterface = Field.UserInterfaceOption.IsSubordinatedToPreviousField
+            myPlaceholdersField.UserInterface = Field.UserInterfaceOption.VisibleReadOnly
             myPlaceholdersField.Hints.Add(New StringFieldLayoutHint(10, True, False, False))
             ' Lists one placeholder per line. The text is trimmed to the field maximum of
             ' 10,000,000 characters so a very large set still fits.

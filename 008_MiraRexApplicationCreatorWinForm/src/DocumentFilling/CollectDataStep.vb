@@ -169,8 +169,8 @@ Namespace DocumentFilling
                If ContinueCollecting AndAlso
                   (Not detailTable.IsSystemTable) AndAlso
                   (Not detailTable.IsInfrastructureTable) AndAlso
-                  (detailTable.MaxUIOperations And Operations.Read) = Operations.Read AndAlso
-                  detailTable.EditView.GetCurrentUserPermissions.IsGranted(Operations.Read) Then
+                  (detailTable.MaxUIOperations And Operations.SelectFromAllTables) = Operations.SelectFromAllTables AndAlso
+                  detailTable.EditView.GetCurrentUserPermissions.IsGranted(Operations.SelectFromAllTables) Then
                   ' Numbers the children of one detail reference from 1. Children skipped as
                   ' already visited still use up a number, so the numbers can have gaps.
                   Dim rowCount As Integer = 0
@@ -194,7 +194,7 @@ Namespace DocumentFilling
                         FillChildAndParentPlaceholders(detailTable, childPrimaryKey, prefixForDetailRowReferences, visitedPrimaryKeysByTable, False)
 
                         ' Example: detail table "Pos" with row description "A" gives "Pos_[A]_".
-                        Dim prefixForDetailRowValues As String = additionalPrefix & "[" & detailTable.RowDescription(Parent.GetCast(Of IUnitTestTransacted).UnitTestTransaction, childPrimaryKey, detailReferences) & "]_"
+                        Dim prefixForDetailRowValues As String = additionalPrefix & "[" & detailTable.RowDescription(UnitTestTransaction, childPrimaryKey, detailReferences) & "]_"
                         ' Only the top level marks rows in the shared dictionary. Deeper levels
                         ' use fresh dictionaries, so a master row can repeat under each child.
                         If markRowsAsVisited Then
