@@ -12,6 +12,7 @@ Namespace AdHocAnalysis
 <XmlInclude(GetType(EqualsCondition))> _
 <XmlInclude(GetType(FieldTypeCheckingConditionBase(Of Field)))> _
 <XmlInclude(GetType(RangeCondition))> _
+<XmlInclude(GetType(StringLikeCondition))> _
 <XmlInclude(GetType(FindViewSupplementCondition))> _
 <Serializable()> _
 Public MustInherit Class ConditionBase
@@ -56,6 +57,7 @@ Public MustInherit Class ConditionBase
     End Sub
     <NonSerialized()> _
     Private myParent As FieldInfo
+    <XmlIgnore()> _
     Public Property Parent() As FieldInfo Implements IParented(Of FieldInfo).Parent
         Get
             Return myParent

@@ -285,6 +285,7 @@ Public Class FieldInfo
       RaiseEvent ParentChanged(Me, e)
    End Sub
 
+   <XmlIgnore()> _
    Public Property Parent As TableNodeBase Implements IParented(Of TableNodeBase).Parent
       Get
          Return myParent

@@ -837,7 +837,7 @@ Namespace AdHocAnalysis
     ''' Only fields of the parent table's supplement field views are searched. The first reference
     ''' field with the name decides the result.
     ''' </summary>
-    Default Public ReadOnly Property ItemBySupplementalReferenceFieldName(ByVal supplementalReferenceFieldName As String) As ReferenceNodeBase
+    Public ReadOnly Property ItemBySupplementalReferenceFieldName(ByVal supplementalReferenceFieldName As String) As ReferenceNodeBase
       Get
         For Each svw As SupplementFieldView In Me.Parent.Table.SupplementFieldViews
           For Each fld As Field In svw.ResultFields
@@ -854,7 +854,7 @@ Namespace AdHocAnalysis
       Return Item(reference) IsNot Nothing
     End Function
 
-    Public ReadOnly Property Item(ByVal reference As FieldTypes.ReferenceField) As ReferenceNodeBase
+    Default Public Overloads ReadOnly Property Item(ByVal reference As FieldTypes.ReferenceField) As ReferenceNodeBase
       Get
         For Each node As ReferenceNodeBase In Me
           If node.Reference Is reference Then Return node
@@ -863,7 +863,7 @@ Namespace AdHocAnalysis
       End Get
     End Property
 
-    Public ReadOnly Property Item(ByVal validReference As ValidReference) As ReferenceNodeBase
+    Default Public Overloads ReadOnly Property Item(ByVal validReference As ValidReference) As ReferenceNodeBase
       Get
         For Each node As ReferenceNodeBase In Me
           ' Direction must match too, so detail and parent nodes over the same reference are told

@@ -312,7 +312,7 @@ Namespace AdHocAnalysis
 					If referencingField IsNot Nothing Then
 						' This is a supplemental sorting by a reference.
 						' Replace it with a supplemental sorting by the master table's primary key.
-						Dim referenceNode As TableNodeBase = node.Nodes.Item(referencingField)
+						Dim referenceNode As TableNodeBase = node.Nodes(referencingField)
 						If referenceNode Is Nothing Then
 							' A new reference node gets a left join, so adding the sort does not
 							' drop rows whose reference is null.
@@ -1158,7 +1158,7 @@ Namespace AdHocAnalysis
 				If info Is Nothing Then info = node.FieldInfos.Add(field)
 				info.DisplayValue = True
 			Else
-				Dim referenceNode As ReferenceNodeBase = node.Nodes.Item(referencingField)
+				Dim referenceNode As ReferenceNodeBase = node.Nodes(referencingField)
 				If referenceNode Is Nothing Then
 					' No node is added when no unique valid reference exists, and that field is
 					' skipped.
@@ -1194,7 +1194,7 @@ Namespace AdHocAnalysis
 			shortestPath = Root.Table.FindShortestPath(table, True, includeNullableReferences)
 			For Each pathField As ReferenceField In shortestPath
 				If node.Nodes.Contains(pathField) Then
-					node = node.Nodes.Item(pathField)
+					node = node.Nodes(pathField)
 				Else
 					node = node.Nodes.Add(pathField.MasterTable)
 				End If

@@ -294,6 +294,7 @@ Namespace AdHocAnalysis
 			RaiseEvent ParentChanged(Me, e)
 		End Sub
 
+		<XmlIgnore()> _
 		Public Property Parent() As TableNodeBase Implements IParented(Of TableNodeBase).Parent
 			Get
 				Return Me.myParent
@@ -457,7 +458,7 @@ Namespace AdHocAnalysis
 			Else
 				' A supplement reference counts as used when its child node is used, even if the
 				' field itself is not selected.
-				Dim suppNode As TableNodeBase = CType(Me.Nodes.Item(suppRefField), TableNodeBase)
+				Dim suppNode As TableNodeBase = CType(Me.Nodes(suppRefField), TableNodeBase)
 				Return (Not suppNode Is Nothing) AndAlso suppNode.IsUsed
 			End If
 		End Function

@@ -95,7 +95,7 @@ Public Class ShowMapFromOverridingFields
                             End If
 
                             ' Paths sharing a reference prefix share one join node.
-                            Dim referenceNode As AdHocAnalysis.ReferenceNodeBase = parentNode.Nodes.Item(reference)
+                            Dim referenceNode As AdHocAnalysis.ReferenceNodeBase = parentNode.Nodes(reference)
                             If referenceNode Is Nothing Then
                                 referenceNode = parentNode.Nodes.Add(reference)
                                 ' A left join keeps the invoking row when the referenced record is
