@@ -78,4 +78,35 @@ Public Class AdHocAnalysisTests
     Assert.Equal(expected, New IntegerRuntimeParameterCalculator(#2024-05-17#) With {.StartPoint = startPoint, .Offset = offset}.Calculate())
   End Sub
 
+  ''' <summary>
+  ''' A Like condition turns the user's wildcards into SQL Server's and comes out the same after the query was stored and
+  ''' read back.
+  ''' </summary>
+  <Fact>
+  Public Sub LikeConditionTranslatesWildcardsAndSurvivesStoring()
+    Dim application As ApplicationDescription = SampleDescription.Create()
+    application.Check()
+    DefaultObjects.DBFactory = New SqlFactory(New ConstantConnectionStringGetter("Data Source=localhost"))
+    Dim customer As Table = application.Database.Tables("Customer")
+    Dim query As New QueryDefinition(customer)
+    With query.Root.FieldInfos.Add(customer.Fields("CustomerName"))
+      .DisplayValue = True
+      .Conditions.IsLike("M*er?")
+    End With
+
+    Dim sql As String = query.GetSqlStatement(SqlStatementStyles.UseLiteralValuesForParameters)
+    Assert.Contains("(T0.CustomerName LIKE N'M%er_')", sql)
+    Dim stored As QueryDefinition = QueryDefinition.FromSerialized(query.Serialize(), False)
+    Assert.Equal(sql, stored.GetSqlStatement(SqlStatementStyles.UseLiteralValuesForParameters))
+  End Sub
+
+  <Fact>
+  Public Sub LikeConditionIsRefusedOnAFieldThatIsNoText()
+    Dim application As ApplicationDescription = SampleDescription.Create()
+    Dim order As Table = application.Database.Tables("SalesOrder")
+    Dim query As New QueryDefinition(order)
+    Dim info As FieldInfo = query.Root.FieldInfos.Add(order.Fields("OrderNumber"))
+    Assert.Throws(Of InvalidOperationException)(Sub() info.Conditions.IsLike("1*"))
+  End Sub
+
 End Class

@@ -12,6 +12,7 @@ Namespace AdHocAnalysis
 <XmlInclude(GetType(EqualsCondition))> _
 <XmlInclude(GetType(FieldTypeCheckingConditionBase(Of Field)))> _
 <XmlInclude(GetType(RangeCondition))> _
+<XmlInclude(GetType(StringLikeCondition))> _
 <XmlInclude(GetType(FindViewSupplementCondition))> _
 <Serializable()> _
 Public MustInherit Class ConditionBase

@@ -854,7 +854,7 @@ Namespace AdHocAnalysis
       Return Item(reference) IsNot Nothing
     End Function
 
-    Public ReadOnly Property Item(ByVal reference As FieldTypes.ReferenceField) As ReferenceNodeBase
+    Default Public Overloads ReadOnly Property Item(ByVal reference As FieldTypes.ReferenceField) As ReferenceNodeBase
       Get
         For Each node As ReferenceNodeBase In Me
           If node.Reference Is reference Then Return node
@@ -863,7 +863,7 @@ Namespace AdHocAnalysis
       End Get
     End Property
 
-    Public ReadOnly Property Item(ByVal validReference As ValidReference) As ReferenceNodeBase
+    Default Public Overloads ReadOnly Property Item(ByVal validReference As ValidReference) As ReferenceNodeBase
       Get
         For Each node As ReferenceNodeBase In Me
           ' Direction must match too, so detail and parent nodes over the same reference are told
