@@ -151,6 +151,9 @@ Public Enum TableActionOptions
   RefreshFormAfterExecution = 512
   AllowedWithoutForm = 1024
   OnlyWithArbitraryRestrictionsFilled = 2048
+  ''' <summary>The add/remove values step of the WinForms side leaves actions with either flag out of its action menu.</summary>
+  RowInAddRemoveList = 4096
+  DontShowInAddRemoveList = 8192
 End Enum
 
 Public Enum YesNoCancelValue

@@ -56,4 +56,35 @@ Public Class FieldValuePair
         Return CType(myValue, T)
     End Function
 
+    ''' <summary>The typed reads of Value that the wizard steps and overviews use; null gives 0, Nothing, Guid.Empty or False.</summary>
+    Public ReadOnly Property IsDBNull() As Boolean
+        Get
+            Return Convert.IsDBNull(myValue)
+        End Get
+    End Property
+
+    Public ReadOnly Property IsTrue() As Boolean
+        Get
+            Return True.Equals(myValue)
+        End Get
+    End Property
+
+    Public ReadOnly Property IntegerValue() As Integer
+        Get
+            Return ValueTyped(Of Integer)(0)
+        End Get
+    End Property
+
+    Public ReadOnly Property StringValue() As String
+        Get
+            Return ValueTyped(Of String)(Nothing)
+        End Get
+    End Property
+
+    Public ReadOnly Property GuidValue() As Guid
+        Get
+            Return ValueTyped(Of Guid)(Guid.Empty)
+        End Get
+    End Property
+
 End Class

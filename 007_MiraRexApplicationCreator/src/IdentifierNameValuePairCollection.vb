@@ -16,4 +16,9 @@ Public Class IdentifierNameValuePairCollection
         Return Add(New IdentifierNameValuePair(identifierName, value))
     End Function
 
+    ''' <summary>The values in the order of the pairs, as the procedure dialog reads them back by parameter index.</summary>
+    Public Function GetValueArray() As Object()
+        Return Me.Select(Function(pair) pair.Value).ToArray()
+    End Function
+
 End Class

@@ -1234,6 +1234,13 @@ Partial Public Class Table
       Return Me.myIsSystemTable
     End Get
   End Property
+
+  ''' <summary>True while the table belongs to no database description yet.</summary>
+  Public ReadOnly Property IsNew() As Boolean
+    Get
+      Return Me.Parent Is Nothing
+    End Get
+  End Property
 #End Region
 
 #Region "RowDescriptionByEditView"

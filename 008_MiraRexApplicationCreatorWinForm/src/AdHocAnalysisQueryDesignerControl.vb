@@ -66,7 +66,7 @@ Public Class AdHocAnalysisQueryDesignerControl
                 ' Reference nodes already in the model are reused, and Nodes.Add is called
                 ' only for references that are still missing.
                 For Each validReference In Me.TableNode.Nodes.ValidReferences
-                    Dim ReferenceNode As ReferenceNodeBase = Me.TableNode.Nodes(validReference)
+                    Dim ReferenceNode As ReferenceNodeBase = Me.TableNode.Nodes.Item(validReference)
                     If ReferenceNode Is Nothing Then
                         ReferenceNode = Me.TableNode.Nodes.Add(validReference)
                     End If
@@ -1213,7 +1213,7 @@ Public Class AdHocAnalysisQueryDesignerControl
         ' only while a query is set, so myQueryDefinition is not Nothing here.
         Me.COptionItemSuppressDuplicates.Checked = Me.myQueryDefinition.SuppressDuplicates
         Me.COptionItemIncludeStatistics.Checked = myQueryDefinition.IncludeStatistics
-        Me.COptionItemTopTen.Checked = (myQueryDefinition.TopClause <> KeywordClause.None)
+        Me.COptionItemTopTen.Checked = (myQueryDefinition.TopClause <> TopClauseStyle.AllRows)
         Me.COptionItemIgnoreArbitraryRestrictions.Checked = Me.myQueryDefinition.IgnoreArbitraryRestrictions
     End Sub
 

@@ -119,7 +119,7 @@ Public Class AdHocAnalysisQueryDesignerDialog
     End Sub
 
     Private Sub CLiveLink_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CLiveLink.Click
-        AdHocAnalysisLiveLinkWizard.InvokeWizard(Me, New AdHocAnalysisLiveLinkWizard(Me.QueryDefinition))
+        WizardDialog.InvokeWizard(Me, New AdHocAnalysisLiveLinkWizard(Me.QueryDefinition))
     End Sub
 
     Private Sub OptionItemCopyCodeVB_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OptionItemCopyCodeVB.Click

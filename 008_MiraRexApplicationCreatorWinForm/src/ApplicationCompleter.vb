@@ -82,7 +82,7 @@ Public Class ApplicationCompleter
 		' The installation name is appended with a space only when it is not empty. Example:
 		' "Sales" and "Test" give "Sales Test".
 		myMainForm.Text = myDescriber.ApplicationDescription.Name & _
-				  IIf(Of String)(myDescriber.ApplicationDescription.InstallationName.Length = 0, _
+				  LogicFunctions.IIf(Of String)(myDescriber.ApplicationDescription.InstallationName.Length = 0, _
 				  String.Empty, " " & myDescriber.ApplicationDescription.InstallationName)
 
 		myMainForm.ApplicationCompleter = Me
@@ -544,7 +544,7 @@ Public Class ApplicationCompleter
                    With .ExecuteProcedureInvocationGroupProcedure
                        .EnsurePermissions()
                        .SpecialAction = New SpecialProcedureActions.InvokeWizardSpecialProcedureAction(True, _
-                        Function() New ExecuteProcedureInvocationGroupWizard(ID:=Guid.Empty))
+                        Function() New ExecuteProcedureInvocationGroupWizard(Guid.Empty))
                    End With
                End If
            End With
@@ -1120,7 +1120,7 @@ Public Class ApplicationCompleter
 		End Set
 	End Property
 
-	Public Sub ExecuteSearchTemplate(ByVal searchTemplate As TaskItems.FindViewSearchTemplate)
+	Public Sub ExecuteSearchTemplate(ByVal searchTemplate As FindViewSearchTemplate)
 		If searchTemplate Is Nothing Then Throw New ArgumentNullException("searchTemplate")
 		' Without Query permission the call does nothing. Adding new rows needs both the
 		' template's AllowAddNew and the Add permission.

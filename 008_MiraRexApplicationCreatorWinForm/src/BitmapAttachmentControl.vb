@@ -16,7 +16,7 @@ Public Class BitmapAttachmentControl
     ''' <summary>
     ''' Raised together with DatabaseValueChanged whenever the stored value is replaced or rotated.
     ''' </summary>
-    Public Event ContentChanged As EventHandler
+    Public Event ContentChanged As EventHandler Implements IDataControl.ContentChanged
 
     Protected Sub OnContentChanged()
         RaiseEvent ContentChanged(Me, EventArgs.Empty)
@@ -310,7 +310,7 @@ Public Class BitmapAttachmentControl
             If fileNames.Length = 1 Then
                 Dim fileName As String = fileNames(0)
                 Return IO.File.Exists(fileName) AndAlso _
-                    Me.myField.IsFileNameAcceptable(fileName, ActionableFileExtension.ValidActionTypes.Import)
+                    Me.myField.IsFileNameAcceptable(fileName, ActionableFileExtension.ValidActionTypes.Store)
             End If
         End If
         Return False
@@ -409,7 +409,7 @@ Public Class BitmapAttachmentControl
 
     Private Sub COpen_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles COpen.Click
         Dim filter As New StringBuilder()
-        Dim imageFileExtensions As System.Collections.Specialized.StringCollection = Me.myField.GetAcceptableExtensionsWithoutDot(ActionableFileExtension.ValidActionTypes.Import)
+        Dim imageFileExtensions As System.Collections.Specialized.StringCollection = Me.myField.GetAcceptableExtensionsWithoutDot(ActionableFileExtension.ValidActionTypes.Store)
         Dim first As Boolean
 
         ' Build the file filter to contain only file types that
@@ -454,7 +454,7 @@ Public Class BitmapAttachmentControl
             ' extensions without a GDI+ format are left out.
             Dim filterIndex As Integer = 1
             Dim index As Integer = -1
-            For Each fileExtension As String In Me.myField.GetAcceptableExtensionsWithoutDot(ActionableFileExtension.ValidActionTypes.Import)
+            For Each fileExtension As String In Me.myField.GetAcceptableExtensionsWithoutDot(ActionableFileExtension.ValidActionTypes.Store)
                 If myImageFormats.ContainsKey(fileExtension) Then
                     If filter.Length > 0 Then
                         filter.Append("|"c)

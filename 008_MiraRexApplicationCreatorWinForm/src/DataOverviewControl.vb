@@ -53,7 +53,7 @@ Public Class DataOverviewControl
       ' 40 pixels at a scaling factor of 1; a factor of 1.5 gives 60.
       Dim buttonHeight = CInt(40 * VisualStyleForm.FormScalingFactor)
       Dim columnIndex As Integer
-      For Each command In importantCommands
+      For Each command As IDataOverviewCommand In importantCommands
         Dim button As New Button
         button.Tag = command
         If command.WillOpenForm Then
@@ -107,7 +107,7 @@ Public Class DataOverviewControl
         menu.AutoSizeMode = AutoSizeMode.GrowOnly
         menu.Margin = New Padding(3)
 
-        For Each command In nonImportantCommands
+        For Each command As IDataOverviewCommand In nonImportantCommands
           Dim menuItem As New ToolStripMenuItem
           If command.WillOpenForm Then
             menuItem.Text = command.FriendlyName & "..."
@@ -140,7 +140,7 @@ Public Class DataOverviewControl
 
     ' Must come after EntryFields are filled and before FieldValue is set, because FieldValue
     ' writes into these controls.
-    CtlFieldEntry.CreateEntryControls(Me, ControlUsage.UnboundDialog)
+    CtlFieldEntry.CreateEntryControls(ControlUsage.UnboundDialog)
 
     ' A value passed in by the caller, matched by field name, overrides the definition's own
     ' value.
@@ -505,7 +505,7 @@ Public Class DataOverviewControl
 
 #Region "Properties"
 
-  Public Property ReloadDataEnabled As Boolean = True
+  Public Property ReloadDataEnabled As Boolean = True Implements IDataOverviewUserInterfaceConnector.ReloadDataEnabled
 
   Private WithEvents myDefinition As DataOverviewDefinitionBase
 

@@ -28,7 +28,7 @@ Public Class DataOverviewWizardStepControl
             Me.myWizardStep = CType(value, DataOverviewWizardStep)
             Me.CtlDataOverviewControl.Initialize(Me.myWizardStep.Definition, Me.myWizardStep.FriendlyName, _
                 Me.myWizardStep.Description, Me.myWizardStep.InitialFilterFieldValues, Me.myWizardStep.ShowCommands)
-            Me.CtlDataOverviewControl.ReloadData(True)
+            Me.CtlDataOverviewControl.ReloadData(True, False)
         End Set
     End Property
 

@@ -11,19 +11,19 @@ Public Class EmailTextBox
 
 #Region "Events"
 #Region "ContentChanged"
-    Public Event ContentChanged As EventHandler
+    Public Event ContentChanged As EventHandler Implements IDataControl.ContentChanged
     Protected Sub OnContentChanged()
         RaiseEvent ContentChanged(Me, EventArgs.Empty)
     End Sub
 #End Region
 #Region "DatabaseValueChanged"
-    Public Event DatabaseValueChanged As EventHandler
+    Public Event DatabaseValueChanged As EventHandler Implements IDataControl.DatabaseValueChanged
     Protected Sub OnDatabaseValueChanged()
         RaiseEvent DatabaseValueChanged(Me, EventArgs.Empty)
     End Sub
 #End Region
 #Region "NoEditChanged"
-    Public Event NoEditChanged As EventHandler
+    Public Event NoEditChanged As EventHandler Implements IDataControl.NoEditChanged
     Protected Sub OnNoEditChanged()
         RaiseEvent NoEditChanged(Me, EventArgs.Empty)
     End Sub

@@ -177,7 +177,7 @@ Partial Public Class FieldEntry : Inherits UserControl : Implements IFieldValueR
         ''' </summary>
         ''' <returns>The Item or Nothing if the Item is not in the collection.</returns>
 		<System.Diagnostics.CodeAnalysis.SuppressMessage("Microsoft.Design", "CA1043:UseIntegralOrStringArgumentForIndexers")> _
-        Public Overloads ReadOnly Property Item(ByVal field As Field) As EntryField
+        Default Public Overloads ReadOnly Property Item(ByVal field As Field) As EntryField
             Get
                 Dim result As EntryField = Nothing
                 For Each entryField As EntryField In Me
@@ -200,7 +200,7 @@ Partial Public Class FieldEntry : Inherits UserControl : Implements IFieldValueR
         ''' </summary>
         ''' <param name="fieldName"></param>
         ''' <returns>The Item or Nothing if the Item is not in the collection.</returns>
-        Public Overloads ReadOnly Property Item(ByVal fieldName As String) As EntryField
+        Default Public Overloads ReadOnly Property Item(ByVal fieldName As String) As EntryField
             Get
                 Dim result As EntryField = Nothing
                 If fieldName Is Nothing Then Throw New ArgumentNullException("fieldName")
@@ -989,7 +989,7 @@ Partial Public Class FieldEntry : Inherits UserControl : Implements IFieldValueR
 #End Region
 
 #Region "IFieldValueResolver implementation"
-    Private ReadOnly Property FieldValueToResolve(ByVal field As Field) As Object Implements IFieldValueResolver.Item
+    Private ReadOnly Property FieldValueToResolve(ByVal field As Field) As Object Implements IFieldValueResolver.FieldValue
         Get
             ' DataControl(field) returns Nothing only for a Field absent from EntryFields. A Field
             ' in the list without a control throws from the map lookup instead.

@@ -20,7 +20,7 @@ Public Class FieldValuePairWizardStepControl
             ' Initialwert eintragen
             fieldEntry.FieldValue(Pair.Field) = Pair.Value
             ' Binding einrichten
-            Dim MyBinding As Binding = fieldEntry(Pair.Field).DataBindings.Add("DatabaseValue", Pair, "Value")
+            Dim MyBinding As Binding = fieldEntry.EntryControl(Pair.Field).DataBindings.Add("DatabaseValue", Pair, "Value")
             ' A control that implements IBindingModeControl sets its own update mode; other
             ' controls keep the binding's default, OnValidation.
             Dim BindingMode As IBindingModeControl = TryCast(fieldEntry.EntryControl(Pair.Field), IBindingModeControl)

@@ -163,7 +163,7 @@ Public Class FileAttachmentControl
             Dim fileNames() As String = data.GetData(DataFormats.FileDrop)
             If fileNames.Length = 1 Then
                 Dim fileName As String = fileNames(0)
-                Return File.Exists(fileName) AndAlso myField.IsFileNameAcceptable(fileName, ActionableFileExtension.ValidActionTypes.Import)
+                Return File.Exists(fileName) AndAlso myField.IsFileNameAcceptable(fileName, ActionableFileExtension.ValidActionTypes.Store)
             End If
         End If
         Return False
@@ -178,7 +178,7 @@ Public Class FileAttachmentControl
     Private Sub COpen_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles COpen.Click
         Dim filter As New StringBuilder
         Dim first As Boolean
-        Dim acceptableExtensions As Specialized.StringCollection = myField.GetAcceptableExtensionsWithoutDot(ActionableFileExtension.ValidActionTypes.Import)
+        Dim acceptableExtensions As Specialized.StringCollection = myField.GetAcceptableExtensionsWithoutDot(ActionableFileExtension.ValidActionTypes.Store)
 
         ' For "pdf" and "doc" this builds "Dateianlagen (*.pdf, *.doc)|*.pdf;*.doc"; an empty list
         ' gives "Dateianlagen (*.)|*.".

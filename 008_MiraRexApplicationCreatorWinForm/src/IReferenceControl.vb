@@ -3,4 +3,5 @@
 ''' </summary>
 Public Interface IReferenceControl
     Sub ReloadReferenceData()
+    ReadOnly Property MasterTable() As Table
 End Interface

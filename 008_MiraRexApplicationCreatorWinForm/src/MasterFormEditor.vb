@@ -1184,7 +1184,7 @@ Partial Public Class MasterFormEditor
        ''' Ending edits first commits values still held in a bound control, so they count as
        ''' changes.
        ''' </summary>
-       Public Function HasChanges() As Boolean Implements ICurrentContentDescriber.HasChanges
+       Public Function HasChanges() As Boolean
            EndCurrentEdit()
            Return HasChanges(myMasterForm)
        End Function

@@ -32,7 +32,7 @@ Public Class MultiValueFieldControl
         RaiseEvent DatabaseValueChanged(Me, EventArgs.Empty)
     End Sub
 
-    Public Event NoEditChanged As EventHandler Implements MiraRex.WinForms.Controls.IBindingModeControl.NoEditChanged
+    Public Event NoEditChanged As EventHandler Implements MiraRex.WinForms.Controls.IDataControl.NoEditChanged
     Protected Sub OnNoEditChanged()
         RaiseEvent NoEditChanged(Me, EventArgs.Empty)
     End Sub
@@ -128,7 +128,7 @@ Public Class MultiValueFieldControl
         End Set
     End Property
 
-    Public Property NoEdit() As Boolean Implements IBindingModeControl.NoEdit
+    Public Property NoEdit() As Boolean Implements IDataControl.NoEdit
         Get
             Return Not BrowseEnabled
         End Get

@@ -7,7 +7,7 @@ Imports MiraRex.Utilities
 Public Class PhoneNumberTextBox
 
   Inherits MiraRex.WinForms.Controls.ReferenceBox
-  Implements IDataControl
+  Implements IDataControl, IFullySelectableControl
 
   Public Event ContentChanged As EventHandler Implements IDataControl.ContentChanged
   Public Event DatabaseValueChanged As EventHandler Implements IDataControl.DatabaseValueChanged

@@ -1112,7 +1112,7 @@ Public Class ProcedureDialog
         End If
 
         ' flush the reference data cache
-        ApplicationCreator.WinForms.ReferenceDataCache.Flush()
+        ReferenceDataCache.Flush()
 
       Finally
         Me.Cursor = Cursors.Default

@@ -15,20 +15,20 @@ Public Class ReadOnlyBitmapAttachmentControl
   Inherits UserControl
   Implements IDataControl
 
-  Public Event ContentChanged As EventHandler
+  Public Event ContentChanged As EventHandler Implements IDataControl.ContentChanged
 
   Protected Sub OnContentChanged()
     RaiseEvent ContentChanged(Me, EventArgs.Empty)
   End Sub
 
-  Public Event DatabaseValueChanged As EventHandler
+  Public Event DatabaseValueChanged As EventHandler Implements IDataControl.DatabaseValueChanged
 
   Protected Sub OnDatabaseValueChanged()
     EnableButtons()
     RaiseEvent DatabaseValueChanged(Me, EventArgs.Empty)
   End Sub
 
-  Public Event NoEditChanged As EventHandler
+  Public Event NoEditChanged As EventHandler Implements IDataControl.NoEditChanged
 
   Protected Sub OnNoEditChanged()
     RaiseEvent NoEditChanged(Me, EventArgs.Empty)
@@ -241,14 +241,14 @@ Public Class ReadOnlyBitmapAttachmentControl
       End If
     End If
     If myValue IsNot Nothing AndAlso Not myValue.IsNull Then
-      CSaveFileDialog.FileName = Path.GetFileName(myValue.SourceFileName)
+      CSaveFileDialog.FileName = System.IO.Path.GetFileName(myValue.SourceFileName)
     End If
 
     If CSaveFileDialog.ShowDialog(Me) = DialogResult.OK Then
 
       ' The dot is dropped and the text lowercased to match the dictionary keys. The format
       ' comes from the typed extension, not from the chosen filter.
-      Dim mySelectedExtension As String = Path.GetExtension(CSaveFileDialog.FileName).Substring(1).ToLower()
+      Dim mySelectedExtension As String = System.IO.Path.GetExtension(CSaveFileDialog.FileName).Substring(1).ToLower()
       If myImageFormats.ContainsKey(mySelectedExtension) Then
         Try
           ParentForm.UseWaitCursor = True

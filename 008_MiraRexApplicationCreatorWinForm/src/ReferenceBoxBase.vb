@@ -8,12 +8,12 @@ Public Class ReferenceBoxBase
     Implements IDataControl, IReferenceControl, IFullySelectableControl
 
 #Region "Events"
-    Public Event ContentChanged As EventHandler
+    Public Event ContentChanged As EventHandler Implements IDataControl.ContentChanged
     Protected Sub OnContentChanged()
         RaiseEvent ContentChanged(Me, EventArgs.Empty)
     End Sub
 
-    Public Event DatabaseValueChanged As EventHandler
+    Public Event DatabaseValueChanged As EventHandler Implements IDataControl.DatabaseValueChanged
     Protected Sub OnDatabaseValueChanged()
         RaiseEvent DatabaseValueChanged(Me, EventArgs.Empty)
     End Sub
@@ -28,7 +28,7 @@ Public Class ReferenceBoxBase
         RaiseEvent DBValueChanged(Me, EventArgs.Empty)
     End Sub
 
-    Public Event NoEditChanged As EventHandler
+    Public Event NoEditChanged As EventHandler Implements IDataControl.NoEditChanged
     Protected Sub OnNoEditChanged()
         RaiseEvent NoEditChanged(Me, EventArgs.Empty)
     End Sub
@@ -139,7 +139,7 @@ Public Class ReferenceBoxBase
 
 #Region "Property: Field"
     Private myField As ReferenceField
-    Public Shadows Property Field() As Field
+    Public Shadows Property Field() As Field Implements IDataControl.Field
         Get
             Return myField
         End Get
@@ -302,7 +302,7 @@ Public Class ReferenceBoxBase
 
 #Region "NoEdit"
     Private myNoEdit As Boolean
-    Public Overridable Property NoEdit() As Boolean Implements IFullySelectableControl.NoEdit
+    Public Overridable Property NoEdit() As Boolean Implements IDataControl.NoEdit
         Get
             Return myNoEdit
         End Get

@@ -153,6 +153,11 @@ Public Class ReminderDataOverview
     Partial Private Class EditSelectedReminderCommand
         Inherits InvokeWizardOnSelectedRow
 
+        Friend Sub New()
+            MyBase.New("Edit", Function(args) New EditReminderWizard(args.GuidValue(DefaultObjects.ApplicationDescription.Database.ReminderTable.PrimaryKeyField)), True)
+            FriendlyName = "Bearbeiten"
+        End Sub
+
         ''' <summary>
         ''' Editing is offered only for reminders that have no resolved date.
         ''' </summary>
@@ -190,11 +195,11 @@ Public Class ReminderDataOverview
                                                                                      & "{0}{0}als erledigt kennzeichnen?", _
                                                                                  Environment.NewLine, _
                                                                                  reminders.RowDescriptionByEditView( _
-                                                                                 reminder)))) Then
+                                                                                 reminder, Nothing)))) Then
                 reminder.Item(reminders.IsResolvedField.Name) = True
                 myDataAccessor.SaveData()
                 ' Reloads the list so it shows the saved state.
-                If args.UserInterfaceConnector IsNot Nothing Then args.UserInterfaceConnector.ReloadData(True)
+                If args.UserInterfaceConnector IsNot Nothing Then args.UserInterfaceConnector.ReloadData(True, False)
             End If
         End Sub
     End Class

@@ -592,7 +592,7 @@ Public Class TableEditor
 
   Private Function IsValidForDragDrop(ByVal fileName As String) As Boolean
     Return System.IO.File.Exists(fileName) _
-           AndAlso DirectCast(Me.DataForm.Table, TableTypes.AttachmentTableBase).AttachmentField.IsFileNameAcceptable(fileName, ActionableFileExtension.ValidActionTypes.Insert)
+           AndAlso DirectCast(Me.DataForm.Table, TableTypes.AttachmentTableBase).AttachmentField.IsFileNameAcceptable(fileName, ActionableFileExtension.ValidActionTypes.Store)
   End Function
 
   Private Function IsValidForDragDrop(ByVal data As IDataObject) As Boolean

@@ -21,6 +21,9 @@ Public Class FieldInfo
       Average
       Minimum
       Maximum
+      ''' <summary>TimeSpan and Percent are read by the WinForms result grid (column alignment); nothing here sets them.</summary>
+      TimeSpan
+      Percent
    End Enum
 
    Public Enum ConditionRelationType

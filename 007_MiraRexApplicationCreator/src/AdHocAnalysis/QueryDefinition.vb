@@ -86,7 +86,7 @@ Namespace AdHocAnalysis
 				If formattedData.Columns.Count < keyColumns.Count Then Throw New ArgumentException("keyColumns cannot have more entries than data has columns.")
 				If rowCount > formattedData.Rows.Count Then Throw New ArgumentOutOfRangeException("rowCount", "rowCount cannot be greater than the number of rows in data.")
 				Me.UnformattedData = unformattedData
-				Me.Data = formattedData
+				Me.FormattedData = formattedData
 				Me.KeyColumns = keyColumns
 				Me.RowCount = rowCount
 				Me.WasAborted = wasAborted
@@ -94,7 +94,7 @@ Namespace AdHocAnalysis
 
 			Public ReadOnly Property UnformattedData() As DataTable
 
-			Public ReadOnly Property Data() As DataTable
+			Public ReadOnly Property FormattedData() As DataTable
 			Public ReadOnly Property KeyColumns() As KeyColumnDictionary
 			Public ReadOnly Property RowCount() As Integer
 			Public ReadOnly Property WasAborted() As Boolean

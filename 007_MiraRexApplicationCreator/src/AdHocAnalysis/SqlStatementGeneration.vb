@@ -33,6 +33,10 @@ Namespace AdHocAnalysis
     SuppressNotHumanReadableFields = 16
     ''' <summary>Signals that the target database accepts an ORDER BY clause preceding the query in the given format.</summary>
     AllowCustomPrecedingOrderByExpression = 32
+    ''' <summary>Asked for by the Word live link, which cannot take large numbers; the statement builder does not read it.</summary>
+    NoLargeNumbers = 64
+    ''' <summary>Asked for by the Excel live link, whose statements must fit 255 characters; the wizard checks the length itself.</summary>
+    MaximumLength255 = 128
   End Enum
 
 

@@ -45,6 +45,8 @@ Namespace DataOverview
     ''' </summary>
     Property ReloadDataEnabled() As Boolean
 
+    Sub ReloadReferenceData()
+
     ''' <summary>
     ''' Shows whether the Selection in the DataGridView can be copied to the Clipboard
     ''' </summary>

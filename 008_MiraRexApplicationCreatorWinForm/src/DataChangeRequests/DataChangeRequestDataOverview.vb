@@ -51,7 +51,7 @@ Partial Public Class DataChangeRequestDataOverview
             Me.DefaultCommand = .Add(New ProcessRequestCommand)
             Me.DefaultCommand.Hints.Add(New DataOverviewCommandImageHint(My.Resources.CommandReminderEdit))
 
-            .Add(New ShowMasterForm(ApplicationDescription.Database.DataChangeRequestTable.PrimaryKeyField)).Hints.Add(New DataOverviewCommandImageHint(My.Resources.CommandOpen))
+            .Add(New ShowMasterForm(DefaultObjects.ApplicationDescription.Database.DataChangeRequestTable.PrimaryKeyField)).Hints.Add(New DataOverviewCommandImageHint(My.Resources.CommandOpen))
             .Add(New DataOverviewRefreshCommand).Hints.Add(New DataOverviewCommandImageHint(My.Resources.CommandRefresh))
          End With
       End If
@@ -62,7 +62,7 @@ Partial Public Class DataChangeRequestDataOverview
    ''' before this query is built.
    ''' </summary>
    Public Overrides Function CreateQuery() As AdHocAnalysis.QueryDefinition
-      Return ApplicationDescription.Database.DataChangeRequestTable.CreateQuery(Me.FilterFields(myShowFailedRequestsField).IsTrue, Me.FilterFields(myShowProcessedRequestsField).IsTrue, Me.FilterFields(myLimitRowsField).IsTrue)
+      Return DefaultObjects.ApplicationDescription.Database.DataChangeRequestTable.CreateQuery(Me.FilterFields(myShowFailedRequestsField).IsTrue, Me.FilterFields(myShowProcessedRequestsField).IsTrue, Me.FilterFields(myLimitRowsField).IsTrue)
    End Function
 
    Private Class ProcessRequestCommand
@@ -72,7 +72,7 @@ Partial Public Class DataChangeRequestDataOverview
          If MyBase.CanExecute(args) Then
             ' If the state cannot be read, the fallback Realized makes the command unavailable
             ' rather than letting it run.
-            Dim state = args.FieldValueTyped(Of TableTypes.DataChangeRequestTable.StateValue)(args.Query.FindFieldInfo(ApplicationDescription.Database.DataChangeRequestTable.StateField).Field, TableTypes.DataChangeRequestTable.StateValue.Realized)
+            Dim state = args.FieldValueTyped(Of TableTypes.DataChangeRequestTable.StateValue)(args.Query.FindFieldInfo(DefaultObjects.ApplicationDescription.Database.DataChangeRequestTable.StateField).Field, TableTypes.DataChangeRequestTable.StateValue.Realized)
             ' Only requests waiting for a first run or for reprocessing can be processed; this
             ' must match ExecuteDataChangeRequestTableAction.CanOffer.
             Return state = TableTypes.DataChangeRequestTable.StateValue.NewRequest Or state = TableTypes.DataChangeRequestTable.StateValue.Failed
@@ -83,7 +83,7 @@ Partial Public Class DataChangeRequestDataOverview
 
       Public Sub New()
          ' A new wizard is created for each run, keyed by the selected row's primary key.
-         MyBase.New("ProcessRequest", Function(args) New ExecuteDataChangeRequestWizard(args.GuidValue(ApplicationDescription.Database.DataChangeRequestTable.PrimaryKeyField)), True)
+         MyBase.New("ProcessRequest", Function(args) New ExecuteDataChangeRequestWizard(args.GuidValue(DefaultObjects.ApplicationDescription.Database.DataChangeRequestTable.PrimaryKeyField)), True)
       End Sub
    End Class
 End Class

@@ -118,7 +118,7 @@ Public Class DataChangeRequestPrintData
 
    Public ReadOnly Property ApplicationName() As String
       Get
-         Return ApplicationDescription.Name
+         Return DefaultObjects.ApplicationDescription.Name
       End Get
    End Property
 End Class

@@ -10,7 +10,7 @@ Partial Public Class DataEncryptedTextBox
 		InitializeComponent()
 	End Sub
 
-	Event ContentChanged(ByVal sender As Object, ByVal e As System.EventArgs) Implements MiraRex.WinForms.Controls.IFullySelectableControl.ContentChanged
+	Event ContentChanged(ByVal sender As Object, ByVal e As System.EventArgs) Implements IDataControl.ContentChanged
 	Protected Sub OnContentChanged()
 		RaiseEvent ContentChanged(Me, EventArgs.Empty)
 	End Sub

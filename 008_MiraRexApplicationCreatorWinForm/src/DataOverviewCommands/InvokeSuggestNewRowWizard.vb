@@ -18,7 +18,7 @@ Public Class InvokeSuggestNewRowWizard
     Public Sub New(ByVal viewName As String, ByVal et As Table)
         ' VB requires MyBase.New as the first statement, so et is validated afterwards. The
         ' factory captures et and passes Guid.Empty instead of a row key.
-        MyBase.New(viewName, Function() New DataChangeRequestWizard(et, Guid.Empty), False)
+        MyBase.New(viewName, Function() New DataChangeRequests.DataChangeRequestWizard(et, Guid.Empty), False)
         If et Is Nothing Then Throw New ArgumentNullException("et")
         ' A table whose IsNew is True is rejected.
         If et.IsNew Then Throw New InvalidOperationException("Die Tabelle darf noch nicht in der ApplicationCreator enthalten sein.")

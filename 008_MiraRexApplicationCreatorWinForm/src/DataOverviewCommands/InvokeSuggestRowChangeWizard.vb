@@ -21,10 +21,10 @@ Public Class InvokeSuggestRowChangeWizard
     Public Sub New(ByVal viewName As String, ByVal pk As PrimaryKeyField)
         ' MyBase.New must come first, so pk is checked afterwards. Each time the factory runs, it
         ' reads the selected row's key from pk and builds the wizard for pk.Parent.
-        MyBase.New(viewName, Function(args) New DataChangeRequestWizard(pk.Parent, args.GuidValue(pk)), False)
+        MyBase.New(viewName, Function(args) New DataChangeRequests.DataChangeRequestWizard(pk.Parent, args.GuidValue(pk)), False)
         ' A field with no parent table is rejected, because the wizard's table comes from the
         ' field's parent.
-        If pk.ParentObject Is Nothing Then Throw New ArgumentNullException("Das Field pk ist keiner Tabelle zugeordnet.")
+        If pk.Parent Is Nothing Then Throw New ArgumentNullException("Das Field pk ist keiner Tabelle zugeordnet.")
     End Sub
 
     ''' <summary>
@@ -38,7 +38,7 @@ Public Class InvokeSuggestRowChangeWizard
     Public Sub New(ByVal viewName As String, ByVal rf As ReferenceField)
         ' The wizard targets the referenced master table and uses the key that rf holds in the
         ' selected row.
-        MyBase.New(viewName, Function(args) New DataChangeRequestWizard(rf.MasterTable, args.GuidValue(rf)), False)
+        MyBase.New(viewName, Function(args) New DataChangeRequests.DataChangeRequestWizard(rf.MasterTable, args.GuidValue(rf)), False)
     End Sub
 
 End Class

@@ -10,7 +10,7 @@ Public Class ProcedureHint
 	Inherits HintBase
 
 	Private ReadOnly myExporter As IDataExporter
-	Private ReadOnly myFileNameSpecifications As New FileNameSpecificationCollection
+	Private ReadOnly myFileNameSpecifications As New FileNameSpecificationCollection(True)
 
 	Public Sub New(ByVal exporter As IDataExporter)
 		If exporter Is Nothing Then Throw New ArgumentNullException("exporter")

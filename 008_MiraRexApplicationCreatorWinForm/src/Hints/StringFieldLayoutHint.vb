@@ -30,6 +30,11 @@ Public Class StringFieldLayoutHint
 		myWordWrap = wordWrap
 	End Sub
 
+	''' <summary>Wraps words, as a multi-line TextBox does by default.</summary>
+	Public Sub New(ByVal displayLines As Integer, ByVal acceptsReturn As Boolean, ByVal acceptsTab As Boolean)
+		Me.New(displayLines, acceptsReturn, acceptsTab, True)
+	End Sub
+
 	'<include path='Hints/item[@name="StringFieldLayoutHint3"]/doc/*' />
 	Public Sub New(ByVal characterCasing As CharacterCasing)
 		myCharacterCasing = characterCasing

@@ -8,6 +8,13 @@ Namespace TableActions
 
 #Region "Constructor/Finisher"
 
+    ''' <summary>The reminder refers to the row the action was invoked from.</summary>
+    Public Sub New()
+      MyBase.New("AddReminder", TableActionOptions.AllowedOnUnchangedRow Or TableActionOptions.AllowedOnAnyForm, _
+                 Function(args) New MiraRex.ApplicationCreator.Wizards.NewReminderWizard(args.Table, args.InvokingPrimaryKey))
+      Me.FriendlyName = "Neue Wiedervorlage"
+    End Sub
+
     ''' <summary>
     ''' Creates a new instance of <c>AddReminderTableAction</c> for every
     ''' <see cref="Table" /> that is not a system table and has a master form,

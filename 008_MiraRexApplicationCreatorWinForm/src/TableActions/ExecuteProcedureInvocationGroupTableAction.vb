@@ -7,5 +7,11 @@ Public Class ExecuteProcedureInvocationGroupTableAction
         MyBase.New(viewName, options, Function(args) New ExecuteProcedureInvocationGroupWizard(args.InvokingPrimaryKey))
     End Sub
 
+    ''' <summary>The action that ApplicationCompleter adds to the invocation group table, named like its wizard.</summary>
+    Public Sub New()
+        Me.New("ExecuteProcedureInvocationGroup", TableActionOptions.AllowedOnAnyAvailableRowOnAnyForm)
+        Me.FriendlyName = "Befehlsgruppe ausführen"
+    End Sub
+
 End Class
 End Namespace

@@ -12,5 +12,11 @@ Friend Class UndoLoggedRowChangeAction
         If row_change_log Is Nothing Then Throw New ArgumentNullException("row_change_log")
     End Sub
 
+    ''' <summary>The action that DefaultForms adds to the row change log, named like its wizard; a logged change is a saved row.</summary>
+    Public Sub New(ByVal row_change_log As RowChangeLogTable)
+        Me.New("UndoLoggedRowChange", TableActionOptions.AllowedOnUnchangedRow Or TableActionOptions.AllowedOnAnyForm, row_change_log)
+        Me.FriendlyName = "Änderung rückgängig machen"
+    End Sub
+
 End Class
 End Namespace
