@@ -241,7 +241,7 @@ Public Class DataOverviewControl
     End Select
   End Function
 
-  Public Sub ReloadReferenceData() Implements IDataOverviewUserInterfaceConnector.ReloadReferenceData
+  Public Sub ReloadReferenceData()
     CtlFieldEntry.ReloadReferenceData()
   End Sub
 

@@ -45,8 +45,6 @@ Namespace DataOverview
     ''' </summary>
     Property ReloadDataEnabled() As Boolean
 
-    Sub ReloadReferenceData()
-
     ''' <summary>
     ''' Shows whether the Selection in the DataGridView can be copied to the Clipboard
     ''' </summary>
