@@ -241,7 +241,7 @@ Public Class DataOverviewControl
     End Select
   End Function
 
-  Public Sub ReloadReferenceData()
+  Public Sub ReloadReferenceData() Implements IDataOverviewUserInterfaceConnector.ReloadReferenceData
     CtlFieldEntry.ReloadReferenceData()
   End Sub
 

@@ -171,7 +171,7 @@ Public Class DataOverviewForm
         Return Me.myDataOverviewControl.QueryYesNoCancelMessage(message)
     End Function
 
-    Public Sub ReloadReferenceData() Implements IDataDocument.ReloadReferenceData
+    Public Sub ReloadReferenceData() Implements IDataOverviewUserInterfaceConnector.ReloadReferenceData, IDataDocument.ReloadReferenceData
         Me.myDataOverviewControl.ReloadReferenceData()
     End Sub
 
