@@ -21,6 +21,9 @@ Public Class FieldInfo
       Average
       Minimum
       Maximum
+      ''' <summary>TimeSpan and Percent are read by the WinForms result grid (column alignment); nothing here sets them.</summary>
+      TimeSpan
+      Percent
    End Enum
 
    Public Enum ConditionRelationType
@@ -285,6 +288,7 @@ Public Class FieldInfo
       RaiseEvent ParentChanged(Me, e)
    End Sub
 
+   <XmlIgnore()> _
    Public Property Parent As TableNodeBase Implements IParented(Of TableNodeBase).Parent
       Get
          Return myParent
