@@ -1,4 +1,5 @@
 Imports System.IO
+Imports MiraRex.ApplicationCreator.WinForms
 Imports Xunit
 
 Public Class AnsatzerfassungControlTests
@@ -40,7 +41,7 @@ Public Class AnsatzerfassungControlTests
                 grid.CurrentCell.Value = 75000.4D
                 MakeCurrent(erfassung, "01.2110.00.5400.000000", "Ansatz2")
                 grid.CurrentCell.Value = 71000D
-                erfassung.PerformCommand(ApplicationCreator.WinForms.IDataDocument.DataDocumentCommand.Save, False)
+                erfassung.PerformCommand(IDataDocument.DataDocumentCommand.Save, False)
                 Assert.False(erfassung.CheckHasChangesNotSaved())
             Finally
                 Close(erfassung)
@@ -74,7 +75,7 @@ Public Class AnsatzerfassungControlTests
                 ' One per Sachbuchteil.Gliederung.Objekt.Gruppierung (11) and one per Unterkonto (12).
                 Assert.Equal(35, Shown(erfassung).Count)
                 Assert.Equal(279300D, Row(erfassung, "01.0200.00.4100 gesamt").Ansatz2)
-                erfassung.PerformCommand(ApplicationCreator.WinForms.IDataDocument.DataDocumentCommand.Save, False)
+                erfassung.PerformCommand(IDataDocument.DataDocumentCommand.Save, False)
                 Assert.Equal(35, Shown(erfassung).Count)
                 subtotals.Checked = False
                 Assert.Equal(12, Shown(erfassung).Count)
@@ -255,6 +256,54 @@ Public Class AnsatzerfassungControlTests
             Assert.Equal(1, pages)
         Finally
             Close(erfassung)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub TheGrowthWizardRaisesTheShownAnsaetze()
+        Dim erfassung As AnsatzerfassungControl = Open(SampleFile.SamplePath)
+        Try
+            Find(Of TextBox)(erfassung, "cFilterGliederung").Text = "2110;6300"
+            AnswerNextDialog(Sub(dialog) FinishWizard(dialog, "Percent", 10D, "Year3", False))
+            Find(Of Button)(erfassung, "CCalculate").PerformClick()
+            Assert.Equal(99000D, Row(erfassung, "01.2110.00.1710.000000").Ansatz2)
+            Assert.Equal(92000D, Row(erfassung, "01.2110.00.1710.000000").Ansatz3)
+            Assert.Equal(165000D, Row(erfassung, "02.6300.00.9500.000000").Ansatz2)
+            ' Read-only and hidden rows keep their Ansätze.
+            Assert.Equal(220000D, Row(erfassung, "01.6300.00.5100.000000").Ansatz2)
+            Assert.Equal(13500D, Row(erfassung, "01.0200.00.1100.000000").Ansatz2)
+            Assert.True(erfassung.CheckHasChangesNotSaved())
+            Assert.Equal(99000D, Total(erfassung, 1, "Ansatz2"))
+        Finally
+            Close(erfassung)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub TheCommentsWizardShowsTheOutgoingCommentAndKeepsTheAnswer()
+        Dim fileName As String = CopyOfSample()
+        Try
+            Dim erfassung As AnsatzerfassungControl = Open(fileName)
+            Try
+                Dim shownComment As String = Nothing
+                AnswerNextDialog(Sub(dialog)
+                                     shownComment = AllControls(dialog).OfType(Of TextBox)().First(Function(box) box.ReadOnly).Text
+                                     FinishWizard(dialog, "IncomingComment", "Eingetragen.")
+                                 End Sub)
+                erfassung.CheckComments(True, False)
+                Assert.Equal(erfassung.Store.OutgoingComment, shownComment)
+                Assert.Equal("Eingetragen.", erfassung.Store.IncomingComment)
+                Assert.True(erfassung.CheckHasChangesNotSaved())
+                erfassung.PerformCommand(IDataDocument.DataDocumentCommand.Save, False)
+            Finally
+                Close(erfassung)
+            End Try
+            Using store As New Store(fileName)
+                store.Load()
+                Assert.Equal("Eingetragen.", store.IncomingComment)
+            End Using
+        Finally
+            File.Delete(fileName)
         End Try
     End Sub
 

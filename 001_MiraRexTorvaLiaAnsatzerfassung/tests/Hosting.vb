@@ -1,4 +1,6 @@
 Imports System.IO
+Imports MiraRex.ApplicationCreator
+Imports MiraRex.ApplicationCreator.WinForms
 Imports Xunit
 
 ' The controls share one display and one message loop, so the tests run one after another.
@@ -14,7 +16,16 @@ Friend Module Hosting
         Return fileName
     End Function
 
+    ''' <summary>The offline client's start (AppStart) builds a completer without a database; wizards find their step controls through it.</summary>
+    Private Class OfflineApplicationDescriber
+        Implements IApplicationDescriber
+        Public ReadOnly Property ApplicationDescription As New ApplicationDescription("Ansatzerfassung") With {.Database = New DatabaseDefinition("Ansatzerfassung")} Implements IApplicationDescriber.ApplicationDescription
+    End Class
+
     Function Open(ByVal fileName As String) As AnsatzerfassungControl
+        If ApplicationCompleter.DefaultApplicationCompleter Is Nothing Then
+            Dim completer As New ApplicationCompleter(New OfflineApplicationDescriber, New SqlServer.SqlFactory(New ConstantConnectionStringGetter("offline: no database")), New AlwaysTrueRoleMembershipChecker, New ApplicationMainForm, False)
+        End If
         Dim form As New Form With {.Size = New Size(1200, 800), .Text = "Ansatzerfassung"}
         Dim erfassung As New AnsatzerfassungControl
         erfassung.ReconnectToDatabaseVisible = False
@@ -79,5 +90,18 @@ Friend Module Hosting
                                End Sub
         timer.Start()
     End Sub
+
+    ''' <summary>Fills in a wizard's current step as its step control would, then presses Finish.</summary>
+    Sub FinishWizard(ByVal dialog As Form, ByVal ParamArray values() As Object)
+        Dim wizardStep = DirectCast(DirectCast(dialog, WizardDialog).Wizard.CurrentStep, Wizards.FieldValuePairWizardStep)
+        For index As Integer = 0 To values.Length - 1 Step 2
+            wizardStep(CStr(values(index))) = values(index + 1)
+        Next
+        DirectCast(AllControls(dialog).First(Function(c) c.Name = "CFinish"), Button).PerformClick()
+    End Sub
+
+    Function AllControls(ByVal parent As Control) As IEnumerable(Of Control)
+        Return parent.Controls.Cast(Of Control)().SelectMany(Function(c) {c}.Concat(AllControls(c)))
+    End Function
 
 End Module
