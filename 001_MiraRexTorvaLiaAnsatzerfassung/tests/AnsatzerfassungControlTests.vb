@@ -6,8 +6,7 @@ Public Class AnsatzerfassungControlTests
 
     <Fact>
     Public Sub LoadsAFileAndShowsItsRowsAndTotals()
-        Dim erfassung As AnsatzerfassungControl = Open(SampleFile.SamplePath)
-        Try
+        Using erfassung As AnsatzerfassungControl = Open(SampleFile.SamplePath)
             Dim rows = Shown(erfassung)
             Assert.Equal(12, rows.Count)
             Assert.Equal("01.0200.00.1100.000000", rows(0).HaushaltsstelleNummer)
@@ -25,17 +24,14 @@ Public Class AnsatzerfassungControlTests
             Assert.Equal(150000D, Total(erfassung, 2, "Ansatz2"))
             Find(Of RadioButton)(erfassung, "cTotalAll").Checked = True
             Assert.Equal(849300D, Total(erfassung, 2, "Ansatz2"))
-        Finally
-            Close(erfassung)
-        End Try
+        End Using
     End Sub
 
     <Fact>
     Public Sub EditedAnsaetzeAreSavedAndLoadedAgainAsChanged()
         Dim fileName As String = CopyOfSample()
         Try
-            Dim erfassung As AnsatzerfassungControl = Open(fileName)
-            Try
+            Using erfassung As AnsatzerfassungControl = Open(fileName)
                 MakeCurrent(erfassung, "01.2110.00.5400.000000", "Ansatz3")
                 Dim grid As DataGridView = Find(Of DataGridView)(erfassung, "cMainGrid")
                 grid.CurrentCell.Value = 75000.4D
@@ -43,12 +39,9 @@ Public Class AnsatzerfassungControlTests
                 grid.CurrentCell.Value = 71000D
                 erfassung.PerformCommand(IDataDocument.DataDocumentCommand.Save, False)
                 Assert.False(erfassung.CheckHasChangesNotSaved())
-            Finally
-                Close(erfassung)
-            End Try
+            End Using
 
-            erfassung = Open(fileName)
-            Try
+            Using erfassung As AnsatzerfassungControl = Open(fileName)
                 Dim edited = Row(erfassung, "01.2110.00.5400.000000")
                 ' An entered Ansatz is rounded to whole euros; the row stays changed for a later database save.
                 Assert.Equal(75000D, edited.Ansatz3)
@@ -56,9 +49,7 @@ Public Class AnsatzerfassungControlTests
                 Assert.Equal(DataRowState.Modified, edited.RowState)
                 Find(Of RadioButton)(erfassung, "cFilterChanged").Checked = True
                 Assert.Equal({"01.2110.00.5400.000000"}, Shown(erfassung).Select(Function(r) r.HaushaltsstelleNummer))
-            Finally
-                Close(erfassung)
-            End Try
+            End Using
         Finally
             File.Delete(fileName)
         End Try
@@ -68,8 +59,7 @@ Public Class AnsatzerfassungControlTests
     Public Sub SubtotalRowsComeAndGoAndAreNotSaved()
         Dim fileName As String = CopyOfSample()
         Try
-            Dim erfassung As AnsatzerfassungControl = Open(fileName)
-            Try
+            Using erfassung As AnsatzerfassungControl = Open(fileName)
                 Dim subtotals = Find(Of CheckBox)(erfassung, "cIncludeSubtotalRows")
                 subtotals.Checked = True
                 ' One per Sachbuchteil.Gliederung.Objekt.Gruppierung (11) and one per Unterkonto (12).
@@ -79,9 +69,7 @@ Public Class AnsatzerfassungControlTests
                 Assert.Equal(35, Shown(erfassung).Count)
                 subtotals.Checked = False
                 Assert.Equal(12, Shown(erfassung).Count)
-            Finally
-                Close(erfassung)
-            End Try
+            End Using
             Using store As New Store(fileName)
                 store.Load()
                 Assert.Equal(12, store.Data.AnsatzerfassungSelect.Count)
@@ -93,8 +81,7 @@ Public Class AnsatzerfassungControlTests
 
     <Fact>
     Public Sub FiltersShowTheRowsTheyName()
-        Dim erfassung As AnsatzerfassungControl = Open(SampleFile.SamplePath)
-        Try
+        Using erfassung As AnsatzerfassungControl = Open(SampleFile.SamplePath)
             Dim count = Function() Shown(erfassung).Count
             Dim check = Sub(name As String, value As Boolean) Find(Of CheckBox)(erfassung, name).Checked = value
             Dim radio = Sub(name As String) Find(Of RadioButton)(erfassung, name).Checked = True
@@ -133,15 +120,12 @@ Public Class AnsatzerfassungControlTests
             Assert.Equal(8, count())
             notBewirtschafter.SelectedIndex = 1
             Assert.Equal(10, count())
-        Finally
-            Close(erfassung)
-        End Try
+        End Using
     End Sub
 
     <Fact>
     Public Sub ErlaeuterungenAreShownAndCopiedIntoTheFirstPlanYear()
-        Dim erfassung As AnsatzerfassungControl = Open(SampleFile.SamplePath)
-        Try
+        Using erfassung As AnsatzerfassungControl = Open(SampleFile.SamplePath)
             Dim panel = Find(Of Control)(erfassung, "CErlaeuterungenPanel")
             Find(Of CheckBox)(erfassung, "CShowErlaeuterungen").Checked = False
             Assert.False(panel.Visible)
@@ -162,15 +146,12 @@ Public Class AnsatzerfassungControlTests
             Assert.Equal("Malerarbeiten Flure", Row(erfassung, "01.2110.00.5000.000000").Erlaeuterung2)
             Assert.True(Row(erfassung, "01.6300.00.5100.000000").IsErlaeuterung2Null())
             Assert.True(erfassung.CheckHasChangesNotSaved())
-        Finally
-            Close(erfassung)
-        End Try
+        End Using
     End Sub
 
     <Fact>
     Public Sub CopiesAllRowsToTheClipboard()
-        Dim erfassung As AnsatzerfassungControl = Open(SampleFile.SamplePath)
-        Try
+        Using erfassung As AnsatzerfassungControl = Open(SampleFile.SamplePath)
             Find(Of TextBox)(erfassung, "cFilterSachbuchteil").Text = "02"
             Find(Of Button)(erfassung, "CCopy").PerformClick()
             Dim lines() As String = Clipboard.GetText().Split({Environment.NewLine}, StringSplitOptions.RemoveEmptyEntries)
@@ -179,43 +160,32 @@ Public Class AnsatzerfassungControlTests
             Assert.EndsWith("Erläuterung 2028", lines(0))
             Assert.Contains(vbTab & "Unterhaltung der Schulgebäude" & vbTab, lines(6))
             Assert.EndsWith("Dachsanierung Turnhalle" & vbTab & "Fenster Altbau" & vbTab & "Malerarbeiten Flure" & vbTab, lines(6))
-        Finally
-            Close(erfassung)
-        End Try
+        End Using
     End Sub
 
     <Fact>
     Public Sub CopiesTheFirstPlanYearIntoTheSecond()
-        Dim erfassung As AnsatzerfassungControl = Open(SampleFile.SamplePath)
-        Try
+        Using erfassung As AnsatzerfassungControl = Open(SampleFile.SamplePath)
             MakeCurrent(erfassung, "01.0200.00.4100.000000")
             Find(Of Button)(erfassung, "CCopyValue").PerformClick()
             Application.DoEvents()
             Assert.Equal(271000D, Row(erfassung, "01.0200.00.4100.000000").Ansatz3)
             Assert.True(erfassung.CheckHasChangesNotSaved())
             Assert.Equal(440400D + 271000D, Total(erfassung, 2, "Ansatz3"))
-        Finally
-            Close(erfassung)
-        End Try
+        End Using
     End Sub
 
     <Fact>
     Public Sub TheFontSizeIsKeptPerWorkstation()
-        Dim erfassung As AnsatzerfassungControl = Open(SampleFile.SamplePath)
-        Try
+        Using erfassung As AnsatzerfassungControl = Open(SampleFile.SamplePath)
             Find(Of ComboBox)(erfassung, "CFontSize").SelectedIndex = 6
             Assert.Equal(12.0F, Find(Of DataGridView)(erfassung, "cMainGrid").Font.Size)
-        Finally
-            Close(erfassung)
-        End Try
-        erfassung = Open(SampleFile.SamplePath)
-        Try
+        End Using
+        Using erfassung As AnsatzerfassungControl = Open(SampleFile.SamplePath)
             Assert.Equal("12 pt", Find(Of ComboBox)(erfassung, "CFontSize").Text)
             Assert.Equal(12.0F, Find(Of DataGridView)(erfassung, "cMainGrid").Font.Size)
             Find(Of ComboBox)(erfassung, "CFontSize").SelectedIndex = 2
-        Finally
-            Close(erfassung)
-        End Try
+        End Using
     End Sub
 
     <Fact>
@@ -239,8 +209,7 @@ Public Class AnsatzerfassungControlTests
     Public Sub PreviewsThePrintOfTheShownRows()
         ' Without a printer the preview shows a message box instead (here: cupsd with a cups-pdf printer).
         Assert.True(New Drawing.Printing.PrinterSettings().IsValid, "no printer installed")
-        Dim erfassung As AnsatzerfassungControl = Open(SampleFile.SamplePath)
-        Try
+        Using erfassung As AnsatzerfassungControl = Open(SampleFile.SamplePath)
             Find(Of TextBox)(erfassung, "cFilterGliederung").Text = "2110"
             Dim pages As Integer
             AnswerNextDialog(Sub(dialog)
@@ -254,15 +223,12 @@ Public Class AnsatzerfassungControlTests
                              End Sub)
             Find(Of Button)(erfassung, "cPrint").PerformClick()
             Assert.Equal(1, pages)
-        Finally
-            Close(erfassung)
-        End Try
+        End Using
     End Sub
 
     <Fact>
     Public Sub TheGrowthWizardRaisesTheShownAnsaetze()
-        Dim erfassung As AnsatzerfassungControl = Open(SampleFile.SamplePath)
-        Try
+        Using erfassung As AnsatzerfassungControl = Open(SampleFile.SamplePath)
             Find(Of TextBox)(erfassung, "cFilterGliederung").Text = "2110;6300"
             AnswerNextDialog(Sub(dialog) FinishWizard(dialog, "Percent", 10D, "Year3", False))
             Find(Of Button)(erfassung, "CCalculate").PerformClick()
@@ -274,17 +240,14 @@ Public Class AnsatzerfassungControlTests
             Assert.Equal(13500D, Row(erfassung, "01.0200.00.1100.000000").Ansatz2)
             Assert.True(erfassung.CheckHasChangesNotSaved())
             Assert.Equal(99000D, Total(erfassung, 1, "Ansatz2"))
-        Finally
-            Close(erfassung)
-        End Try
+        End Using
     End Sub
 
     <Fact>
     Public Sub TheCommentsWizardShowsTheOutgoingCommentAndKeepsTheAnswer()
         Dim fileName As String = CopyOfSample()
         Try
-            Dim erfassung As AnsatzerfassungControl = Open(fileName)
-            Try
+            Using erfassung As AnsatzerfassungControl = Open(fileName)
                 Dim shownComment As String = Nothing
                 AnswerNextDialog(Sub(dialog)
                                      shownComment = AllControls(dialog).OfType(Of TextBox)().First(Function(box) box.ReadOnly).Text
@@ -295,9 +258,7 @@ Public Class AnsatzerfassungControlTests
                 Assert.Equal("Eingetragen.", erfassung.Store.IncomingComment)
                 Assert.True(erfassung.CheckHasChangesNotSaved())
                 erfassung.PerformCommand(IDataDocument.DataDocumentCommand.Save, False)
-            Finally
-                Close(erfassung)
-            End Try
+            End Using
             Using store As New Store(fileName)
                 store.Load()
                 Assert.Equal("Eingetragen.", store.IncomingComment)

@@ -36,14 +36,10 @@ Friend Module Hosting
         form.Controls.Add(erfassung)
         form.Show()
         Application.DoEvents()
+        ' Disposing the control (a Using block) closes its window.
+        AddHandler erfassung.Disposed, Sub() form.Dispose()
         Return erfassung
     End Function
-
-    Sub Close(ByVal erfassung As AnsatzerfassungControl)
-        Dim form As Form = erfassung.ParentForm
-        form.Close()
-        form.Dispose()
-    End Sub
 
     Function Find(Of T As Control)(ByVal parent As Control, ByVal name As String) As T
         Return DirectCast(parent.Controls.Find(name, True)(0), T)
