@@ -29,54 +29,50 @@ Public Class AnsatzerfassungControlTests
 
     <Fact>
     Public Sub EditedAnsaetzeAreSavedAndLoadedAgainAsChanged()
-        Dim fileName As String = CopyOfSample()
-        Try
-            Using erfassung As AnsatzerfassungControl = Open(fileName)
-                MakeCurrent(erfassung, "01.2110.00.5400.000000", "Ansatz3")
-                Dim grid As DataGridView = Find(Of DataGridView)(erfassung, "cMainGrid")
-                grid.CurrentCell.Value = 75000.4D
-                MakeCurrent(erfassung, "01.2110.00.5400.000000", "Ansatz2")
-                grid.CurrentCell.Value = 71000D
-                erfassung.PerformCommand(IDataDocument.DataDocumentCommand.Save, False)
-                Assert.False(erfassung.CheckHasChangesNotSaved())
-            End Using
+        OnCopyOfSample(
+            Sub(fileName)
+                Using erfassung As AnsatzerfassungControl = Open(fileName)
+                    MakeCurrent(erfassung, "01.2110.00.5400.000000", "Ansatz3")
+                    Dim grid As DataGridView = Find(Of DataGridView)(erfassung, "cMainGrid")
+                    grid.CurrentCell.Value = 75000.4D
+                    MakeCurrent(erfassung, "01.2110.00.5400.000000", "Ansatz2")
+                    grid.CurrentCell.Value = 71000D
+                    erfassung.PerformCommand(IDataDocument.DataDocumentCommand.Save, False)
+                    Assert.False(erfassung.CheckHasChangesNotSaved())
+                End Using
 
-            Using erfassung As AnsatzerfassungControl = Open(fileName)
-                Dim edited = Row(erfassung, "01.2110.00.5400.000000")
-                ' An entered Ansatz is rounded to whole euros; the row stays changed for a later database save.
-                Assert.Equal(75000D, edited.Ansatz3)
-                Assert.Equal(71000D, edited.Ansatz2)
-                Assert.Equal(DataRowState.Modified, edited.RowState)
-                Find(Of RadioButton)(erfassung, "cFilterChanged").Checked = True
-                Assert.Equal({"01.2110.00.5400.000000"}, Shown(erfassung).Select(Function(r) r.HaushaltsstelleNummer))
-            End Using
-        Finally
-            File.Delete(fileName)
-        End Try
+                Using erfassung As AnsatzerfassungControl = Open(fileName)
+                    Dim edited = Row(erfassung, "01.2110.00.5400.000000")
+                    ' An entered Ansatz is rounded to whole euros; the row stays changed for a later database save.
+                    Assert.Equal(75000D, edited.Ansatz3)
+                    Assert.Equal(71000D, edited.Ansatz2)
+                    Assert.Equal(DataRowState.Modified, edited.RowState)
+                    Find(Of RadioButton)(erfassung, "cFilterChanged").Checked = True
+                    Assert.Equal({"01.2110.00.5400.000000"}, Shown(erfassung).Select(Function(r) r.HaushaltsstelleNummer))
+                End Using
+            End Sub)
     End Sub
 
     <Fact>
     Public Sub SubtotalRowsComeAndGoAndAreNotSaved()
-        Dim fileName As String = CopyOfSample()
-        Try
-            Using erfassung As AnsatzerfassungControl = Open(fileName)
-                Dim subtotals = Find(Of CheckBox)(erfassung, "cIncludeSubtotalRows")
-                subtotals.Checked = True
-                ' One per Sachbuchteil.Gliederung.Objekt.Gruppierung (11) and one per Unterkonto (12).
-                Assert.Equal(35, Shown(erfassung).Count)
-                Assert.Equal(279300D, Row(erfassung, "01.0200.00.4100 gesamt").Ansatz2)
-                erfassung.PerformCommand(IDataDocument.DataDocumentCommand.Save, False)
-                Assert.Equal(35, Shown(erfassung).Count)
-                subtotals.Checked = False
-                Assert.Equal(12, Shown(erfassung).Count)
-            End Using
-            Using store As New Store(fileName)
-                store.Load()
-                Assert.Equal(12, store.Data.AnsatzerfassungSelect.Count)
-            End Using
-        Finally
-            File.Delete(fileName)
-        End Try
+        OnCopyOfSample(
+            Sub(fileName)
+                Using erfassung As AnsatzerfassungControl = Open(fileName)
+                    Dim subtotals = Find(Of CheckBox)(erfassung, "cIncludeSubtotalRows")
+                    subtotals.Checked = True
+                    ' One per Sachbuchteil.Gliederung.Objekt.Gruppierung (11) and one per Unterkonto (12).
+                    Assert.Equal(35, Shown(erfassung).Count)
+                    Assert.Equal(279300D, Row(erfassung, "01.0200.00.4100 gesamt").Ansatz2)
+                    erfassung.PerformCommand(IDataDocument.DataDocumentCommand.Save, False)
+                    Assert.Equal(35, Shown(erfassung).Count)
+                    subtotals.Checked = False
+                    Assert.Equal(12, Shown(erfassung).Count)
+                End Using
+                Using store As New Store(fileName)
+                    store.Load()
+                    Assert.Equal(12, store.Data.AnsatzerfassungSelect.Count)
+                End Using
+            End Sub)
     End Sub
 
     <Fact>
@@ -245,27 +241,25 @@ Public Class AnsatzerfassungControlTests
 
     <Fact>
     Public Sub TheCommentsWizardShowsTheOutgoingCommentAndKeepsTheAnswer()
-        Dim fileName As String = CopyOfSample()
-        Try
-            Using erfassung As AnsatzerfassungControl = Open(fileName)
-                Dim shownComment As String = Nothing
-                AnswerNextDialog(Sub(dialog)
-                                     shownComment = AllControls(dialog).OfType(Of TextBox)().First(Function(box) box.ReadOnly).Text
-                                     FinishWizard(dialog, "IncomingComment", "Eingetragen.")
-                                 End Sub)
-                erfassung.CheckComments(True, False)
-                Assert.Equal(erfassung.Store.OutgoingComment, shownComment)
-                Assert.Equal("Eingetragen.", erfassung.Store.IncomingComment)
-                Assert.True(erfassung.CheckHasChangesNotSaved())
-                erfassung.PerformCommand(IDataDocument.DataDocumentCommand.Save, False)
-            End Using
-            Using store As New Store(fileName)
-                store.Load()
-                Assert.Equal("Eingetragen.", store.IncomingComment)
-            End Using
-        Finally
-            File.Delete(fileName)
-        End Try
+        OnCopyOfSample(
+            Sub(fileName)
+                Using erfassung As AnsatzerfassungControl = Open(fileName)
+                    Dim shownComment As String = Nothing
+                    AnswerNextDialog(Sub(dialog)
+                                         shownComment = AllControls(dialog).OfType(Of TextBox)().First(Function(box) box.ReadOnly).Text
+                                         FinishWizard(dialog, "IncomingComment", "Eingetragen.")
+                                     End Sub)
+                    erfassung.CheckComments(True, False)
+                    Assert.Equal(erfassung.Store.OutgoingComment, shownComment)
+                    Assert.Equal("Eingetragen.", erfassung.Store.IncomingComment)
+                    Assert.True(erfassung.CheckHasChangesNotSaved())
+                    erfassung.PerformCommand(IDataDocument.DataDocumentCommand.Save, False)
+                End Using
+                Using store As New Store(fileName)
+                    store.Load()
+                    Assert.Equal("Eingetragen.", store.IncomingComment)
+                End Using
+            End Sub)
     End Sub
 
 End Class

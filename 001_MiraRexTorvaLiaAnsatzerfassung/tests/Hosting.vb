@@ -9,12 +9,16 @@ Imports Xunit
 ''' <summary>Opens a planning file as the offline client's MainForm does.</summary>
 Friend Module Hosting
 
-    ''' <summary>A copy of the sample planning file, so that a test may save into it.</summary>
-    Function CopyOfSample() As String
+    ''' <summary>Runs test on a copy of the sample planning file, so that it may save into it.</summary>
+    Sub OnCopyOfSample(ByVal test As Action(Of String))
         Dim fileName As String = Path.Combine(Path.GetTempPath(), "Ansatzerfassung" & Guid.NewGuid().ToString("N") & ".SFBPO")
         File.Copy(SampleFile.SamplePath, fileName)
-        Return fileName
-    End Function
+        Try
+            test(fileName)
+        Finally
+            File.Delete(fileName)
+        End Try
+    End Sub
 
     ''' <summary>The offline client's start (AppStart) builds a completer without a database; wizards find their step controls through it.</summary>
     Private Class OfflineApplicationDescriber
