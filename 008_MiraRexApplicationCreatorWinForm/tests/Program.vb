@@ -43,10 +43,20 @@ Public Module Program
   Public Const ConnectionString As String = "Data Source=localhost;Initial Catalog=SampleShopDb;Integrated Security=True;Connect Timeout=2"
 
   ''' <summary>Starts like 003: the completer is built with the description, a DB factory and a main form.</summary>
+  ''' <summary>The controls of a parent, nested ones included, of type T.</summary>
+  Public Function ControlsOf(Of T)(ByVal parent As Control) As List(Of T)
+    Dim result As New List(Of T)
+    For Each child As Control In parent.Controls
+      If TypeOf child Is T Then result.Add(DirectCast(CObj(child), T))
+      result.AddRange(ControlsOf(Of T)(child))
+    Next
+    Return result
+  End Function
+
   Public Function Start(ByVal description As ApplicationDescription) As ApplicationCompleter
     DefaultObjects.Reset()
     ' The user's settings go to a folder of the test run.
-    Dim folder As String = IO.Path.Combine(IO.Path.GetTempPath(), "MiraRexWinFormsTests")
+    Dim folder As String = IO.Path.Combine(IO.Path.GetTempPath(), IO.Path.GetRandomFileName())
     Configuration.ConfigurationManager.DefaultPersistenceHandler = New Configuration.FilePersistenceHandler(folder, folder)
     ApplicationCompleter.ResetDefaultApplicationCompleter()
     Return New ApplicationCompleter(New Describer(description), New MiraRex.ApplicationCreator.SqlServer.SqlFactory(New ConstantConnectionStringGetter(ConnectionString)), New AlwaysTrueRoleMembershipChecker, New ApplicationMainForm, False)
