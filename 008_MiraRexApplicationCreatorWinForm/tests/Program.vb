@@ -35,7 +35,11 @@ Public Module Program
     customer.Fields.Add(New DecimalField("Turnover", True, 0D, 1000000D))
     customer.Fields.Add(New DateTimeField("FirstVisit", True))
     customer.AddEditView().Permissions.Grant(application.Roles.Add("Clerk"), Operations.Full)
-    customer.AddMasterForm()
+    Dim order As Table = application.Database.Tables.Add("SalesOrder")
+    order.Fields.Add(New ReferenceField(customer, False))
+    order.Fields.Add(New IntegerField("OrderNumber", False, 1, 999999)).CreateIndex(True, True).SetRowDescribing()
+    order.AddEditView().Permissions.Grant(application.Roles("Clerk"), Operations.Full)
+    customer.AddMasterForm().DetailForms.Add(order, True)
     Return application
   End Function
 
@@ -54,12 +58,16 @@ Public Module Program
   End Function
 
   Public Function Start(ByVal description As ApplicationDescription) As ApplicationCompleter
+    Return Start(description, New MiraRex.ApplicationCreator.SqlServer.SqlFactory(New ConstantConnectionStringGetter(ConnectionString)))
+  End Function
+
+  Public Function Start(ByVal description As ApplicationDescription, ByVal dbFactory As IDBFactory) As ApplicationCompleter
     DefaultObjects.Reset()
     ' The user's settings go to a folder of the test run.
     Dim folder As String = IO.Path.Combine(IO.Path.GetTempPath(), IO.Path.GetRandomFileName())
     Configuration.ConfigurationManager.DefaultPersistenceHandler = New Configuration.FilePersistenceHandler(folder, folder)
     ApplicationCompleter.ResetDefaultApplicationCompleter()
-    Return New ApplicationCompleter(New Describer(description), New MiraRex.ApplicationCreator.SqlServer.SqlFactory(New ConstantConnectionStringGetter(ConnectionString)), New AlwaysTrueRoleMembershipChecker, New ApplicationMainForm, False)
+    Return New ApplicationCompleter(New Describer(description), dbFactory, New AlwaysTrueRoleMembershipChecker, New ApplicationMainForm, False)
   End Function
 
 End Module

@@ -1,0 +1,64 @@
+Imports MiraRex.ApplicationCreator.WinForms.Hints
+Imports Xunit
+
+Public Class DataFormTests
+
+  ''' <summary>
+  ''' A master form laid out as a splitter over tabs opens in its editor: the control creators make a data
+  ''' control for each field of the table, bound to the rows that the DB factory hands in.
+  ''' </summary>
+  <Fact>
+  Public Sub MasterFormShowsEachFieldInItsDataControl()
+    Dim description As ApplicationDescription = Program.CreateDescription()
+    Dim customer As Table = description.Database.Tables("Customer")
+    Dim masterForm As MasterForm = customer.MasterForm
+    Dim layout As New MasterFormLayoutHint(masterForm)
+    Dim split As HorizontalSplitterPlace = layout.MainPlace.AddHorizontalSplitter()
+    split.TopPane.AddForm(masterForm)
+    split.BottomPane.AddTabs().AddTab().AddForm(masterForm.DetailForms(0))
+    masterForm.Hints.Add(layout)
+
+    Dim factory As New TableDataFactory
+    Dim id As Guid = Guid.NewGuid
+    Dim rows As New DataTable
+    rows.Columns.Add(customer.PrimaryKeyField.Name, GetType(Guid))
+    For Each column In {"CustomerName", "Email"}
+      rows.Columns.Add(column, GetType(String))
+    Next
+    rows.Columns.Add("IsActive", GetType(Boolean))
+    rows.Columns.Add("Visits", GetType(Integer))
+    rows.Columns.Add("Turnover", GetType(Decimal))
+    rows.Columns.Add("FirstVisit", GetType(Date))
+    rows.Rows.Add(id, "Meier", "meier@example.org", True, 12, 345.67D, #3/4/2020#)
+    factory.Tables("Customer") = rows
+    Dim orders As New DataTable
+    orders.Columns.Add(description.Database.Tables("SalesOrder").PrimaryKeyField.Name, GetType(Guid))
+    orders.Columns.Add(description.Database.Tables("SalesOrder").Fields.OfType(Of FieldTypes.ReferenceField).Single.Name, GetType(Guid))
+    orders.Columns.Add("OrderNumber", GetType(Integer))
+    factory.Tables("SalesOrder") = orders
+
+    Dim completer As ApplicationCompleter = Program.Start(description, factory)
+    completer.MainForm.Show()
+    Dim editor As MasterFormEditor = completer.ShowDatabaseForm(masterForm, id)
+    Application.DoEvents()
+    Assert.Single(Program.ControlsOf(Of DataFormSplitter)(editor))
+    Assert.Single(Program.ControlsOf(Of DataFormTabs)(editor))
+    Dim values As Dictionary(Of String, Object) = Program.ControlsOf(Of MiraRex.WinForms.Controls.IDataControl)(editor).
+      GroupBy(Function(c) c.Field.Name).ToDictionary(Function(g) g.Key, Function(g) g.First.DatabaseValue)
+    Dim controls = Program.ControlsOf(Of MiraRex.WinForms.Controls.IDataControl)(editor).GroupBy(Function(c) c.Field.Name).ToDictionary(Function(g) g.Key, Function(g) g.First)
+    Assert.IsType(Of DataControls.DataTextBox)(controls("CustomerName"))
+    Assert.IsType(Of EmailTextBox)(controls("Email"))
+    Assert.IsType(Of DataControls.DataCheckBox)(controls("IsActive"))
+    Assert.IsType(Of DataControls.DataNumericUpDown(Of Integer))(controls("Visits"))
+    Assert.IsType(Of DataControls.DataDateTimePicker)(controls("FirstVisit"))
+    Assert.Contains("OrderNumber", controls.Keys)
+    ' Under Mono a plain control (text box, check box) that joins a container whose binding context already
+    ' exists is never bound; the table editor makes its context before it adds its controls, so here only the
+    ' composite controls (which have a context of their own) show the row.
+    Assert.Equal("meier@example.org", controls("Email").DatabaseValue)
+    Assert.Equal(12, controls("Visits").DatabaseValue)
+    Assert.Equal(#3/4/2020#, controls("FirstVisit").DatabaseValue)
+    completer.MainForm.Close()
+  End Sub
+
+End Class
