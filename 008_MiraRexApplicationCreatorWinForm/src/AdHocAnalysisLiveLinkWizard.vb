@@ -293,7 +293,7 @@ Public Class AdHocAnalysisLiveLinkWizard
         End Function
 
         Protected Sub ReleaseComObject(ByVal comObject As Object)
-            If Not (comObject Is Nothing) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(comObject)
+            If Not (comObject Is Nothing) AndAlso System.Runtime.InteropServices.Marshal.IsComObject(comObject) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(comObject)
         End Sub
 
         Public Overrides Function GetNextStep() As WizardStepBase

@@ -1,6 +1,8 @@
 ' STAND-IN for the host program Excel (not rebuilt). CreateObject("Excel.Application") finds
-' ExcelApplication by its ProgId. Only the members that 009 ExcelHelper calls; workbooks and
-' their cells are kept in memory, where a test can read them.
+' ExcelApplication by its ProgId. Only the members that 009 ExcelHelper and 008
+' MicrosoftExcelDocumentFiller call; workbooks and their cells are kept in memory, where a test can
+' read them. It reads no file: opening a workbook that is open already gives that workbook, as Excel
+' does, and a new one starts empty.
 
 Imports System.Runtime.InteropServices
 
@@ -25,8 +27,10 @@ Public Class ExcelWorkbooks
         Return book
     End Function
 
-    Public Function Open(ByVal fileName As String, ByVal updateLinks As Object, ByVal [readOnly] As Object) As ExcelWorkbook
-        Dim book As New ExcelWorkbook(fileName)
+    Public Function Open(ByVal fileName As String, Optional ByVal updateLinks As Object = Nothing, Optional ByVal [readOnly] As Object = Nothing) As ExcelWorkbook
+        Dim book As ExcelWorkbook = Find(Function(opened) String.Equals(opened.FullName, fileName, StringComparison.OrdinalIgnoreCase))
+        If book IsNot Nothing Then Return book
+        book = New ExcelWorkbook(fileName)
         MyBase.Add(book)
         Return book
     End Function
@@ -47,6 +51,13 @@ Public Class ExcelWorkbook
     End Property
     Public Property SaveCount As Integer
     Public Property IsClosed As Boolean
+    Public ReadOnly Property Names As New List(Of ExcelName)
+    Public ReadOnly Property Windows As New ExcelWindows
+    Public Property IsActive As Boolean
+
+    Public Sub Activate()
+        IsActive = True
+    End Sub
 
     Public Sub Save()
         SaveCount += 1
@@ -74,6 +85,7 @@ Public Class ExcelWorksheet
 
     Public Property Name As String
     Public ReadOnly Property Cells As New ExcelCells
+    Public ReadOnly Property PageSetup As New ExcelPageSetup
 
     Public ReadOnly Property UsedRange As ExcelUsedRange
         Get
@@ -89,23 +101,100 @@ Public Class ExcelCells
     Default Public Property Item(ByVal row As Integer, ByVal column As Integer) As Object
         Get
             Dim key As Tuple(Of Integer, Integer) = Tuple.Create(row, column)
-            If Not Values.ContainsKey(key) Then Values(key) = New ExcelRange
+            If Not Values.ContainsKey(key) Then Values(key) = New ExcelRange(row, column)
             Return Values(key)
         End Get
         Set(ByVal value As Object)
             CType(Item(row, column), ExcelRange).Value = value
         End Set
     End Property
+
+    ''' <summary>
+    ''' The first cell after <paramref name="after"/> (by rows, wrapping round) whose formula holds
+    ''' <paramref name="what"/>, or Nothing; LookAt 2 (xlPart) and SearchOrder 1 (xlByRows) only.
+    ''' </summary>
+    Public Function Find(ByVal What As String, Optional ByVal After As ExcelRange = Nothing, Optional ByVal LookAt As Object = Nothing, Optional ByVal SearchOrder As Object = Nothing, Optional ByVal MatchCase As Boolean = False, Optional ByVal SearchFormat As Object = Nothing) As ExcelRange
+        mySearch = What
+        Dim found = Values.Values.Where(Function(cell) cell.Formula.IndexOf(What, If(MatchCase, StringComparison.Ordinal, StringComparison.OrdinalIgnoreCase)) >= 0).
+            OrderBy(Function(cell) cell.Row).ThenBy(Function(cell) cell.Column).ToList()
+        If found.Count = 0 Then Return Nothing
+        If After Is Nothing Then Return found(0)
+        Return If(found.FirstOrDefault(Function(cell) cell.Row > After.Row OrElse cell.Row = After.Row AndAlso cell.Column > After.Column), found(0))
+    End Function
+
+    Private mySearch As String
+
+    Public Function FindNext(ByVal After As ExcelRange) As ExcelRange
+        Return Find(mySearch, After)
+    End Function
 End Class
 
 Public Class ExcelRange
+    Public Sub New()
+    End Sub
+
+    Public Sub New(ByVal row As Integer, ByVal column As Integer)
+        Me.Row = row
+        Me.Column = column
+    End Sub
+
+    Public ReadOnly Property Row As Integer
+    Public ReadOnly Property Column As Integer
     Public Property Value As Object
 
-    Public ReadOnly Property Formula As String
+    ''' <summary>A formula is kept as the cell's value.</summary>
+    Public Property Formula As String
         Get
             Return If(Value Is Nothing, String.Empty, Convert.ToString(Value, Globalization.CultureInfo.InvariantCulture))
         End Get
+        Set(ByVal value As String)
+            Me.Value = value
+        End Set
     End Property
+
+    Public ReadOnly Property Address As String
+        Get
+            Return "$" & ChrW(AscW("A"c) + Column - 1) & "$" & Row
+        End Get
+    End Property
+
+    Public ReadOnly Property Count As Integer
+        Get
+            Return 1
+        End Get
+    End Property
+End Class
+
+Public Class ExcelName
+    Public Sub New(ByVal name As String, ByVal refersToRange As ExcelRange)
+        Me.Name = name
+        Me.RefersToRange = refersToRange
+    End Sub
+
+    Public ReadOnly Property Name As String
+    Public ReadOnly Property RefersToRange As ExcelRange
+End Class
+
+Public Class ExcelPageSetup
+    Public Property LeftHeader As String = String.Empty
+    Public Property CenterHeader As String = String.Empty
+    Public Property RightHeader As String = String.Empty
+End Class
+
+Public Class ExcelWindows
+    Private ReadOnly myWindow As New ExcelWindow
+
+    ''' <summary>1-based, as in Excel; a workbook here has one window.</summary>
+    Default Public ReadOnly Property Item(ByVal index As Integer) As ExcelWindow
+        Get
+            If index <> 1 Then Throw New ArgumentOutOfRangeException("index")
+            Return myWindow
+        End Get
+    End Property
+End Class
+
+Public Class ExcelWindow
+    Public Property Visible As Boolean
 End Class
 
 Public Class ExcelUsedRange

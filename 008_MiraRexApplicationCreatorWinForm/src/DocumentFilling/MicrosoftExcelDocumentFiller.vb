@@ -169,11 +169,11 @@ Namespace DocumentFilling
 				' Only the .NET references are released; Quit is never called, so Excel stays open
 				' with the filled workbook.
 				If workbook IsNot Nothing Then
-					System.Runtime.InteropServices.Marshal.FinalReleaseComObject(workbook)
+					If System.Runtime.InteropServices.Marshal.IsComObject(workbook) Then System.Runtime.InteropServices.Marshal.FinalReleaseComObject(workbook)
 					workbook = Nothing
 				End If
 				If application IsNot Nothing Then
-					System.Runtime.InteropServices.Marshal.FinalReleaseComObject(application)
+					If System.Runtime.InteropServices.Marshal.IsComObject(application) Then System.Runtime.InteropServices.Marshal.FinalReleaseComObject(application)
 					application = Nothing
 				End If
 			End Try

@@ -76,11 +76,11 @@ Namespace DocumentFilling
 
 						Finally
 							' Released even when filling or Display fails.
-							System.Runtime.InteropServices.Marshal.FinalReleaseComObject(message)
+							If System.Runtime.InteropServices.Marshal.IsComObject(message) Then System.Runtime.InteropServices.Marshal.FinalReleaseComObject(message)
 						End Try
 					End If
 				Finally
-					System.Runtime.InteropServices.Marshal.FinalReleaseComObject(application)
+					If System.Runtime.InteropServices.Marshal.IsComObject(application) Then System.Runtime.InteropServices.Marshal.FinalReleaseComObject(application)
 				End Try
 			End If
 

@@ -76,12 +76,12 @@ Namespace DocumentFilling
 				If wordDocument IsNot Nothing Then
 					' Releases only this process's COM references. Word and the opened document
 					' stay open for the user.
-					Marshal.FinalReleaseComObject(wordDocument)
+					If Marshal.IsComObject(wordDocument) Then Marshal.FinalReleaseComObject(wordDocument)
 					wordDocument = Nothing
 				End If
 
 				If wordApplication IsNot Nothing Then
-					Marshal.FinalReleaseComObject(wordApplication)
+					If Marshal.IsComObject(wordApplication) Then Marshal.FinalReleaseComObject(wordApplication)
 					wordApplication = Nothing
 				End If
 			End Try
