@@ -178,7 +178,7 @@ Public Class ViewPart
 
         Dim resultArray() As ViewField = result.ToArray
         ' Only this new array is sorted. The DisplayFields collections keep their order.
-        Array.Sort(resultArray, New PreferredOrderComparer)
+        Array.Sort(Of IPreferredOrder)(resultArray, New PreferredOrderComparer)
 
         Return resultArray
 
@@ -205,7 +205,7 @@ Public Class ViewPart
 
         Dim resultArray() As ViewField = result.ToArray
         ' Only this new array is sorted. The FilterFields collections keep their order.
-        Array.Sort(resultArray, New PreferredOrderComparer)
+        Array.Sort(Of IPreferredOrder)(resultArray, New PreferredOrderComparer)
 
         Return resultArray
 

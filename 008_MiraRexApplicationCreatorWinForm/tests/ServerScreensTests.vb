@@ -1,0 +1,31 @@
+Imports Xunit
+
+Public Class ServerScreensTests
+
+  ''' <summary>
+  ''' The screens that read through a SQL Server open without one as far as their first read: the find dialog
+  ''' shows a criteria control for each search field, and its search fails on the missing server.
+  ''' </summary>
+  <Fact>
+  Public Sub FindDialogOpensAndItsSearchNeedsTheServer()
+    Dim completer As ApplicationCompleter = Program.Start(Program.CreateDescription())
+    completer.MainForm.Show()
+    Dim customer As Table = completer.ApplicationDescription.Database.Tables("Customer")
+    Dim criteria As New List(Of String)
+    Dim searchFailure As Exception = Nothing
+    Dim result As FindResult = Nothing
+    Dialogs.Answer(Of FindDialog)(
+      Sub(dialog)
+        criteria.AddRange(From c In Program.ControlsOf(Of MiraRex.WinForms.Controls.IDataControl)(dialog) Select c.Field.Name Distinct)
+        Dim button = Function(text As String) Program.ControlsOf(Of Button)(dialog).First(Function(b) b.Text.Replace("&", "") = text)
+        ' The error goes on to the program's exception handling (ApplicationLauncher), which shows it.
+        searchFailure = Assert.ThrowsAny(Of Exception)(Sub() button("Suchen").PerformClick())
+        button("Abbrechen").PerformClick()
+      End Sub, Sub() result = FindDialog.FindPrimaryKey(completer, customer, False))
+    Assert.Contains("CustomerName", criteria)
+    Assert.IsType(Of SqlClient.SqlException)(searchFailure)
+    Assert.Equal(FindResult.FindResultType.Canceled, result.ResultType)
+    completer.MainForm.Close()
+  End Sub
+
+End Class
