@@ -4,7 +4,7 @@ Imports Xunit
 
 Public Class ApplicationMainFormTests
 
-  Private Shared Function MenuItem(ByVal form As Form, ByVal ParamArray path As String()) As ToolStripMenuItem
+  Friend Shared Function MenuItem(ByVal form As Form, ByVal ParamArray path As String()) As ToolStripMenuItem
     Dim items As ToolStripItemCollection = form.MainMenuStrip.Items
     Dim item As ToolStripMenuItem = Nothing
     For Each text As String In path

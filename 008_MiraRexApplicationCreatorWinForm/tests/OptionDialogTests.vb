@@ -20,7 +20,7 @@ Public Class OptionDialogTests
                                       entry.FieldValue("AskBeforeApplicationQuit") = True
                                       CType(dialog.AcceptButton, Button).PerformClick()
                                     End Sub,
-                                    Sub() main.MainMenuStrip.Items.OfType(Of ToolStripMenuItem).Single(Function(i) i.Text = "Extras").DropDownItems.OfType(Of ToolStripMenuItem).Single(Function(i) i.Text = "Optionen...").PerformClick())
+                                    Sub() ApplicationMainFormTests.MenuItem(main, "Extras", "Optionen...").PerformClick())
     Assert.Contains(shown, Function(text) text.Contains("Skalierung der Ansicht"))
     completer.ApplicationDescription.UserOptions("FormScalingPercent").Value = 100
     completer.ApplicationDescription.UserOptions.Load()
