@@ -160,7 +160,7 @@ Public Class MainForm
         End If
         Cursor = Cursors.WaitCursor
         Try
-            myErfassung.PerformCommand(IDataDocument.DataDocumentCommand.Refresh, False)
+            myErfassung.PerformCommand(IDataDocument.DataDocumentCommand.Reload, False)
         Finally
             Cursor = Cursors.Default
         End Try
