@@ -193,7 +193,9 @@ Public Class MainFormTests
                        End Sub)
         run.Run(Sub(form) ProgramRun.Command(form, "?", "Info..."))
         Assert.Equal("InfoDialog", run.Dialogs.Single())
-        Assert.Contains(texts, Function(t) t.StartsWith(Application.ProductVersion & " (Programmstand "))
+        ' The build date is the day the program file was written.
+        Dim program As Reflection.Assembly = GetType(AppStart).Assembly
+        Assert.Contains(program.GetName().Version.ToString() & " (Programmstand " & File.GetLastWriteTime(program.Location).ToString("d") & ")", texts)
     End Sub
 
     <Fact>

@@ -37,6 +37,8 @@ Friend Class ProgramRun
         Dim closing As Boolean = False
         Dim timer As New Timer With {.Interval = 100}
         AddHandler timer.Tick, Sub()
+                                   ' A file dialog shows the same window each time.
+                                   myAnswered.RemoveWhere(Function(f) Not f.Visible)
                                    Dim dialog As Form = Application.OpenForms.Cast(Of Form)().LastOrDefault(Function(f) f.Modal AndAlso f.Visible AndAlso Not myAnswered.Contains(f))
                                    If dialog Is Nothing Then Return
                                    myAnswered.Add(dialog)
@@ -60,7 +62,7 @@ Friend Class ProgramRun
                           failure = ex
                       End Try
                       closing = True
-                      form.Close()
+                      If Not form.IsDisposed Then form.Close()
                   End Sub
         AddHandler Application.Idle, started
         timer.Start()
