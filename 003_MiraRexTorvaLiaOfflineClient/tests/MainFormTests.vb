@@ -33,6 +33,14 @@ Public Class MainFormTests
         ProgramRun.Command(form, "Datei", "Öffnen...")
     End Sub
 
+    ''' <summary>Opens a copy of the sample and enters a new Ansatz in it; returns the copy's name.</summary>
+    Private Shared Function OpenAndEdit(ByVal run As ProgramRun, ByVal form As MainForm, ByVal value As Decimal) As String
+        Dim fileName As String = ProgramRun.CopyOfSample()
+        Open(run, form, fileName)
+        Edit(form, value)
+        Return fileName
+    End Function
+
     ''' <summary>Enters a new Ansatz for the first plan year of the first row, as the grid does.</summary>
     Private Shared Sub Edit(ByVal form As MainForm, ByVal value As Decimal)
         Screen(form).Store.Data.AnsatzerfassungSelect(0).Ansatz2 = value
@@ -92,8 +100,7 @@ Public Class MainFormTests
                     Assert.True(Screen(form).Store.Data.AnsatzerfassungSelect.Count > 0)
                     Dim opened As AnsatzerfassungControl = Screen(form)
                     Edit(form, 1D)
-                    run.Answer(DialogResult.Cancel)
-                    ProgramRun.Command(form, "Datei", "Öffnen...")
+                    run.Command(form, DialogResult.Cancel, "Datei", "Öffnen...")
                     Assert.Same(opened, Screen(form))
                     Assert.Equal(1D, Ansatz2(form))
                 End Sub)
@@ -102,11 +109,10 @@ Public Class MainFormTests
 
     <Fact>
     Public Sub SaveWritesTheChangesToTheFile()
-        Dim fileName As String = ProgramRun.CopyOfSample()
+        Dim fileName As String = Nothing
         Dim run As New ProgramRun
         run.Run(Sub(form)
-                    Open(run, form, fileName)
-                    Edit(form, 4711D)
+                    fileName = OpenAndEdit(run, form, 4711D)
                     ProgramRun.Command(form, "Datei", "Speichern")
                     Assert.False(Screen(form).CheckHasChangesNotSaved())
                 End Sub)
@@ -115,12 +121,12 @@ Public Class MainFormTests
 
     <Fact>
     Public Sub SaveAsWritesToTheNewPathWhichLaterSavesUse()
-        Dim fileName As String = ProgramRun.CopyOfSample()
-        Dim newName As String = Path.Combine(Path.GetDirectoryName(fileName), "Kopie.SFBPO")
+        Dim fileName As String = Nothing
+        Dim newName As String = Nothing
         Dim run As New ProgramRun
         run.Run(Sub(form)
-                    Open(run, form, fileName)
-                    Edit(form, 100D)
+                    fileName = OpenAndEdit(run, form, 100D)
+                    newName = Path.Combine(Path.GetDirectoryName(fileName), "Kopie.SFBPO")
                     run.AnswerFile(newName)
                     ProgramRun.Command(form, "Datei", "Speichern unter...")
                     Assert.Equal(100D, SavedAnsatz2(newName))
@@ -133,13 +139,11 @@ Public Class MainFormTests
 
     <Fact>
     Public Sub CloseAsksThenRemovesTheScreen()
-        Dim fileName As String = ProgramRun.CopyOfSample()
+        Dim fileName As String = Nothing
         Dim run As New ProgramRun
         run.Run(Sub(form)
-                    Open(run, form, fileName)
-                    Edit(form, 1D)
-                    run.Answer(DialogResult.No)
-                    ProgramRun.Command(form, "Datei", "Schließen")
+                    fileName = OpenAndEdit(run, form, 1D)
+                    run.Command(form, DialogResult.No, "Datei", "Schließen")
                     Assert.Null(Screen(form))
                     Assert.Equal("SF Buchungsplan Offline", form.Text)
                     Assert.Equal({False, False, False, False}, FileCommandsEnabled(form))
@@ -150,15 +154,12 @@ Public Class MainFormTests
 
     <Fact>
     Public Sub QuitAsksAndCancelKeepsTheWindowOpen()
-        Dim fileName As String = ProgramRun.CopyOfSample()
         Dim run As New ProgramRun
         Dim closed As Boolean
         run.Run(Sub(form)
                     AddHandler form.FormClosed, Sub() closed = True
-                    Open(run, form, fileName)
-                    Edit(form, 1D)
-                    run.Answer(DialogResult.Cancel)
-                    ProgramRun.Command(form, "Datei", "Beenden")
+                    OpenAndEdit(run, form, 1D)
+                    run.Command(form, DialogResult.Cancel, "Datei", "Beenden")
                     Assert.False(closed)
                     Assert.True(form.Visible)
                     Assert.NotNull(Screen(form))
@@ -169,15 +170,11 @@ Public Class MainFormTests
 
     <Fact>
     Public Sub RefreshAsksThenReloadsTheFile()
-        Dim fileName As String = ProgramRun.CopyOfSample()
         Dim run As New ProgramRun
         run.Run(Sub(form)
-                    Open(run, form, fileName)
-                    Dim saved As Decimal = Ansatz2(form)
-                    Edit(form, 1D)
-                    run.Answer(DialogResult.No)
-                    ProgramRun.Command(form, "Ansicht", "Aktualisieren")
-                    Assert.Equal(saved, Ansatz2(form))
+                    Dim fileName As String = OpenAndEdit(run, form, 1D)
+                    run.Command(form, DialogResult.No, "Ansicht", "Aktualisieren")
+                    Assert.Equal(SavedAnsatz2(fileName), Ansatz2(form))
                     Assert.False(Screen(form).CheckHasChangesNotSaved())
                 End Sub)
         Assert.Equal(SaveQuestion, run.Dialogs.Last())

@@ -85,6 +85,12 @@ Friend Class ProgramRun
         item.PerformClick()
     End Sub
 
+    ''' <summary>Clicks the menu command; the dialog that it opens gets the answer.</summary>
+    Public Sub Command(ByVal form As Form, ByVal answer As DialogResult, ByVal ParamArray path As String())
+        Me.Answer(answer)
+        ProgramRun.Command(form, path)
+    End Sub
+
     ''' <summary>A copy of the sample file in a new temporary folder.</summary>
     Public Shared Function CopyOfSample() As String
         Dim folder As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
