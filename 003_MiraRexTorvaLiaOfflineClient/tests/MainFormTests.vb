@@ -1,7 +1,6 @@
 Imports System.IO
 Imports MiraRex.TorvaLia.Ansatzerfassung
 Imports MiraRex.TorvaLia.OfflineClient
-Imports MiraRex.WinForms.StandardForms
 Imports Xunit
 
 ' The program shares one display and one message loop with every test, so the tests run one after another.
@@ -12,6 +11,20 @@ Imports Xunit
 ''' the test answers every dialog.
 ''' </summary>
 Public Class MainFormTests
+    Implements IDisposable
+
+    ''' <summary>The test's copy of the sample file and what it saves, removed after the test.</summary>
+    Private ReadOnly myFolder As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())).FullName
+
+    Private Function CopyOfSample() As String
+        Dim fileName As String = Path.Combine(myFolder, "Beispiel.SFBPO")
+        File.Copy(ProgramRun.SamplePath, fileName)
+        Return fileName
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Directory.Delete(myFolder, True)
+    End Sub
 
     Private Const CommentsWizard As String = "WizardDialog"
     Private Const SaveQuestion As String = "MessageBoxForm"
@@ -34,8 +47,8 @@ Public Class MainFormTests
     End Sub
 
     ''' <summary>Opens a copy of the sample and enters a new Ansatz in it; returns the copy's name.</summary>
-    Private Shared Function OpenAndEdit(ByVal run As ProgramRun, ByVal form As MainForm, ByVal value As Decimal) As String
-        Dim fileName As String = ProgramRun.CopyOfSample()
+    Private Function OpenAndEdit(ByVal run As ProgramRun, ByVal form As MainForm, ByVal value As Decimal) As String
+        Dim fileName As String = CopyOfSample()
         Open(run, form, fileName)
         Edit(form, value)
         Return fileName
@@ -72,7 +85,7 @@ Public Class MainFormTests
 
     <Fact>
     Public Sub StartWithAFileArgumentOpensItAndShowsItsComments()
-        Dim start As New ProcessStartInfo("mono", """" & GetType(AppStart).Assembly.Location & """ """ & ProgramRun.CopyOfSample() & """") With {.UseShellExecute = False}
+        Dim start As New ProcessStartInfo("mono", """" & GetType(AppStart).Assembly.Location & """ """ & CopyOfSample() & """") With {.UseShellExecute = False}
         Using program As Process = Process.Start(start)
             Try
                 Dim names As List(Of String) = Nothing
@@ -91,7 +104,7 @@ Public Class MainFormTests
 
     <Fact>
     Public Sub OpenShowsTheFileAndItsCommentsAndCancelKeepsTheOpenFile()
-        Dim fileName As String = ProgramRun.CopyOfSample()
+        Dim fileName As String = CopyOfSample()
         Dim run As New ProgramRun
         run.Run(Sub(form)
                     Open(run, form, fileName)

@@ -91,15 +91,6 @@ Friend Class ProgramRun
         ProgramRun.Command(form, path)
     End Sub
 
-    ''' <summary>A copy of the sample file in a new temporary folder.</summary>
-    Public Shared Function CopyOfSample() As String
-        Dim folder As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
-        Directory.CreateDirectory(folder)
-        Dim fileName As String = Path.Combine(folder, "Beispiel.SFBPO")
-        File.Copy(SamplePath, fileName)
-        Return fileName
-    End Function
-
     Public Shared ReadOnly Property SamplePath As String
         Get
             Return Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "sample", "Beispiel.SFBPO"))
