@@ -11,12 +11,6 @@ Public Class TableBoundFieldCollection
         myTable = table
     End Sub
 
-    Public ReadOnly Property Table() As Table
-        Get
-            Return myTable
-        End Get
-    End Property
-
     Protected Overrides Function Validate(ByVal targetIndex As Integer, ByVal item As Field) As Boolean
         If MyBase.Validate(targetIndex, item) Then
             If item.Parent IsNot myTable Then Throw New ArgumentException("The field must belong to the table " & myTable.Name & ".", "item")

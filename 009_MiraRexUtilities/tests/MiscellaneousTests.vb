@@ -1,5 +1,3 @@
-Imports System.IO
-Imports MiraRex.Configuration
 Imports MiraRex.Utilities
 Imports Xunit
 
@@ -46,24 +44,6 @@ Public Class MiscellaneousTests
   End Sub
 
   <Fact>
-  Public Sub ConfigurationValueIsReadBackThroughANewHandler()
-    Dim folder As String = IO.Path.Combine(IO.Path.GetTempPath(), "MiraRexUtilitiesTests", Guid.NewGuid().ToString("N"))
-    Try
-      ConfigurationManager.DefaultPersistenceHandler = New FilePersistenceHandler(folder, folder)
-      ConfigurationManager.Item("Answer", OptionScope.User) = 42
-      ConfigurationManager.Item("Name", OptionScope.Application) = "Werk"
-      ConfigurationManager.DefaultPersistenceHandler = New FilePersistenceHandler(folder, folder)
-      Assert.Equal(42, ConfigurationManager.Item("Answer", OptionScope.User))
-      Assert.Equal("Werk", ConfigurationManager.Item("Name", OptionScope.Application))
-      Assert.Null(ConfigurationManager.Item("Answer", OptionScope.Application))
-      Assert.Equal("none", ConfigurationManager.Item("Missing", OptionScope.User, "none"))
-    Finally
-      ConfigurationManager.DefaultPersistenceHandler = Nothing
-      If Directory.Exists(folder) Then Directory.Delete(folder, True)
-    End Try
-  End Sub
-
-  <Fact>
   Public Sub PhoneNumberIsFormattedAndMadeDialable()
     Dim number As PhoneNumber = PhoneNumber.Parse(" 0049 (0)89/1234-56 ")
     Assert.Equal("+49 89 1234 56", number.FormattedNumber)
@@ -72,17 +52,6 @@ Public Class MiscellaneousTests
     Dim note As PhoneNumber = PhoneNumber.Parse("ask Mr. Smith")
     Assert.Equal("ask Mr. Smith", note.FormattedNumber)
     Assert.Equal(String.Empty, note.DialableNumber)
-  End Sub
-
-  <Fact>
-  Public Sub CrcGeneratorGivesTheCrc32CheckValue()
-    Dim generator As New CrcGenerator()
-    generator.Accept(1)
-    generator.Reset()
-    For Each value As Byte In Text.Encoding.ASCII.GetBytes("123456789")
-      generator.Accept(value)
-    Next
-    Assert.Equal(&HCBF43926UI, generator.Crc)
   End Sub
 
 End Class

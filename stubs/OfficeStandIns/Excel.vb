@@ -1,7 +1,7 @@
 ' STAND-IN for the host program Excel (not rebuilt). CreateObject("Excel.Application") finds
 ' ExcelApplication by its ProgId. Only the members that 009 ExcelHelper and 008
 ' MicrosoftExcelDocumentFiller call; workbooks and their cells are kept in memory, where a test can
-' read them. It reads no file: opening a workbook that is open already gives that workbook, as Excel
+' read them. It reads and writes no file: opening a workbook that is open already gives that workbook, as Excel
 ' does, and a new one starts empty.
 
 Imports System.Runtime.InteropServices
@@ -11,10 +11,8 @@ Public Class ExcelApplication
     Public Property DisplayAlerts As Boolean = True
     Public Property Visible As Boolean
     Public ReadOnly Property Workbooks As New ExcelWorkbooks
-    Public Property HasQuit As Boolean
 
     Public Sub Quit()
-        HasQuit = True
     End Sub
 End Class
 
@@ -49,23 +47,16 @@ Public Class ExcelWorkbook
             Return Worksheets
         End Get
     End Property
-    Public Property SaveCount As Integer
-    Public Property IsClosed As Boolean
     Public ReadOnly Property Names As New List(Of ExcelName)
     Public ReadOnly Property Windows As New ExcelWindows
-    Public Property IsActive As Boolean
 
     Public Sub Activate()
-        IsActive = True
     End Sub
 
     Public Sub Save()
-        SaveCount += 1
     End Sub
 
     Public Sub Close(ByVal saveChanges As Object)
-        If CBool(saveChanges) Then Save()
-        IsClosed = True
     End Sub
 End Class
 

@@ -10,12 +10,10 @@ Imports System.Runtime.InteropServices
 <ProgId("Word.Application")> _
 Public Class WordApplication
     Public ReadOnly Property Selection As New WordSelection
-    Public Property IsActive As Boolean
     Public Property Visible As Boolean
     Public ReadOnly Property Documents As New WordDocuments(Me)
 
     Public Sub Activate()
-        IsActive = True
     End Sub
 End Class
 
