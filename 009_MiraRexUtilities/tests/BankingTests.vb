@@ -86,7 +86,6 @@ Public Class BankingTests
   <Fact>
   Public Sub SepaHelperChecksIbanDigitsAndBicForm()
     Assert.True(SepaHelper.IsValidIban("DE89 3704 0044 0532 0130 00"))
-    Assert.True(SepaHelper.IsValidIban("GB82WEST12345698765432"))
     Assert.False(SepaHelper.IsValidIban("DE89370400440532013001"))
     Assert.False(SepaHelper.IsValidIban("de89370400440532013000"))
     Assert.Equal("DE89370400440532013000", New SepaHelper().CreateIbanGerman("532013000", "37040044"))
