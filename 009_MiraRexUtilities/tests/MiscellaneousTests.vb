@@ -54,4 +54,15 @@ Public Class MiscellaneousTests
     Assert.Equal(String.Empty, note.DialableNumber)
   End Sub
 
+  <Fact>
+  Public Sub CrcGeneratorGivesTheCrc32CheckValue()
+    Dim generator As New CrcGenerator()
+    generator.Accept(1)
+    generator.Reset()
+    For Each value As Byte In Text.Encoding.ASCII.GetBytes("123456789")
+      generator.Accept(value)
+    Next
+    Assert.Equal(&HCBF43926UI, generator.Crc)
+  End Sub
+
 End Class

@@ -2,8 +2,8 @@
 ' registry serves and that is not rebuilt here. Only the members that 008 (ReportPrinter,
 ' TableReportViewer, ReportPreviewWindow, DataChangeRequestPrintPreview, ApplicationCompleter)
 ' calls. It keeps what it is given (server, path, parameters, data sources) and renders nothing:
-' rendering and refreshing report that no renderer is present, as the real control reports an
-' unreachable report server.
+' rendering and refreshing report that no renderer is present, as the real control reports a
+' report server it can't reach.
 
 Imports System.ComponentModel
 Imports System.Drawing.Printing

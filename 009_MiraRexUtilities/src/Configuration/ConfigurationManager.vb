@@ -117,19 +117,15 @@ Namespace Global.MiraRex.Configuration
       End Set
     End Property
 
-    ''' <summary>The stored value, or defaultValue where none is stored or it can't be read.</summary>
+    ''' <summary>The stored value, or defaultValue where none is stored.</summary>
     Public Shared ReadOnly Property Item(ByVal key As String, ByVal scope As OptionScope, ByVal defaultValue As Object) As Object
       Get
         If String.IsNullOrEmpty(key) Then Throw New ArgumentNullException("key")
         Dim text As String = GetHandler(scope).Retrieve(key, scope)
         If String.IsNullOrEmpty(text) Then Return defaultValue
-        Try
-          Using stream As New MemoryStream(Convert.FromBase64String(text))
-            Return New BinaryFormatter().Deserialize(stream)
-          End Using
-        Catch ex As Exception When TypeOf ex Is FormatException OrElse TypeOf ex Is Runtime.Serialization.SerializationException
-          Return defaultValue
-        End Try
+        Using stream As New MemoryStream(Convert.FromBase64String(text))
+          Return New BinaryFormatter().Deserialize(stream)
+        End Using
       End Get
     End Property
 
