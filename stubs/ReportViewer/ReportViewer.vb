@@ -2,7 +2,7 @@
 ' registry serves and that is not rebuilt here. Only the members that 008 (ReportPrinter,
 ' TableReportViewer, ReportPreviewWindow, DataChangeRequestPrintPreview, ApplicationCompleter)
 ' calls. It keeps what it is given (server, path, parameters, data sources) and renders nothing:
-' rendering and refreshing report that no renderer is present, as the real control reports a
+' rendering and refreshing say that no renderer is present, as the real control says of a
 ' report server it can't reach.
 
 Imports System.ComponentModel
