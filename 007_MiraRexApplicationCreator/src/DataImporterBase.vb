@@ -9,19 +9,11 @@ Public MustInherit Class DataImporterBase
     ''' Provides the text of a progress message.
     ''' </summary>
     Public Class MessageEventArgs
-        Inherits EventArgs
-
-        Private ReadOnly myMessage As String
+        Inherits MiraRex.Utilities.MessageLogging.MessageEventArgs
 
         Public Sub New(ByVal message As String)
-            myMessage = message
+            MyBase.New(message)
         End Sub
-
-        Public ReadOnly Property Message() As String
-            Get
-                Return myMessage
-            End Get
-        End Property
     End Class
 
     Private myDBFactory As IDBFactory
