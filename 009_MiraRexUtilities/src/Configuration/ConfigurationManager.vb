@@ -25,7 +25,8 @@ Namespace Global.MiraRex.Configuration
   Public Class FilePersistenceHandler
     Implements IPersistenceHandler
 
-    Private ReadOnly myFolders As New Dictionary(Of Boolean, String)
+    Private ReadOnly myUserFolder As String
+    Private ReadOnly myMachineFolder As String
     Private Shared ReadOnly myLockObject As New Object
 
     Public Sub New()
@@ -34,13 +35,13 @@ Namespace Global.MiraRex.Configuration
 
     Public Sub New(ByVal userFolder As String, ByVal machineFolder As String)
       Dim program As String = If(Reflection.Assembly.GetEntryAssembly() Is Nothing, "MiraRex", Reflection.Assembly.GetEntryAssembly().GetName().Name)
-      myFolders(True) = Path.Combine(userFolder, "MiraRex", program)
-      myFolders(False) = Path.Combine(machineFolder, "MiraRex", program)
+      myUserFolder = Path.Combine(userFolder, "MiraRex", program)
+      myMachineFolder = Path.Combine(machineFolder, "MiraRex", program)
     End Sub
 
     Private Function GetFileName(ByVal scope As OptionScope) As String
-      Dim perUser As Boolean = scope = OptionScope.User OrElse scope = OptionScope.Local
-      Return Path.Combine(myFolders(perUser), If(perUser, "user.settings", "machine.settings"))
+      If scope = OptionScope.User OrElse scope = OptionScope.Local Then Return Path.Combine(myUserFolder, "user.settings")
+      Return Path.Combine(myMachineFolder, "machine.settings")
     End Function
 
     Private Shared Function Load(ByVal fileName As String) As Dictionary(Of String, String)
