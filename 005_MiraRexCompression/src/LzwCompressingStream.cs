@@ -92,6 +92,7 @@ namespace MiraRex.Compression {
 			long tempCrc = (long)crcGenerator.Crc;
 			for (int i=0;i<4;i++) {
 				myCompressedStream.WriteByte ((byte)(tempCrc % 256));
+				bytesGeneratedSoFar ++;
 				tempCrc /= 256;
 			}
 		}
