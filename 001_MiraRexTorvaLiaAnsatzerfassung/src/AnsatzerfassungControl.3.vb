@@ -14,6 +14,10 @@ Partial Public Class AnsatzerfassungControl
 			' Nothing is ignored and leaves the control unchanged.
 			If value IsNot Nothing Then
 				myStore = value
+				filteringActivated = False
+				CFontSize.Items.Clear()
+				cFilterBewirtschafter.Items.Clear()
+				cNegativeFilterBewirtschafter.Items.Clear()
 
 				' This adds 19 entries, "6 pt" through "24 pt", with invariant digits.
 				' RestoreFontSize runs only after they exist.
@@ -25,6 +29,7 @@ Partial Public Class AnsatzerfassungControl
 				' Data is assigned before Load, and Load runs before the filter lists are
 				' built, because those lists read the loaded rows.
 				myStore.Data = BaseData
+				RemoveHandler myStore.Data.AnsatzerfassungSelect.ColumnChanged, AddressOf ColumnChangedEventHandler
 				AddHandler myStore.Data.AnsatzerfassungSelect.ColumnChanged, AddressOf ColumnChangedEventHandler
 				If Not myStore.WasDataLoaded Then
 					myStore.Load()
@@ -167,6 +172,9 @@ Partial Public Class AnsatzerfassungControl
 	Public Function PerformCommand(ByVal command As IDataDocument.DataDocumentCommand, ByVal askUserFirst As Boolean) As Boolean Implements IDataDocument.PerformCommand
 		Select Case command
 			Case IDataDocument.DataDocumentCommand.Reload
+				If askUserFirst AndAlso CheckHasChangesNotSaved() AndAlso System.Windows.Forms.MessageBox.Show(Me, "Nicht gespeicherte Änderungen verwerfen und neu laden?", "Neu laden", System.Windows.Forms.MessageBoxButtons.YesNo, System.Windows.Forms.MessageBoxIcon.Question) <> System.Windows.Forms.DialogResult.Yes Then
+					Return False
+				End If
 				' Subtotal rows are switched off before the reload.
 				cIncludeSubtotalRows.Checked = False
 				myStore.Load()
