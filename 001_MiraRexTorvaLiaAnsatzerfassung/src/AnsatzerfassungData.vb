@@ -96,7 +96,7 @@ Public Class AnsatzerfassungData
 
     Private myRechtstraeger As System.Guid
     Private myRechtstraegerBezeichnung As String = String.Empty
-    Private myStartjahr As Integer = Now.Year \ 2 - 2
+    Private myStartjahr As Integer = Now.Year - 2
     Private myPlanvariante01 As System.Guid
     Private myPlanvariante01Bezeichnung As String = String.Empty
     Private myPlanvariante23 As System.Guid
