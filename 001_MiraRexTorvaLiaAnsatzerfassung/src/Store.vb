@@ -475,6 +475,12 @@ Public Class Store
         c.Open()
         Try
             Dim t As IDbTransaction = c.BeginTransaction()
+            ' Key and timestamp columns as they were before this save, so a rollback can put
+            ' them back into the rows.
+            Dim keyColumns As String() = {"Ansatz2ID", "Ansatz2TS", "Erlaeuterung2ID", "Erlaeuterung2TS", _
+                                          "Ansatz3ID", "Ansatz3TS", "Erlaeuterung3ID", "Erlaeuterung3TS"}
+            Dim savedRows As New System.Collections.Generic.List(Of DataRow)
+            Dim savedKeys As New System.Collections.Generic.List(Of Object())
             Try
                 Dim ansatzAccessor As New TableAccessor("Ansatz")
                 Dim erlaeuterungAccessor As New TableAccessor("HaushaltsstellenErlaeuterung")
@@ -483,6 +489,17 @@ Public Class Store
                 ' table are not part of this view.
                 Using dv As New DataView(Data.AnsatzerfassungSelect, String.Empty, String.Empty, DataViewRowState.ModifiedCurrent)
                     For Each rv As DataRowView In dv
+                        Dim keyValues(keyColumns.Length - 1) As Object
+                        For i As Integer = 0 To keyColumns.Length - 1
+                            Dim value As Object = rv.Row(keyColumns(i))
+                            Dim bytes As Byte() = TryCast(value, Byte())
+                            If bytes IsNot Nothing Then
+                                value = bytes.Clone()
+                            End If
+                            keyValues(i) = value
+                        Next i
+                        savedRows.Add(rv.Row)
+                        savedKeys.Add(keyValues)
                         ' Only offsets 2 and 3 are stored. Offsets 0 and 1 are the past-year
                         ' columns kept read-only.
                         SaveToDatabase(rv.Row, ansatzAccessor, erlaeuterungAccessor, t, 2)
@@ -497,8 +514,14 @@ Public Class Store
                 t.Commit()
             Catch
                 ' Any failure rolls back all rows of this save, including records already
-                ' inserted for earlier rows.
+                ' inserted for earlier rows. The rows get back their previous keys and
+                ' timestamps.
                 t.Rollback()
+                For r As Integer = 0 To savedRows.Count - 1
+                    For i As Integer = 0 To keyColumns.Length - 1
+                        savedRows(r)(keyColumns(i)) = savedKeys(r)(i)
+                    Next i
+                Next r
                 Throw
             End Try
         Finally
