@@ -138,7 +138,6 @@ Partial Public Class PersistentAppearanceForm : Inherits VisualStyleForm : Imple
 	Private Shared Sub Limit(ByVal offset As Integer, ByVal length As Integer, ByVal max As Integer, ByRef trimmedOffset As Integer, ByRef trimmedLength As Integer)
 		If offset < 0 Then
 			trimmedOffset = 0
-			length -= offset
 		Else
 			trimmedOffset = offset
 		End If
