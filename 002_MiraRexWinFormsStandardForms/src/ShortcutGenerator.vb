@@ -4,6 +4,7 @@ Public Class ShortcutGenerator
     Private myShortcutControls As New ShortcutControlCollection
     Private backgroundWorker As ShortcutGeneratorBackgroundWorker
     Private Shared generatorsToAbort As New ShortcutGeneratorCollection
+    Private myUsedShortcutsUpper As New HashSet(Of Char)
 
     Public Sub Add(ByVal control As Control)
         myShortcutControls.Add(New ControlShortcutControl(control))
@@ -25,6 +26,7 @@ Public Class ShortcutGenerator
             ' This blocks until the parent's search, and through the recursion each ancestor's
             ' search, has ended.
             ParentShortcutGenerator.FinishFindingShortcuts()
+            result.UnionWith(ParentShortcutGenerator.myUsedShortcutsUpper)
             result.UnionWith(ParentShortcutGenerator.GetParentShortcutGeneratorUsedCharactersUpper)
         End If
         Return result
@@ -58,6 +60,7 @@ Public Class ShortcutGenerator
     Public Sub FinishFindingShortcuts()
         If backgroundWorker IsNot Nothing Then
             backgroundWorker.FinishWork()
+            myUsedShortcutsUpper.UnionWith(backgroundWorker.UsedShortcutsUpper)
             backgroundWorker = Nothing
         End If
     End Sub
@@ -175,7 +178,7 @@ Public Class ShortcutGenerator
         Public Sub ReadText()
             Dim text As New Text.StringBuilder
             Dim [char] As Char
-            myItemText = GetCurrentText()
+            myItemText = System.Text.RegularExpressions.Regex.Replace(GetCurrentText(), "&&|&", Function(m) If(m.Length = 2, m.Value, String.Empty))
             myShortcutIndex = 0
             ' Collects the distinct letters and digits in text order, upper-cased. For
             ' example, "Save as" gives "SAVE". If there are none, any non-space character is
@@ -494,7 +497,6 @@ Public Class ShortcutGenerator
             For Each item As Char In myForbiddenCharacters
                 freeChars.Set(AscW(item), False)
             Next
-            status = WorkerStatus.Searching
             TryControl(controls.Length - 1)
             If status = WorkerStatus.FinishedSuccessfully Or status = WorkerStatus.TimedOut Then
                 ApplyShortcuts()
@@ -516,12 +518,13 @@ Public Class ShortcutGenerator
                 ' The lowest priority keeps the search from slowing down the UI thread.
                 workerThread.Priority = ThreadPriority.Lowest
                 workerThread.Name = "ShortcutGeneratorBackgroundWorker.DoWork"
+                status = WorkerStatus.Searching
                 workerThread.Start()
             End If
         End Sub
 
         Private Sub StopWorker()
-            If workerThread IsNot Nothing AndAlso workerThread.ThreadState = Threading.ThreadState.Running Then workerThread.Join()
+            If workerThread IsNot Nothing Then workerThread.Join()
             ' The arrays are emptied after the thread has stopped, so this worker cannot apply
             ' anything later.
             controls = New ShortcutControlBase() {}
