@@ -137,6 +137,7 @@ Public Class MainForm
             ' FileName is set before Save so that the store writes to the chosen path.
             myStore.FileName = SaveDialog.FileName
             myErfassung.PerformCommand(IDataDocument.DataDocumentCommand.Save, False)
+            Text = System.IO.Path.GetFileNameWithoutExtension(SaveDialog.FileName) & " - SF Buchungsplan Offline"
         Finally
             Cursor = Cursors.Default
         End Try
