@@ -219,7 +219,7 @@ Public Class HierarchicalLogger
         ' while 0.8 s leaves the "..." text unchanged.
         Dim sec As New TimeSpan(ts.Days, ts.Hours, ts.Minutes, ts.Seconds)
         If sec.Seconds <> 0 OrElse sec.Minutes <> 0 OrElse sec.Hours <> 0 OrElse sec.Days <> 0 Then
-            currentNode.Text = ai.Name & " (" & sec.ToString & ")"
+            currentNode.Text = Clean(ai.Name) & " (" & sec.ToString & ")"
         End If
         ' For a top-level action Parent is Nothing, so logging returns to top level.
         currentNode = currentNode.Parent
@@ -271,9 +271,13 @@ Public Class HierarchicalLogger
 
         Dim sb As New StringBuilder
         BuildText(sb, ctlTreeView.Nodes, 0)
-        ' With an empty log the text is empty, and Clipboard.SetText rejects an empty string with
-        ' an exception.
-        My.Computer.Clipboard.SetText(sb.ToString)
+        ' With an empty log the text is empty. Clipboard.SetText rejects an empty string with
+        ' an exception, so the clipboard is cleared instead.
+        If sb.Length = 0 Then
+            My.Computer.Clipboard.Clear()
+        Else
+            My.Computer.Clipboard.SetText(sb.ToString)
+        End If
 
     End Sub
 
