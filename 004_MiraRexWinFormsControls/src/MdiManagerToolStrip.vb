@@ -85,7 +85,8 @@ Public Class MdiManagerToolStrip
     <System.Diagnostics.CodeAnalysis.SuppressMessage("Microsoft.Reliability", "CA2000:Dispose objects before losing scope")> _
     Private Sub RefreshMdiChildButtons()
 
-        If myManagedMdiParent Is Nothing Then Exit Sub
+        Dim children As Form() = New Form() {}
+        If myManagedMdiParent IsNot Nothing Then children = myManagedMdiParent.MdiChildren
 
         ' This list starts with every existing button. Buttons matched to a visible child are
         ' taken out, and the rest are removed below as stale.
@@ -99,7 +100,7 @@ Public Class MdiManagerToolStrip
             End If
         Next
 
-        For Each mdiChildForm As Form In myManagedMdiParent.MdiChildren
+        For Each mdiChildForm As Form In children
             ' Hidden children get no button, and an existing button for a child that is now hidden
             ' is removed.
             If mdiChildForm.Visible Then
@@ -202,6 +203,13 @@ Public Class MdiManagerToolStrip
     Private Sub myAutoRefreshTimer_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles myAutoRefreshTimer.Tick
 
         RefreshMdiChildButtons()
+
+    End Sub
+
+    Private Sub MdiManagerToolStrip_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Disposed
+
+        myAutoRefreshTimer.Stop()
+        myAutoRefreshTimer.Dispose()
 
     End Sub
 
