@@ -124,6 +124,7 @@ Partial Public Class RadioGroup
           MyRadioButton.Checked = value = MyRadioButton.TabIndex
         Next MyRadioButton
 
+        myLastIndex = value
         OnSelectedIndexChanged()
         OnSelectedDBIndexChanged()
       End If
