@@ -188,6 +188,7 @@ Public Class ReferenceBox
     ''' the control is shown.
     ''' </summary>
     Private Sub ReferenceBox_VisibleChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.VisibleChanged
+        EnableButtons()
         LayoutControls()
     End Sub
     Private Sub ReferenceBox_EnabledChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.EnabledChanged
