@@ -102,6 +102,8 @@ Public Class RepeatButton
 
     Private Sub RepeatButton_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles MyBase.MouseUp
         StopProcessing()
+        ' The base button raises Click, if at all, before MouseUp, so nothing is pending now.
+        suppressClick = False
     End Sub
 
     Private Sub TickTimer_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles TickTimer.Tick
