@@ -129,7 +129,8 @@ Public Class RowNavigator
             Try
                 ' The box shows 1-based numbers and the events use 0-based ones, so typing "5"
                 ' asks for row 4.
-                Dim targetRowNumber As Integer = Convert.ToInt32(Me.cTxtRowNumber.Text) - 1
+                Dim targetRowNumber As Integer = Integer.Parse(Me.cTxtRowNumber.Text, _
+                    System.Globalization.NumberStyles.Integer Or System.Globalization.NumberStyles.AllowThousands) - 1
                 If targetRowNumber >= 0 And targetRowNumber < Me.myRowCount Then
                     Me.OnMoveToRow(targetRowNumber)
                 Else : Beep()
@@ -279,7 +280,7 @@ Public Class RowNavigator
             If value < 0 Then Throw New ArgumentOutOfRangeException("RowCount")
 
             Me.myRowCount = value
-            If Me.myRowNumber > Me.myRowCount Then
+            If Me.myRowNumber >= Me.myRowCount Then
                 Me.myRowNumber = 0
             End If
             Me.EnableButtons()
