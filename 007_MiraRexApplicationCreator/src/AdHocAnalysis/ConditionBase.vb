@@ -150,7 +150,7 @@ Public MustInherit Class ConditionBase
     ''' </summary>
     Public Property DatabaseValue(ByVal inputField As InputField) As Object
         Get
-            If myInputFields.Contains(inputField) Then
+            If InputFields.Contains(inputField) Then
                 Dim value As Object = Me(inputField)
                 If value Is Nothing Then
                     Return DBNull.Value
@@ -162,7 +162,7 @@ Public MustInherit Class ConditionBase
             End If
         End Get
         Set(ByVal value As Object)
-            If myInputFields.Contains(inputField) Then
+            If InputFields.Contains(inputField) Then
                 If Convert.IsDBNull(value) Then
                     Me(inputField) = Nothing
                 Else
@@ -228,13 +228,13 @@ Public MustInherit Class ConditionBase
         vbCode.Append("With .Add(New " & Me.GetType().ToString() & "(")
         vbCode.Append(InsertExpectedCodeToken)
         vbCode.Append("))" & Environment.NewLine)
-        vbCode.Append("End With" & Environment.NewLine)
         If Inverted Then
             vbCode.Append(".Inverted = True" & Environment.NewLine)
         End If
         If IsAggregateCondition Then
             vbCode.Append(".IsAggregateCondition = True" & Environment.NewLine)
         End If
+        vbCode.Append("End With" & Environment.NewLine)
         Return vbCode.ToString()
     End Function
 
