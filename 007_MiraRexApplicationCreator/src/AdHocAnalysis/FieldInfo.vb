@@ -95,7 +95,12 @@ Public Class FieldInfo
          If value Is Nothing Then Throw New ArgumentNullException("Field")
          If myField IsNot Nothing Then Throw New InvalidOperationException("Field may be set only once.")
 
-         CheckGroupCalculation(myGroupCalculation)
+         myField = value
+         Try
+            CheckGroupCalculation(myGroupCalculation)
+         Finally
+            myField = Nothing
+         End Try
 
          OnUniquePropertyChanging(New UniquePropertyChangingEventArgs(Of Field)(value))
          myField = value
