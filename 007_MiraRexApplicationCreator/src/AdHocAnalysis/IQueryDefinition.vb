@@ -89,7 +89,7 @@ Namespace AdHocAnalysis
 
          ' SQL Server never matches "= NULL", so an empty value becomes IS NULL. Example result:
          ' "(qualifiedName IS NULL)", with the NOT operator in front when inverted.
-         If value Is Nothing OrElse Convert.IsDBNull(myValue) Then
+         If value Is Nothing OrElse Convert.IsDBNull(value) Then
             result.Append(" IS NULL")
          Else
             If context.UseLiteralValuesForParameters Then
