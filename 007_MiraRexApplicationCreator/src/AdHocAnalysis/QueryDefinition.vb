@@ -457,6 +457,7 @@ Namespace AdHocAnalysis
 
 			Dim args As New QueryRuntimeParameterValuesEventArgs(myQueryParameterValues)
 			OnQueryRuntimeParameterValues(args)
+			myAreActualParametersFilled = Not args.Cancel
 			Return Not args.Cancel
 		End Function
 
@@ -480,7 +481,13 @@ Namespace AdHocAnalysis
 				myWasRunningDatabaseCommandCancelled = False
 				' Without a transaction, the connection opened here closes when the reader is
 				' closed.
-				Return command.ExecuteReader(CommandBehavior.CloseConnection)
+				Try
+					Return command.ExecuteReader(CommandBehavior.CloseConnection)
+				Catch
+					connection.Dispose()
+					command.Dispose()
+					Throw
+				End Try
 			Else
 				command.Connection = transaction.Connection
 				command.Transaction = transaction
