@@ -25,12 +25,12 @@ Namespace AdHocAnalysis
 		Public Sub New(ByVal inputField As InputField, ByVal runtimeParameterDefinition As RuntimeParameterDefinition)
 
 			If (inputField Is Nothing) Then Throw New ArgumentNullException("inputField")
-			If (runtimeParameterDefinition Is Nothing) Then Throw New ArgumentException("runtimeParameterDefinition")
+			If (runtimeParameterDefinition Is Nothing) Then Throw New ArgumentNullException("runtimeParameterDefinition")
 
 			' The definition must be one of the definitions held by the input field's parent; a
 			' definition from another parent is rejected even when it is not Nothing.
 			If (Not inputField.Parent.RuntimeParameterDefinitions.Contains(runtimeParameterDefinition)) Then _
-			Throw New ArgumentNullException("runtimeParameterDefinition must belong to condition")
+			Throw New ArgumentException("runtimeParameterDefinition must belong to condition", "runtimeParameterDefinition")
 
 			myInputField = inputField
 			myRuntimeParameterDefinition = runtimeParameterDefinition
