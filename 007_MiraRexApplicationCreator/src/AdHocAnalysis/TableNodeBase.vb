@@ -618,7 +618,7 @@ Namespace AdHocAnalysis
 					Dim defIndexRef As ReferenceField = TryCast(defIndexField.Field, ReferenceField)
 					If Not defIndexRef Is Nothing Then
 						CheckArbitraryRestrictionSorting(context, defIndexRef.MasterTable, _
-						 restrictionsIncluded, isSortFieldNullable)
+						 restrictionsIncluded, isSortFieldNullable OrElse defIndexField.Field.IsNullable)
 					End If
 				Next
 			Else
