@@ -115,8 +115,8 @@ Partial Public Class ApplicationDescription
              doc0 = docST
              doc1 = docMT
            Else
-             doc0 = docMT
-             doc1 = docST
+             doc0 = docST
+             doc1 = docMT
            End If
            ' Indices run from 0 to Roles.Count - 1, so RolesByName must hold the same number of
            ' entries as Roles.
