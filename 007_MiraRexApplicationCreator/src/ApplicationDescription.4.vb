@@ -215,6 +215,7 @@ Partial Public Class ApplicationDescription
                 doc.TableRowEnd()
             Next
             doc.TableEnd()
+            doc.FirstLetterLinksFinished()
         End If
     End Sub
 
