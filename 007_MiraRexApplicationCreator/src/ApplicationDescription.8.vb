@@ -278,6 +278,7 @@ Partial Public Class ApplicationDescription
         doc.TableCellEnd()
         doc.TableCellBegin()
         doc.DocumentPublicProperties(member.Table.RowDescriptionFormatter, True)
+        doc.TableCellEnd()
         doc.TableRowEnd()
       Next
       doc.TableEnd()
