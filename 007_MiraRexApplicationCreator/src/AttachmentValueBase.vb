@@ -303,7 +303,7 @@ Public MustInherit Class AttachmentValueBase
       fileName &= DottedExtension
       Try
         Return New IO.FileStream(fileName, IO.FileMode.CreateNew, IO.FileAccess.Write, IO.FileShare.None)
-      Catch ex As IO.IOException
+      Catch ex As IO.IOException When IO.File.Exists(fileName)
 
       End Try
       i += 1
