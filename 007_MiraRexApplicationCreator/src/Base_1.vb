@@ -36,9 +36,15 @@ Public Class IndexField
             ' still see the old value on this item while receiving the new one. Setting
             ' Nothing fails in Check.
             If value IsNot Me.Field Then
+                Dim oldField As Field = Me.myField
+                Me.myField = value
+                Try
+                    Check()
+                Finally
+                    Me.myField = oldField
+                End Try
                 OnUniquePropertyChanging(New UniquePropertyChangingEventArgs(Of Field)(value))
                 Me.myField = value
-                Check()
                 OnUniquePropertyChanged(EventArgs.Empty)
             End If
         End Set
