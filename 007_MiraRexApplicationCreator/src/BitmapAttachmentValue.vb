@@ -60,11 +60,9 @@ Public Class BitmapAttachmentValue
         If maxWidth < 1 Or maxWidth > 46340 Then _
             Throw New ArgumentOutOfRangeException(
                    String.Format("maxWidth must be between 1 and {0}.", 46340), "maxWidth")
-        myMaxBitmapWidth = maxWidth
         If maxHeight < 1 Or maxHeight > 46340 Then _
             Throw New ArgumentOutOfRangeException(
                    String.Format("maxHeight must be between 1 and {0}.", 46340), "maxheight")
-        myMaxBitmapHeight = maxHeight
 
         If maxWidth > myMaxBitmapWidth Then maxWidth = myMaxBitmapWidth
         If maxHeight > myMaxBitmapHeight Then maxHeight = myMaxBitmapHeight
