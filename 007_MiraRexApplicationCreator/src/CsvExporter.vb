@@ -69,8 +69,8 @@ Implements IFileDataExporter
                        ByVal formattingField As Field)
             MyBase.New(targetWriter, resultSetIndex, rowIndexInResultSet, rowIndexTotal)
             If columnIndex < 0 Then Throw New ArgumentOutOfRangeException("columnIndex", "columnIndex must not be negative.")
-            ' An empty name is rejected with the same exception as Nothing.
-            If String.IsNullOrEmpty(columnName) Then Throw New ArgumentNullException("columnName")
+            ' An empty name, as reported for a computed column without an alias, is accepted.
+            If columnName Is Nothing Then Throw New ArgumentNullException("columnName")
             ' Database nulls arrive from the reader as DBNull, not Nothing, so they pass this
             ' check.
             If columnValue Is Nothing Then Throw New ArgumentNullException("columnValue")
@@ -325,7 +325,7 @@ Implements IFileDataExporter
                         Dim value As Object
                         ' Reset for every row, so each row starts without a leading delimiter.
                         Dim delimiterWrittenBefore As Boolean = False
-                        Dim column As Integer
+                        Dim column As Integer = 0
                         For Each displayField As ViewField In firstTable.DisplayFields
                             If displayField.IsUserField AndAlso (Not TypeOf displayField.Field Is FieldTypes.ReferenceField) Then
                                 If delimiterWrittenBefore Then
