@@ -74,7 +74,7 @@ Public Class DBConfigurationPersistenceHandler
             Me.Load(key, scope, userName)
             ' No row for this key and user yields Nothing.
             If Me.myAccessor.Data.Tables(0).Rows.Count = 0 Then Return Nothing
-            Return DirectCast(Me.myAccessor.Data.Tables(0).Rows(0).Item(DataFieldName), String)
+            Return TryCast(Me.myAccessor.Data.Tables(0).Rows(0).Item(DataFieldName), String)
         End SyncLock
     End Function
     Public Sub Store(ByVal key As String, ByVal scope As OptionScope, ByVal value As String) Implements IPersistenceHandler.Store
@@ -90,7 +90,7 @@ Public Class DBConfigurationPersistenceHandler
                     dr.Item(DataFieldName) = value
                     .Add(dr)
                     Me.myAccessor.SaveData()
-                ElseIf Not value.Equals(.Item(0).Item(DataFieldName)) Then
+                ElseIf Not String.Equals(value, TryCast(.Item(0).Item(DataFieldName), String)) Then
                     .Item(0).Item(DataFieldName) = value
                     Me.myAccessor.SaveData()
                 End If
