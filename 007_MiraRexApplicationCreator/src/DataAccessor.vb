@@ -1148,7 +1148,8 @@ Public Class DataAccessor
         ' column; without a key it throws a MissingPrimaryKeyException. SetPrimaryKey leaves
         ' the table without a key when the first display field is not the table's primary key
         ' field.
-        Dim row As DataRow = myData.Tables(0).Rows.Find(keyValues)
+        Dim row As DataRow = Nothing
+        If myData.Tables.Count > 0 Then row = myData.Tables(0).Rows.Find(keyValues)
         If row Is Nothing Then
 
             ' If FilterFields was using DefaultValues we must not call LoadData for just any data access of the dal.
@@ -1167,7 +1168,7 @@ Public Class DataAccessor
             End If
 
             ' Still Nothing if the database has no matching row.
-            row = myData.Tables(0).Rows.Find(keyValues)
+            If myData.Tables.Count > 0 Then row = myData.Tables(0).Rows.Find(keyValues)
         End If
         Return row
     End Function
@@ -2208,30 +2209,33 @@ Public Class DataAccessor
             ' SetFocus ignores requests while the rules run here, so rules invoked for a whole
             ' row do not move the focus.
             myIgnoreSetFocus = True
-            Dim viewTable As ViewTable = Me.View.ViewParts(0).ViewTables(0)
+            Try
+                Dim viewTable As ViewTable = Me.View.ViewParts(0).ViewTables(0)
 
-            Dim cache As New ReadOnlyRowCache(Me.DbFactory, transaction)
+                Dim cache As New ReadOnlyRowCache(Me.DbFactory, transaction)
 
-            Dim fieldBasedBusinessRule As FieldBasedBusinessRuleBase
-            For Each fieldBasedBusinessRule In viewTable.Table.FieldBasedBusinessRules
-                If fieldBasedBusinessRule.Enabled AndAlso fieldBasedBusinessRule.IsApplicable(viewTable) Then
-                    ' A rule without a watched field gets Nothing and DBNull.Value instead of
-                    ' a field and a value, and cannot write a value back.
-                    If fieldBasedBusinessRule.WatchedField Is Nothing Then
-                        fieldBasedBusinessRule.Action(New FieldBasedBusinessRuleBase.ActionArgs( _
-                         Nothing, DBNull.Value, row, Me, cache))
-                    Else
-                        Dim args As New FieldBasedBusinessRuleBase.ActionArgs( _
-                         fieldBasedBusinessRule.WatchedField, row(fieldBasedBusinessRule.WatchedField.Name), row, Me, cache)
-                        fieldBasedBusinessRule.Action(args)
-                        ' The write goes through the row. Outside NewRow's suppression, it
-                        ' raises the column events and their checks.
-                        If args.WasNewValueChanged Then row(fieldBasedBusinessRule.WatchedField.Name) = args.NewValue
+                Dim fieldBasedBusinessRule As FieldBasedBusinessRuleBase
+                For Each fieldBasedBusinessRule In viewTable.Table.FieldBasedBusinessRules
+                    If fieldBasedBusinessRule.Enabled AndAlso fieldBasedBusinessRule.IsApplicable(viewTable) Then
+                        ' A rule without a watched field gets Nothing and DBNull.Value instead of
+                        ' a field and a value, and cannot write a value back.
+                        If fieldBasedBusinessRule.WatchedField Is Nothing Then
+                            fieldBasedBusinessRule.Action(New FieldBasedBusinessRuleBase.ActionArgs( _
+                             Nothing, DBNull.Value, row, Me, cache))
+                        Else
+                            Dim args As New FieldBasedBusinessRuleBase.ActionArgs( _
+                             fieldBasedBusinessRule.WatchedField, row(fieldBasedBusinessRule.WatchedField.Name), row, Me, cache)
+                            fieldBasedBusinessRule.Action(args)
+                            ' The write goes through the row. Outside NewRow's suppression, it
+                            ' raises the column events and their checks.
+                            If args.WasNewValueChanged Then row(fieldBasedBusinessRule.WatchedField.Name) = args.NewValue
+                        End If
                     End If
-                End If
-            Next
+                Next
 
-            myIgnoreSetFocus = False
+            Finally
+                myIgnoreSetFocus = False
+            End Try
         End If
     End Sub
 
