@@ -108,7 +108,7 @@ Namespace DataAccessorTypes
       ' The name-based overloads resolve the table at construction time, so it must already exist
       ' in DefaultObjects.ApplicationDescription.
       MyBase.New(DefaultObjects.DBFactory, DefaultObjects.ApplicationDescription.Database.Tables(tableName).EditView, CType(DefaultObjects.ApplicationDescription.Database.Tables(tableName).Fields(referenceFieldName), FieldTypes.ReferenceField))
-      LoadData(False, referenceValue)
+      LoadData(False, NulledGuid(referenceValue))
     End Sub
 
     ''' <summary>
@@ -121,7 +121,7 @@ Namespace DataAccessorTypes
     ''' <param name="transaction">The transaction within whose scope the data should be loaded.</param>
     Public Sub New(ByVal tableName As String, ByVal referenceFieldName As String, ByVal referenceValue As Guid, ByVal transaction As System.Data.IDbTransaction)
       MyBase.New(DefaultObjects.DBFactory, DefaultObjects.ApplicationDescription.Database.Tables(tableName).EditView, CType(DefaultObjects.ApplicationDescription.Database.Tables(tableName).Fields(referenceFieldName), FieldTypes.ReferenceField))
-      LoadData(transaction, False, referenceValue)
+      LoadData(transaction, False, NulledGuid(referenceValue))
     End Sub
 #End Region
 
