@@ -340,12 +340,15 @@ Namespace DataChangeRequests
 
     Private Sub SetOriginalRowDescription()
       ' Inserts have no existing row to describe. A description already set, for instance restored
-      ' after deserialization, is kept. Otherwise it is read from Table, so for updates and
-      ' deletes the table must be known.
+      ' after deserialization, is kept. Otherwise it is read from Table, and stays empty when the
+      ' table is unknown.
       If Me.Request = TableRequest.Insert Then
         Me.myOriginalRowDescription = String.Empty
       ElseIf String.IsNullOrEmpty(Me.myOriginalRowDescription) Then
-        Me.myOriginalRowDescription = Me.Table.RowDescription(Me.RowId)
+        Dim table As Table = Me.Table
+        If table IsNot Nothing Then
+          Me.myOriginalRowDescription = table.RowDescription(Me.RowId)
+        End If
       End If
     End Sub
 
