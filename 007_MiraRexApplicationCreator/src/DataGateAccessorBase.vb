@@ -305,6 +305,7 @@ Partial Public MustInherit Class DataGateAccessor(Of TRow As {New, DataGateRowBa
     'Neue Zeilen übernehmen
     If Me.Context.ImportStyle = Global.MiraRex.ApplicationCreator.DataAccessorImportStyle.ImportByImportIndex Then
       For Each da As DataRow In Me.Accessor.FirstTable.Rows
+        If da.RowState = DataRowState.Deleted OrElse da.RowState = DataRowState.Detached Then Continue For
         Dim daPK As Object = da("ID")
         If Convert.IsDBNull(daPK) Then
           'Spezialfall: Primärschlüssel im Import nicht gegeben.
