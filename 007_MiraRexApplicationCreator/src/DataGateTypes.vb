@@ -621,7 +621,7 @@ Public MustInherit Class DataGateContextBase
     ''' </summary>
     Public Sub Commit()
         If myConnection Is Nothing Then Throw New InvalidOperationException("Commit is only allowed if no special transaction was used for this DataGateContext. Commit that transaction on itself or use a DataGateContext with an implicit transaction.")
-        myTransaction.Commit()
+        If myTransaction IsNot Nothing Then myTransaction.Commit()
         myRollbackOnDispose = False
         ' The connection is set to Nothing even if Close throws, so the context never keeps a
         ' half-closed connection.
@@ -647,13 +647,13 @@ Public MustInherit Class DataGateContextBase
                     Try
                         ' Rollback runs only for a connection the context owns that was never
                         ' committed.
-                        If myRollbackOnDispose Then
+                        If myRollbackOnDispose AndAlso myTransaction IsNot Nothing Then
                             myTransaction.Rollback()
                         End If
                     Finally
-                        ' The reference data cache is flushed only when a rollback was
-                        ' attempted, and the Finally makes this happen even if Rollback
-                        ' throws.
+                        ' The reference data cache is flushed only when the owned connection
+                        ' was never committed, and the Finally makes this happen even if
+                        ' Rollback throws.
                         If myRollbackOnDispose Then
                             ReferenceDataCache.Flush()
                             myRollbackOnDispose = False
