@@ -96,7 +96,7 @@ Namespace DatabaseDiagrams
       For Each field As Field In myTable.Fields
         If Not field.IsSystemField Then
           Dim referenceField As FieldTypes.ReferenceField = TryCast(field, FieldTypes.ReferenceField)
-          If referenceField IsNot Nothing AndAlso myTableSet.Contains(referenceField.Parent) Then
+          If referenceField IsNot Nothing AndAlso myTableSet.Contains(referenceField.MasterTable) Then
             myParentReferences.Add(referenceField)
             ' System fields were skipped above. Self-references stay in ParentReferences but do
             ' not set HasParentReferences, so a table whose only parent is itself counts as having
@@ -348,12 +348,12 @@ Namespace DatabaseDiagrams
     ''' already perfectly positioned.</remarks>
     Public Sub ComputeMinimalCost()
       ' Uses myDetailNodes, so RecordReferenceNodes must have run first; without it the cost stays
-      ' 0. Only details whose Row is still below 0 are counted.
+      ' 0. Only details already placed in a row (Row 0 or more) are counted.
       myMinimalCost = 0
       If HasDetailReferences Then
         Dim detailColumnCounters As New Dictionary(Of Integer, Integer)
         For Each detailNode As TableNode In myDetailNodes
-          If detailNode.Row < 0 Then
+          If detailNode.Row >= 0 Then
             If detailColumnCounters.ContainsKey(detailNode.Column) Then
               detailColumnCounters(detailNode.Column) += 1
             Else
