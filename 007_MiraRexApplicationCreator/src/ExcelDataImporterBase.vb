@@ -92,7 +92,7 @@ Public MustInherit Class ExcelDataImporterBase
     End Function
 
     Protected Function GetLastUsedColumnNumber(ByVal worksheet As Object) As Integer
-        Return MiraRex.Utilities.ExcelHelper.GetLastUsedRowNumber(worksheet)
+        Return MiraRex.Utilities.ExcelHelper.GetLastUsedColumnNumber(worksheet)
     End Function
 
     Protected Function GetLastUsedColumnNumber() As Integer
