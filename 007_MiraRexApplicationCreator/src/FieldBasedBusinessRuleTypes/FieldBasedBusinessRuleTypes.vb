@@ -273,6 +273,7 @@ Public Class CopyFieldsFromParentTableHierarchy
     Private myFilterField As Field
     Private myFilterCondition As EqualsCondition
     Private myTargetFields As IList(Of Field)
+    Private myColumnTargetIndexes As New List(Of Integer)
 
     Private Sub NewInternal(ByVal references As IEnumerable(Of ReferenceField), ByVal sourceFields As IList(Of Field), ByVal targetFields As IList(Of Field))
         If references Is Nothing OrElse references.FirstOrDefault Is Nothing Then Throw New System.ArgumentNullException("references")
@@ -316,6 +317,7 @@ Public Class CopyFieldsFromParentTableHierarchy
                 ' field is taken from the first table along the path that holds it.
                 If origSourceFields(index).Parent Is node.Table Then
                     node.EnsureFieldInfo(origSourceFields(index)).DisplayValue = True
+                    Me.myColumnTargetIndexes.Add(sourceFields.IndexOf(origSourceFields(index)))
                     origSourceFields.RemoveAt(index)
                 End If
             Next
@@ -376,7 +378,7 @@ Public Class CopyFieldsFromParentTableHierarchy
             ' back, the targets are left untouched.
             Do While rd.Read
                 For index = 0 To Me.myTargetFields.Count - 1
-                    values(index) = rd(index)
+                    values(Me.myColumnTargetIndexes(index)) = rd(index)
                 Next
                 doAction = True
             Loop
