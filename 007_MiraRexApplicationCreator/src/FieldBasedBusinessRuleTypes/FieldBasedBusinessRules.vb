@@ -99,7 +99,7 @@ Namespace FieldBasedBusinessRuleTypes
                 Dim fieldValue As Object = GetReferencedFieldValue(args.RowCache, args.NewValue)
                 ' A missing referenced row (Nothing) disables the fields whatever TrueMeansEnable
                 ' says. Only a stored boolean equal to TrueMeansEnable enables them.
-                If fieldValue Is Nothing OrElse CBool(fieldValue) <> TrueMeansEnable Then
+                If fieldValue Is Nothing OrElse Convert.IsDBNull(fieldValue) OrElse CBool(fieldValue) <> TrueMeansEnable Then
                     DisableNeededFieldControls(args.Connector)
                 Else
                     EnableNeededFieldControls(args.Connector)
