@@ -237,7 +237,7 @@ Namespace FieldBasedBusinessRuleTypes
       Else
         result = alternateFemaleField.FormatValue(row(alternateFemaleField.Name))
       End If
-      If result.Length = 0 Then
+      If result.Length = 0 AndAlso defaultField IsNot Nothing Then
         result = defaultField.FormatValue(row(defaultField.Name))
       End If
       Return result
