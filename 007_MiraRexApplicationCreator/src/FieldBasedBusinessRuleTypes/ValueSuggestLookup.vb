@@ -250,8 +250,8 @@ Namespace FieldBasedBusinessRuleTypes
     Private myLookupField As Field
     Private mySuggestionFields As New UniqueReferenceItemsCollection(Of Field)
     ''' <summary>
-    ''' In this default mode each target is filled only while it is DBNull. Targets that already
-    ''' hold a value are left alone.
+    ''' In this default mode all targets are filled as soon as at least one of them is DBNull.
+    ''' Otherwise all targets are left alone.
     ''' </summary>
     Private myMode As UpdateMode = UpdateMode.OnlyIfAtLeastOneTargetFieldIsNull
     Private myConfirmationMode As UserConfirmationMode = UserConfirmationMode.NoConfirmation
@@ -328,8 +328,9 @@ Namespace FieldBasedBusinessRuleTypes
         Dim view As View = myLookupField.Parent.FindView
         ' ViewFields and targetFields grow in step. Position k in both lists, and column k of the
         ' loaded row, therefore refer to the same pair.
+        Dim anyTargetIsNull As Boolean = Array.Exists(neededFieldsArray, Function(f As Field) Convert.IsDBNull(Me(args.Row, f)))
         For i As Integer = 0 To neededFieldsArray.Length - 1
-          If Mode = UpdateMode.Always OrElse Convert.IsDBNull(Me(args.Row, neededFieldsArray(i))) Then
+          If Mode = UpdateMode.Always OrElse anyTargetIsNull Then
             targetFields.Add(neededFieldsArray(i))
             ViewFields.Add(view.FindDisplayField(mySuggestionFields(i)))
           End If
