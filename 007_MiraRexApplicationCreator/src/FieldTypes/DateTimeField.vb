@@ -36,7 +36,7 @@ Public Class DateTimeField
 			Case DateTimeField.DateTimeUsage.DateAndHourMinute
 				Me.FormatString = "f"
 			Case DateTimeField.DateTimeUsage.DateAndTime
-				Me.FormatString = "g"
+				Me.FormatString = "G"
 		End Select
 	End Sub
 
@@ -66,7 +66,7 @@ Public Class DateTimeField
 		MyBase.MinObject = Me.TrimToUsage(minValue)
 		MyBase.MaxObject = Me.TrimToUsage(maxValue)
 		If Me.HasDefault Then
-			If Me.DefaultValue < minValue Or Me.DefaultValue > maxValue Then
+			If Me.DefaultValue < Me.MinValue Or Me.DefaultValue > Me.MaxValue Then
 				Me.UntypedDefaultValue = Nothing
 			Else
 				Me.DefaultValue = Me.DefaultValue
@@ -124,8 +124,8 @@ Public Class DateTimeField
 		ByVal minValue As DateTime, ByVal maxValue As DateTime, _
 		ByVal usage As DateTimeUsage)
 		MyBase.New(name, isNullable)
-		Me.SetRange(minValue, maxValue)
 		Me.myUsage = usage
+		Me.SetRange(minValue, maxValue)
 		Me.DetermineFormatString()
 	End Sub
 
@@ -133,11 +133,10 @@ Public Class DateTimeField
 		ByVal minValue As DateTime, ByVal maxValue As DateTime, _
 		ByVal defaultValue As DateTime, ByVal usage As DateTimeUsage)
 		MyBase.New(name, isNullable)
-		Me.SetRange(minValue, maxValue)
-		' This runs before myUsage is set, so the default is trimmed under DateOnly and loses its
-		' time of day.
-		Me.DefaultValue = defaultValue
 		Me.myUsage = usage
+		Me.SetRange(minValue, maxValue)
+		' This runs after myUsage is set, so the default is trimmed under the given usage.
+		Me.DefaultValue = defaultValue
 		Me.DetermineFormatString()
 	End Sub
 
@@ -217,7 +216,7 @@ Public Class DateTimeField
 		Else
 			' Produces a Visual Basic date literal between # signs, month first, for generated
 			' code. Nothing and DBNull give an empty string.
-			Return String.Format("{0:\#M\/d\/yyyy hh\:mm\:ss\.fffffff\#}", CType(value, DateTime))
+			Return String.Format("{0:\#M\/d\/yyyy HH\:mm\:ss\.fffffff\#}", CType(value, DateTime))
 		End If
 	End Function
 
