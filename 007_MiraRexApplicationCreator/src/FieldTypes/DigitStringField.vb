@@ -53,7 +53,7 @@ Namespace FieldTypes
                 For i As Integer = 0 To stringValue.Length - 1
                     ' The first character that is not allowed returns the message. With both
                     ' wildcards it reads "... 0 - 9, ? und * bestehen."
-                    If Not ((Char.IsDigit(stringValue.Chars(i))) Or (AllowSingleCharWildcard And stringValue.Chars(i) = "?"c) _
+                    If Not ((stringValue.Chars(i) >= "0"c And stringValue.Chars(i) <= "9"c) Or (AllowSingleCharWildcard And stringValue.Chars(i) = "?"c) _
                             Or (AllowMultipleCharWildcard And stringValue.Chars(i) = "*"c)) Then
                         Dim msg As New StringBuilder
                         msg.Append("Das Feld ")
