@@ -49,14 +49,14 @@ Namespace FieldTypes
             If (types And CharacterTypes.Digit) <> 0 Then
                 builder.Append(", Ziffern")
             End If
-            If (types And CharacterTypes.AsciiLetter) <> 0 Then
+            If (types And CharacterTypes.AsciiLetter) = CharacterTypes.AsciiLetter Then
                 builder.Append(", Buchstaben a - z oder A - Z")
             ElseIf (types And CharacterTypes.LowercaseAsciiLetter) <> 0 Then
                 builder.Append(", Kleinbuchstaben a - z")
             ElseIf (types And CharacterTypes.UppercaseAsciiLetter) <> 0 Then
                 builder.Append(", Grossbuchstaben A - Z")
             End If
-            If (types And CharacterTypes.CultureLetter) <> 0 Then
+            If (types And CharacterTypes.CultureLetter) = CharacterTypes.CultureLetter Then
                 builder.Append(", nationale Sonderzeichen (z. B. Umlaute)")
             ElseIf (types And CharacterTypes.LowercaseCultureLetter) <> 0 Then
                 builder.Append(", kleingeschriebene nationale Sonderzeichen (z. B. Umlaute)")
@@ -74,8 +74,7 @@ Namespace FieldTypes
         End Function
 
         ''' <summary>
-        ''' Returns the specific flag together with the combined one, so OR-ing the results
-        ''' satisfies a demand for either. The ASCII ranges are tested before IsLower/IsUpper, so
+        ''' Returns the specific flag alone. The ASCII ranges are tested before IsLower/IsUpper, so
         ''' the culture flags are only ever set for non-ASCII letters.
         ''' </summary>
         Private Function CharacterType(ch As Char) As CharacterTypes
@@ -84,13 +83,13 @@ Namespace FieldTypes
             ElseIf Char.IsDigit(ch) Then
                 Return CharacterTypes.Digit
             ElseIf Asc(ch) >= 97 And Asc(ch) <= 122 Then
-                Return CharacterTypes.LowercaseAsciiLetter Or CharacterTypes.AsciiLetter
+                Return CharacterTypes.LowercaseAsciiLetter
             ElseIf Asc(ch) >= 65 And Asc(ch) <= 90 Then
-                Return CharacterTypes.UppercaseAsciiLetter Or CharacterTypes.AsciiLetter
+                Return CharacterTypes.UppercaseAsciiLetter
             ElseIf Char.IsLower(ch) Then
-                Return CharacterTypes.LowercaseCultureLetter Or CharacterTypes.CultureLetter
+                Return CharacterTypes.LowercaseCultureLetter
             ElseIf Char.IsUpper(ch) Then
-                Return CharacterTypes.UppercaseCultureLetter Or CharacterTypes.CultureLetter
+                Return CharacterTypes.UppercaseCultureLetter
             Else
                 Return CharacterTypes.SpecialCharacter
             End If
@@ -106,13 +105,13 @@ Namespace FieldTypes
             ElseIf Char.IsDigit(ch) Then
                 Return (types And CharacterTypes.Digit) <> 0
             ElseIf Asc(ch) >= 97 And Asc(ch) <= 122 Then
-                Return (types And CharacterTypes.LowercaseAsciiLetter) <> 0 Or (types And CharacterTypes.AsciiLetter) <> 0
+                Return (types And CharacterTypes.LowercaseAsciiLetter) <> 0
             ElseIf Asc(ch) >= 65 And Asc(ch) <= 90 Then
-                Return (types And CharacterTypes.UppercaseAsciiLetter) <> 0 Or (types And CharacterTypes.AsciiLetter) <> 0
+                Return (types And CharacterTypes.UppercaseAsciiLetter) <> 0
             ElseIf Char.IsLower(ch) Then
-                Return (types And CharacterTypes.LowercaseCultureLetter) <> 0 Or (types And CharacterTypes.CultureLetter) <> 0
+                Return (types And CharacterTypes.LowercaseCultureLetter) <> 0
             ElseIf Char.IsUpper(ch) Then
-                Return (types And CharacterTypes.UppercaseCultureLetter) <> 0 Or (types And CharacterTypes.CultureLetter) <> 0
+                Return (types And CharacterTypes.UppercaseCultureLetter) <> 0
             Else
                 Return (types And CharacterTypes.SpecialCharacter) <> 0
             End If
@@ -221,6 +220,9 @@ Namespace FieldTypes
                 If encryptedValue = "S" Then
                     Return String.Format("Das Windows-Kennwort ist dem eingegebenen Text im Feld {0} zu ähnlich. Bitte geben Sie etwas Anderes ein.", FriendlyName)
                 End If
+                If IsNullable AndAlso String.IsNullOrEmpty(encryptedValue) Then
+                    Return String.Empty
+                End If
                 Dim decryptedValue As String = myEncrypter.Decrypt(encryptedValue)
                 ' Example: nullable, min 8, max 20 yields "… muss frei bleiben oder zwischen 8 und
                 ' 20 Zeichen lang sein."
@@ -245,9 +247,16 @@ Namespace FieldTypes
                     End If
                     foundCharacterTypes = foundCharacterTypes Or CharacterType(ch)
                 Next
-                ' Every demanded flag must have been found. Example: demanded Digit Or
-                ' UppercaseAsciiLetter with input "abc1" finds Digit, LowercaseAsciiLetter and
-                ' AsciiLetter; UppercaseAsciiLetter is missing, so the value fails.
+                ' Every demanded flag must have been found; a demanded union of both letter cases
+                ' is met by a letter of either case. Example: demanded Digit Or
+                ' UppercaseAsciiLetter with input "abc1" finds Digit and LowercaseAsciiLetter;
+                ' UppercaseAsciiLetter is missing, so the value fails.
+                If (myDemandedCharacterTypes And CharacterTypes.AsciiLetter) = CharacterTypes.AsciiLetter AndAlso (foundCharacterTypes And CharacterTypes.AsciiLetter) <> 0 Then
+                    foundCharacterTypes = foundCharacterTypes Or CharacterTypes.AsciiLetter
+                End If
+                If (myDemandedCharacterTypes And CharacterTypes.CultureLetter) = CharacterTypes.CultureLetter AndAlso (foundCharacterTypes And CharacterTypes.CultureLetter) <> 0 Then
+                    foundCharacterTypes = foundCharacterTypes Or CharacterTypes.CultureLetter
+                End If
                 If (myDemandedCharacterTypes And foundCharacterTypes) <> myDemandedCharacterTypes Then
                     Return String.Format("Das Feld {0} muss mindestens ein Zeichen aus jeder der folgenden Gruppen enthalten: {1}.", FriendlyName, CharacterTypesText(myDemandedCharacterTypes))
                 End If
