@@ -72,14 +72,14 @@ Public Class EncryptedStringField
        sb.Append(", Leerschritte")
     If (types And CharacterTypes.Digit) <> CharacterTypes.None Then _
        sb.Append(", Ziffern")
-    If (types And CharacterTypes.AsciiLetter) <> CharacterTypes.None Then
+    If (types And CharacterTypes.AsciiLetter) = CharacterTypes.AsciiLetter Then
       sb.Append(", Buchstaben a - z oder A - Z")
     ElseIf (types And CharacterTypes.LowercaseAsciiLetter) <> CharacterTypes.None Then
       sb.Append(", Kleinbuchstaben a - z")
     ElseIf (types And CharacterTypes.UppercaseAsciiLetter) <> CharacterTypes.None Then
       sb.Append(", Grossbuchstaben A - Z")
     End If
-    If (types And CharacterTypes.CultureLetter) <> CharacterTypes.None Then
+    If (types And CharacterTypes.CultureLetter) = CharacterTypes.CultureLetter Then
       sb.Append(", nationale Sonderzeichen (z. B. Umlaute)")
     ElseIf (types And CharacterTypes.LowercaseCultureLetter) <> CharacterTypes.None Then
       sb.Append(", kleingeschriebene nationale Sonderzeichen (z. B. Umlaute)")
@@ -107,16 +107,16 @@ Public Class EncryptedStringField
       Return CharacterTypes.Digit
     ElseIf Asc(ch) >= Asc("a"c) And Asc(ch) <= Asc("z"c) _
     Then
-      Return CharacterTypes.LowercaseAsciiLetter Or CharacterTypes.AsciiLetter
+      Return CharacterTypes.LowercaseAsciiLetter
     ElseIf Asc(ch) >= Asc("A"c) And Asc(ch) <= Asc("Z"c) _
     Then
-      Return CharacterTypes.UppercaseAsciiLetter Or CharacterTypes.AsciiLetter
+      Return CharacterTypes.UppercaseAsciiLetter
     ElseIf Char.IsLower(ch) _
     Then
-      Return CharacterTypes.LowercaseCultureLetter Or CharacterTypes.CultureLetter
+      Return CharacterTypes.LowercaseCultureLetter
     ElseIf Char.IsUpper(ch) _
     Then
-      Return CharacterTypes.UppercaseCultureLetter Or CharacterTypes.CultureLetter
+      Return CharacterTypes.UppercaseCultureLetter
     Else
       Return CharacterTypes.SpecialCharacter
     End If
@@ -132,20 +132,16 @@ Public Class EncryptedStringField
       Return (types And CharacterTypes.Digit) <> CharacterTypes.None
     ElseIf Asc(ch) >= Asc("a"c) And Asc(ch) <= Asc("z"c) _
     Then
-      Return (types And CharacterTypes.LowercaseAsciiLetter) <> CharacterTypes.None _
-             Or (types And CharacterTypes.AsciiLetter) <> CharacterTypes.None
+      Return (types And CharacterTypes.LowercaseAsciiLetter) <> CharacterTypes.None
     ElseIf Asc(ch) >= Asc("A"c) And Asc(ch) <= Asc("Z"c) _
     Then
-      Return (types And CharacterTypes.UppercaseAsciiLetter) <> CharacterTypes.None _
-             Or (types And CharacterTypes.AsciiLetter) <> CharacterTypes.None
+      Return (types And CharacterTypes.UppercaseAsciiLetter) <> CharacterTypes.None
     ElseIf Char.IsLower(ch) _
     Then
-      Return (types And CharacterTypes.LowercaseCultureLetter) <> CharacterTypes.None _
-             Or (types And CharacterTypes.CultureLetter) <> CharacterTypes.None
+      Return (types And CharacterTypes.LowercaseCultureLetter) <> CharacterTypes.None
     ElseIf Char.IsUpper(ch) _
     Then
-      Return (types And CharacterTypes.UppercaseCultureLetter) <> CharacterTypes.None _
-             Or (types And CharacterTypes.CultureLetter) <> CharacterTypes.None
+      Return (types And CharacterTypes.UppercaseCultureLetter) <> CharacterTypes.None
     Else
       Return (types And CharacterTypes.SpecialCharacter) <> CharacterTypes.None
     End If
@@ -243,6 +239,7 @@ Public Class EncryptedStringField
           Return String.Format("Das Windows-Kennwort ist dem eingegebenen Text im Feld {0} zu ähnlich. Bitte " _
                                & "geben Sie etwas Anderes ein.", FriendlyName)
         End If
+        If IsNullable AndAlso encryptedValue.Length = 0 Then Return String.Empty
         Dim value2 As String = myEncrypter.Decrypt(encryptedValue)
         If value2.Length < myMinDecryptedLength _
            Or value2.Length > myMaxDecryptedLength _
@@ -276,7 +273,14 @@ Public Class EncryptedStringField
           ' value.
           chType = chType Or CharacterType(ch)
         Next pos
-        ' Every demanded bit must occur in at least one character.
+        ' Every demanded bit must occur in at least one character; a demanded union of both letter
+        ' cases is met by a letter of either case.
+        If (myDemandedCharacterTypes And CharacterTypes.AsciiLetter) = CharacterTypes.AsciiLetter _
+           AndAlso (chType And CharacterTypes.AsciiLetter) <> CharacterTypes.None Then _
+          chType = chType Or CharacterTypes.AsciiLetter
+        If (myDemandedCharacterTypes And CharacterTypes.CultureLetter) = CharacterTypes.CultureLetter _
+           AndAlso (chType And CharacterTypes.CultureLetter) <> CharacterTypes.None Then _
+          chType = chType Or CharacterTypes.CultureLetter
         If (myDemandedCharacterTypes And chType) <> myDemandedCharacterTypes _
         Then
           Return String.Format("Das Feld {0} muss mindestens ein Zeichen aus jeder der folgenden Gruppen " _
