@@ -198,10 +198,10 @@ Namespace FieldTypes
       Return Me.myEntries(Convert.ToInt32(value)).Name
     End Function
     ''' <summary>
-    ''' Nothing returns Nothing. DBNull must not be passed, because Convert.ToInt32 throws on it.
+    ''' Nothing and DBNull return Nothing.
     ''' </summary>
     Public Overrides Function FormatValueForSqlServer(ByVal value As Object) As String
-      If value Is Nothing Then Return Nothing
+      If value Is Nothing OrElse Convert.IsDBNull(value) Then Return Nothing
 
       If TypeOf value Is EnumerationField.Entry Then
         Return DirectCast(value, EnumerationField.Entry).Value. _
@@ -415,7 +415,7 @@ Namespace FieldTypes
         Dim retval As EnumerationField.Entry = DirectCast(Me.MemberwiseClone(), EnumerationField.Entry)
         retval.Parent = Nothing
 
-        retval.myHints = New HintBaseCollection(Me)
+        retval.myHints = New HintBaseCollection(retval)
         For Each hint As HintBase In Me.myHints
           retval.Hints.Add(hint)
         Next
