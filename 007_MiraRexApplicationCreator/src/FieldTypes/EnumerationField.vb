@@ -211,7 +211,7 @@ Namespace FieldTypes
     End Function
 
     Public Overrides Function FormatValueForSqlServer(ByVal value As Object) As String
-      If value Is Nothing Then
+      If value Is Nothing OrElse Convert.IsDBNull(value) Then
         Return Nothing
       ElseIf TypeOf value Is Entry Then
         Return CType(value, Entry).Value.ToString(CultureInfo.InvariantCulture)
@@ -455,7 +455,7 @@ Namespace FieldTypes
         myClone.Parent = Nothing
 
         ' We need a new hint collection
-        myClone.myHints = New HintBaseCollection(Me)
+        myClone.myHints = New HintBaseCollection(myClone)
         For Each hint In Me.myHints
           myClone.Hints.Add(hint)
         Next
