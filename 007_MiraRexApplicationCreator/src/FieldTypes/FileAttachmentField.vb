@@ -42,8 +42,9 @@ Namespace FieldTypes
           Dim validFileExtensionsList As New List(Of String)()
           ' A DBNull option leaves the list empty, so every extension is removed below.
           If Not Convert.IsDBNull(validFileExtensions.Value) Then
-            ' Example: "PDF;doc;pdf" becomes pdf and doc.
-            validFileExtensionsList.AddRange(CStr(validFileExtensions.Value).Split(";"c).Select(Function(e) e.ToLower()).Distinct())
+            ' Example: "PDF; doc;pdf;exe;" becomes pdf and doc: empty, invalid and dangerous
+            ' extensions are skipped.
+            validFileExtensionsList.AddRange(CStr(validFileExtensions.Value).Split(";"c).Select(Function(e) e.Trim().ToLower()).Where(Function(e) FileExtension.IsExtensionSyntaxValid(e) AndAlso DangerousExtensions(e) Is Nothing).Distinct())
           End If
 
           ' We now add the missing file extensions...
