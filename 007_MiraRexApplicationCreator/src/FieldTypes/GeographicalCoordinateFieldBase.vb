@@ -148,6 +148,8 @@ Namespace FieldTypes
                     End If
                   End If
                 End If
+              Else
+                Return False
               End If
             Else
               Return False
@@ -205,16 +207,26 @@ Namespace FieldTypes
       ' For example, -7.5 gives "-7° 30' 0.0000"" with 4 digits in the invariant culture. Only the
       ' seconds carry decimals.
       number = Math.Truncate(value)
+      value = (value - number) * 60.0
+      Dim minutes As Double = Math.Truncate(value)
+      Dim seconds As Double = Math.Round((value - minutes) * 60.0, decimalDigitsForSeconds, MidpointRounding.AwayFromZero)
+
+      If seconds >= 60.0 Then
+        seconds = 0.0
+        minutes += 1.0
+        If minutes >= 60.0 Then
+          minutes = 0.0
+          number += 1.0
+        End If
+      End If
+
       result.Append(number.ToString("0", provider))
       result.Append("° ")
 
-      value = (value - number) * 60.0
-      number = Math.Truncate(value)
-      result.Append(number.ToString("0", provider))
+      result.Append(minutes.ToString("0", provider))
       result.Append("' ")
 
-      value = (value - number) * 60.0
-      result.Append(value.ToString("N" & decimalDigitsForSeconds.ToString(CultureInfo.InvariantCulture), provider))
+      result.Append(seconds.ToString("N" & decimalDigitsForSeconds.ToString(CultureInfo.InvariantCulture), provider))
       result.Append(""""c)
 
       Return result.ToString()
