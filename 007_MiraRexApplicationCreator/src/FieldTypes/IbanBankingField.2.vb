@@ -31,7 +31,7 @@ Namespace FieldTypes
         ' Spaces are removed first, so input grouped in blocks passes. The pattern needs two
         ' capital letters, two digits, then 1 to 30 letters or digits.
         Dim checkText As String = DirectCast(value, String).Replace(" ", String.Empty)
-        If Not Regex.IsMatch(checkText, "[A-Z]{2,2}[0-9]{2,2}[a-zA-Z0-9]{1,30}") Then
+        If Not Regex.IsMatch(checkText, "\A[A-Z]{2,2}[0-9]{2,2}[a-zA-Z0-9]{1,30}\z") Then
           Return "Die IBAN im Feld " & Me.Name & " ist ungültig."
         End If
       End If
