@@ -56,7 +56,7 @@ Namespace FieldTypes
       If message.Length = 0 AndAlso Not TypeOf value Is DBNull Then
         ' Spaces are removed before matching, so grouped input such as "DE89 3704 …" is tested
         ' without them. The country code must be upper case.
-        If Not Regex.IsMatch(DirectCast(value, String).Replace(" ", String.Empty), "[A-Z]{2,2}[0-9]{2,2}[a-zA-Z0-9]{1,30}") Then
+        If Not Regex.IsMatch(DirectCast(value, String).Replace(" ", String.Empty), "^[A-Z]{2,2}[0-9]{2,2}[a-zA-Z0-9]{1,30}$") Then
           message = "Die IBAN im Feld " & Name & " ist ungültig."
         End If
       End If
