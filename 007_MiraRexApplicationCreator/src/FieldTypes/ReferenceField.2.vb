@@ -233,7 +233,7 @@ Namespace FieldTypes
         ' Null is rejected, in line with the constructors, which never leave the master table
         ' unset.
         If value Is Nothing Then Throw New ArgumentNullException("MasterTable")
-        If value.Parent Is Me.Parent Then
+        If Me.Parent IsNot Nothing AndAlso value.Parent Is Me.Parent.Parent Then
           myMasterTable = value
         Else
           Throw New InvalidOperationException("Die MasterTable muss in der selben Datenbank wie das ReferenceField liegen.")
