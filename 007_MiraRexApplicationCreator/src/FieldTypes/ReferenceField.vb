@@ -244,7 +244,7 @@ Namespace FieldTypes
       Set(ByVal Value As Table)
         If Value Is Nothing Then
           Throw New ArgumentNullException("MasterTable")
-        ElseIf Value.Parent Is Parent Then
+        ElseIf Parent IsNot Nothing AndAlso Value.Parent Is Parent.Parent Then
           myMasterTable = Value
         Else
           Throw New InvalidOperationException("Die MasterTable muss in der selben Datenbank wie das ReferenceField liegen.")
