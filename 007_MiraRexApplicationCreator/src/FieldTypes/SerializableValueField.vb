@@ -92,6 +92,9 @@ Namespace FieldTypes
                 ' "ab", while tabs and line breaks are kept.
                 If XmlConvert.IsXmlChar(sc) Then
                   highFences.Append(sc)
+                ElseIf index < siToFix.Length - 1 AndAlso XmlConvert.IsXmlSurrogatePair(siToFix.Chars(index + 1), sc) Then
+                  highFences.Append(sc).Append(siToFix.Chars(index + 1))
+                  index += 1
                 End If
               Next
 
