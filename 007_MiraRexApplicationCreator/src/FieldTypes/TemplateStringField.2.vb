@@ -138,6 +138,9 @@ Namespace FieldTypes
         index += 1
 
         endIndex = template.IndexOf("}", index)
+        If (endIndex < 0) Then
+          Throw (New TemplateStringFieldException("Each { in template must be followed by a }"))
+        End If
         templateName = template.Substring(index, endIndex - index).ToString()
 
         If (myValidTemplateIdentifiers(templateName) Is Nothing) Then
