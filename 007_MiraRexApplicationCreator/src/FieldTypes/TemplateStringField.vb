@@ -17,7 +17,11 @@ Namespace FieldTypes
 
             While posStart <> -1
                 posStart += 1
-                Dim currentIdentifierName As String = template.Substring(posStart, template.IndexOf("}", posStart) - posStart).ToString()
+                Dim posEnd As Integer = template.IndexOf("}", posStart)
+                If posEnd = -1 Then
+                    Throw New TemplateStringFieldException("Missing } for { in template")
+                End If
+                Dim currentIdentifierName As String = template.Substring(posStart, posEnd - posStart).ToString()
 
                 If myValidTemplateIdentifiers(currentIdentifierName) Is Nothing Then
                     Throw New TemplateStringFieldException("Item " & currentIdentifierName & " is no valid template identifier")
