@@ -14,7 +14,7 @@ Public Class FileExtensionCollection
     Public Function Add(ByVal [extension] As String) As FileExtension
         Dim item As New FileExtension([extension])
         MyBase.Add(item)
-        Return Me([extension])
+        Return item
     End Function
 
     Public Shared Function CreateDangerousExtensionList() As FileExtensionCollection
