@@ -18,6 +18,7 @@ Namespace FindViewSupplementTypes
     ''' column of the first find view that points to the main table, restricted by the filter
     ''' fields.
     ''' </summary>
+    <Serializable()>
     Public Class RowIsReferenced
         Inherits RowIsInQueryBase
 
@@ -129,7 +130,7 @@ Namespace FindViewSupplementTypes
             ' to its other end, so the chain may run up or down. The first element always passes
             ' the first branch, because lastReference starts at its own MasterTable.
             For Each reference As ReferenceField In referencesToMainTable
-                If reference Is Nothing Then Throw New ArgumentNullException("referencesToMainTable must not contain empty elements.", "referencesToMainTable")
+                If reference Is Nothing Then Throw New ArgumentNullException("referencesToMainTable", "referencesToMainTable must not contain empty elements.")
                 If reference.MasterTable Is lastReference Then
                     lastReference = reference.Parent
                 ElseIf reference.Parent Is lastReference Then
@@ -174,7 +175,7 @@ Namespace FindViewSupplementTypes
             ' Check propper reference chain and that there is no self reference
             Dim lastReference As Table = referencesToMainTable(0).MasterTable
             For Each reference As ReferenceField In referencesToMainTable
-                If reference Is Nothing Then Throw New ArgumentNullException("referencesToMainTable must not contain empty elements.", "referencesToMainTable")
+                If reference Is Nothing Then Throw New ArgumentNullException("referencesToMainTable", "referencesToMainTable must not contain empty elements.")
                 If reference.MasterTable Is lastReference Then
                     lastReference = reference.Parent
                 ElseIf reference.Parent Is lastReference Then
