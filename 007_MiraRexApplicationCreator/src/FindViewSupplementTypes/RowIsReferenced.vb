@@ -27,7 +27,7 @@ Namespace FindViewSupplementTypes
             ' owner. The walk then moves to the reference's other end. Example: with X referencing
             ' Main, then X referencing Y, the walk goes Main, X, Y.
             For Each r As ReferenceField In referencesToMainTable
-                If r Is Nothing Then Throw New ArgumentNullException("referencesToMainTable must not contain empty elements.", "referencesToMainTable")
+                If r Is Nothing Then Throw New ArgumentNullException("referencesToMainTable", "referencesToMainTable must not contain empty elements.")
                 If r.MasterTable Is baseTable Then
                     baseTable = r.Parent
                 ElseIf r.Parent Is baseTable Then
@@ -59,7 +59,7 @@ Namespace FindViewSupplementTypes
 
             Dim baseTable As Table = referencesToMainTable(0).MasterTable
             For Each r As ReferenceField In referencesToMainTable
-                If r Is Nothing Then Throw New ArgumentNullException("referencesToMainTable must not contain empty elements.", "referencesToMainTable")
+                If r Is Nothing Then Throw New ArgumentNullException("referencesToMainTable", "referencesToMainTable must not contain empty elements.")
                 If r.MasterTable Is baseTable Then
                     baseTable = r.Parent
                 ElseIf r.Parent Is baseTable Then
