@@ -136,7 +136,7 @@ Public Class HtmlDocumenter
             If ListValue IsNot Nothing Then
                 ' This starts an enumeration just to look at the first item. The listing below
                 ' enumerates the value again from the start.
-                If ListValue.Cast(Of Object)().FirstOrDefault() Is Nothing Then
+                If Not ListValue.Cast(Of Object)().Any() Then
                     ' An IEnumerator was returned, but there are no items in it.
                     ListEntry(objProperty.Name & ": none")
                 ElseIf (TypeOf Value Is System.Collections.IList OrElse TypeOf Value Is System.Collections.ICollection) _
