@@ -55,7 +55,7 @@ Partial Public Class Join
 
     Dim referenceField As ReferenceField = TryCast(field, ReferenceField)
     If (referenceField IsNot Nothing) Then
-      If (referenceField.Parent IsNot referenceField.MasterTable) AndAlso (referenceField.Name Is referenceField.MasterTable.Name) Then
+      If (referenceField.Parent IsNot referenceField.MasterTable) AndAlso (String.Equals(referenceField.Name, referenceField.MasterTable.Name)) Then
         Return True
       ElseIf (referenceField.Parent.Fields.OfType(Of ReferenceField).Where(Function(r) (r IsNot referenceField) AndAlso (r.MasterTable Is referenceField.MasterTable)).FirstOrDefault() IsNot Nothing) Then
         Return True
@@ -184,7 +184,7 @@ Partial Public Class Join
 
     If (field.Parent Is myJoinedTable) Then
       If (TypeOf field Is ReferenceField) Then
-        Return Me.AddJoin(New Join(myJoinedTable, myJoinedField, CType(field, ReferenceField).MasterTable, field, joinType))
+        Return Me.AddJoin(New Join(myJoinedTable, field, CType(field, ReferenceField).MasterTable, CType(field, ReferenceField).MasterTable.PrimaryKeyField, joinType))
       Else
         Throw New ArgumentException(String.Format(Globalization.CultureInfo.CurrentCulture, "Feld {0} gehört zwar zur Tabelle {1}, ist aber kein ReferenceField.", field.Name, myJoinedTable.Name))
       End If
@@ -210,9 +210,15 @@ Partial Public Class Join
       Case JoinType.RightJoin
         result.Append("RIGHT")
       Case JoinType.CrossJoin
-        result.Append("CROSS")
+        ' CROSS JOIN takes no ON, so a cross join with a condition is written as INNER JOIN ON it.
+        result.Append(If(Me.Condition Is Nothing, "CROSS", "INNER"))
     End Select
-    result.Append(String.Format(" JOIN {0} ON {1}", SqlScriptCreator.GetTableSource(myJoinedTable, args.FieldSource), Me.JoinExpression.GetSqlServerCondition(args)))
+    result.Append(String.Format(" JOIN {0}", SqlScriptCreator.GetTableSource(myJoinedTable, args.FieldSource)))
+    If (myJoinType <> JoinType.CrossJoin) Then
+      result.Append(String.Format(" ON {0}", Me.JoinExpression.GetSqlServerCondition(args)))
+    ElseIf (Me.Condition IsNot Nothing) Then
+      result.Append(String.Format(" ON {0}", Me.Condition.GetSqlServerCondition(args)))
+    End If
 
     If (Me.NextJoin IsNot Nothing) Then
       result.Append(" "c)
