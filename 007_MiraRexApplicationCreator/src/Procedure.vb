@@ -250,6 +250,7 @@ Public Class Procedure
         ' For each reference parameter, restrictions on its master table are demanded first, then
         ' those of the master table's reference view. The first failure returns False and skips
         ' all later parameters.
+        If Me.myParameters Is Nothing Then Return True
         For Each param As ProcedureParameter In Me.myParameters
             If TypeOf param.Template Is ReferenceField Then
                 Dim r As ReferenceField = CType(param.Template, ReferenceField)
