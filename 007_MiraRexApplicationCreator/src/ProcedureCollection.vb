@@ -189,7 +189,7 @@ Public Class ProcedureCollection
 				doc.FirstLetterBookmark(parameter.Name)
 				doc.BookmarkLink("Procedure_" & proc.Name & "_Parameter_" & parameter.Name, doc.GetNamedObjectText(parameter, False, False))
 				doc.Text(" (")
-				doc.Text(parameter.GetType().Name)
+				doc.Text(parameter.Template.GetType().Name)
 				doc.Text(", ")
 				If Not parameter.Template.IsNullable Then
 					doc.Text("not ")
