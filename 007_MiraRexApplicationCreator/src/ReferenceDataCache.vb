@@ -253,8 +253,7 @@ Public NotInheritable Class ReferenceDataCache
         End Sub
 
         ''' <summary>
-        ''' Returns True only on the call that created the accessor, which lets
-        ''' SmallTableRetriever load exactly once. The accessor always uses
+        ''' Returns True only on the call that created the accessor. The accessor always uses
         ''' DefaultObjects.DBFactory and the table's ReferenceView.
         ''' </summary>
         Protected Function EnsureAccessor() As Boolean
@@ -282,11 +281,17 @@ Public NotInheritable Class ReferenceDataCache
             If table.ManyRowsExpected Then Throw New ArgumentException("BigTableRetriever is nur für Tabellen mit ManyRowsExpected = False geeignet.")
         End Sub
 
+        Private myLoaded As Boolean
+
         Private Sub LoadData(ByVal transaction As IDbTransaction)
             ' Locking on the retriever lets concurrent first callers trigger only one load. A
-            ' waiting caller then finds the accessor already present and skips loading.
+            ' waiting caller then finds the data already loaded and skips loading.
             SyncLock Me
-                If EnsureAccessor() Then Accessor.LoadData(transaction)
+                EnsureAccessor()
+                If Not myLoaded Then
+                    Accessor.LoadData(transaction)
+                    myLoaded = True
+                End If
             End SyncLock
         End Sub
 
