@@ -336,6 +336,7 @@ Public Class RowDuplicator
     Public Sub Parse()
         Me.EnterBusy()
         Try
+            Me.myAborted = False
             Me.ParseInternal(Me.Table, Nothing)
         Finally
             Me.myIsBusy = False
@@ -385,6 +386,7 @@ Public Class RowDuplicator
                                     ' happens to them.
                                     If Me.myAborted Then
                                         Me.myUsedTransaction.Rollback()
+                                        Me.myTargetPrimaryKey = Guid.Empty
                                     Else
                                         Me.myUsedTransaction.Commit()
                                     End If
