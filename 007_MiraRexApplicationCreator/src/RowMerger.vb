@@ -394,17 +394,20 @@ Public Class RowMerger
 		' An event handler calling MergeRows during a merge ends up here.
 		If myIsMerging Then Throw New InvalidOperationException("MergeRows cannot be recursively called while this object is merging rows.")
 		myIsMerging = True
-		myIsAborted = False
+		Try
+			myIsAborted = False
 
-		myTransaction = transaction
-		myTouchedTables.Clear()
-		myTableStatistics.Clear()
+			myTransaction = transaction
+			myTouchedTables.Clear()
+			myTableStatistics.Clear()
 
-		Log("Zusammenführung von Datensätzen beginnt")
-		MergeRows(myTable, sourcePrimaryKey, targetPrimaryKey)
-		Log("Zusammenführung von Datensätzen beeendet.")
+			Log("Zusammenführung von Datensätzen beginnt")
+			MergeRows(myTable, sourcePrimaryKey, targetPrimaryKey)
+			Log("Zusammenführung von Datensätzen beeendet.")
 
-		myIsMerging = False
+		Finally
+			myIsMerging = False
+		End Try
 	End Sub
 
 	''' <summary>
