@@ -240,7 +240,7 @@ Public Class RowRestrictionBuilder
         field = CType(genericField, FieldTypes.GuidField)
         Return True
       Else
-        MyBase.YieldError(String.Format(CultureInfo.CurrentCulture, "Feld {0}.{1} ist kein GuidField.", table.Name, genericField.Name))
+        MyBase.YieldError(String.Format(CultureInfo.CurrentCulture, "Feld {0}.{1} ist kein GuidField.", genericField.Parent.Name, genericField.Name))
         Return False
       End If
     Else
@@ -258,7 +258,7 @@ Public Class RowRestrictionBuilder
     If FieldFound(table, genericField, dotExpected) Then
       field = TryCast(genericField, TField)
       If field Is Nothing Then
-        MyBase.YieldError(String.Format(CultureInfo.CurrentCulture, "Feld {0}.{1} ist kein {2}.", table.Name, genericField.Name, GetType(TField).Name))
+        MyBase.YieldError(String.Format(CultureInfo.CurrentCulture, "Feld {0}.{1} ist kein {2}.", genericField.Parent.Name, genericField.Name, GetType(TField).Name))
       Else
         field = CType(genericField, TField)
         Return True
@@ -408,7 +408,8 @@ Public Class RowRestrictionBuilder
   End Sub
 
   Public Sub Document(ByVal documenter As RowRestrictionDocumenter) Implements IRowRestrictionExpression.Document
-    ' In delayed mode myExpression is only set once Check or GetSqlServerCondition has run.
+    Check()
+    ' Check parses first when construction was delayed, so myExpression is set here.
     myExpression.Document(documenter)
   End Sub
 
