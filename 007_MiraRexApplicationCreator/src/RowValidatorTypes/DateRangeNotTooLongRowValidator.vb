@@ -25,18 +25,18 @@ Namespace RowValidatorTypes
 		End Sub
 
 		Public Overrides Sub CheckRow(ByVal args As CheckRowArgs)
-			' Empty values skip the check. TimeSpan.Days truncates, so 3 days 23 hours counts as
-			' 3.
+			' Empty values skip the check. The midnights crossed are counted, like DATEDIFF(D, ...)
+			' in the constraint: day 1 18:00 to day 3 09:00 gives 2.
 			If Not (Convert.IsDBNull(Me(args)) Or Convert.IsDBNull(SecondFieldValue(args))) Then
 				'--- Nur prüfen, wenn beide Werte angegeben sind.
-				If (CDate(SecondFieldValue(args)) - CDate(Me(args))).Days > Me.MaximumNumberOfDays Then
+				If (CDate(SecondFieldValue(args)).Date - CDate(Me(args)).Date).Days > Me.MaximumNumberOfDays Then
 					Dim recommandation As String
 					If Action = RowValidatorAction.Abort Then
 						recommandation = "darf"
 					Else
 						recommandation = "sollte"
 					End If
-					args.ErrorMessage = String.Format("Das Feld {0} {1} nicht mehr als {2:N0} Tage hinter {3} liegen.", FirstField.FriendlyName, recommandation, Me.MaximumNumberOfDays, SecondField.FriendlyName)
+					args.ErrorMessage = String.Format("Das Feld {0} {1} nicht mehr als {2:N0} Tage hinter {3} liegen.", SecondField.FriendlyName, recommandation, Me.MaximumNumberOfDays, FirstField.FriendlyName)
 					args.FocusField = Me.SecondField
 				End If
 			End If
@@ -53,8 +53,8 @@ Namespace RowValidatorTypes
 			If Me.SecondField.IsNullable Then
 				nullableExpression.AddExpression(String.Concat(SecondField.Name, " IS NULL"))
 			End If
-			' DATEDIFF counts midnight crossings, unlike TimeSpan.Days: 23:00 to 01:00 the next
-			' day counts as 1 here but 0 in CheckRow.
+			' DATEDIFF counts midnight crossings, as CheckRow does: 23:00 to 01:00 the next day
+			' counts as 1.
 			nullableExpression.AddExpression(String.Format("DATEDIFF(D, {0}, {1}) <= {2}", FirstField.Name, SecondField.Name, Me.MaximumNumberOfDays))
 			conditionBuilder.AddExpression(nullableExpression.ToString)
 		End Sub
