@@ -74,9 +74,9 @@ Public Class DateRangeNotTooLongRowValidator
   Public Overrides Sub CheckRow(args As CheckRowArgs)
     ' If either value is empty, the range is not checked.
     If Not (Convert.IsDBNull(Me(args)) Or Convert.IsDBNull(Me.SecondFieldValue(args))) Then
-      ' TimeSpan.Days counts whole 24-hour spans and drops the remainder. Day 1 18:00 to day 3
-      ' 09:00 gives 1. A to value before the from value gives a negative count and passes.
-      If (DirectCast(Me.SecondFieldValue(args), Date) - DirectCast(Me(args), Date)).Days > Me.MaximumNumberOfDays Then
+      ' Counts the midnights crossed, like DATEDIFF(D, ...) in the check constraint. Day 1 18:00 to
+      ' day 3 09:00 gives 2. A to value before the from value gives a negative count and passes.
+      If (DirectCast(Me.SecondFieldValue(args), Date).Date - DirectCast(Me(args), Date).Date).Days > Me.MaximumNumberOfDays Then
         Dim muss As String
         If Me.Action = RowValidatorAction.Abort Then
           muss = "darf"
@@ -84,7 +84,7 @@ Public Class DateRangeNotTooLongRowValidator
           muss = "sollte"
         End If
         args.ErrorMessage = String.Format("Das Feld {0} {1} nicht mehr als {2:N0} Tage hinter {3} liegen.", _
-         Me.FirstField.FriendlyName, muss, Me.MaximumNumberOfDays, Me.SecondField.FriendlyName _
+         Me.SecondField.FriendlyName, muss, Me.MaximumNumberOfDays, Me.FirstField.FriendlyName _
          )
         args.FocusField = Me.SecondField
       End If
