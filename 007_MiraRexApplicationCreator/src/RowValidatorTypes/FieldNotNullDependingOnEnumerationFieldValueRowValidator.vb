@@ -125,7 +125,7 @@ Namespace RowValidatorTypes
 				Case CheckCondition.CheckIfFieldHasTriggerValue
 					checkFormat = "{0}{1} <> {2} OR {3} {4}"
 				Case CheckCondition.CheckIfFieldHasOtherValue
-					checkFormat = "{1} = {2} OR {3} {4}"
+					checkFormat = "({1} IS NOT NULL AND {1} = {2}) OR {3} {4}"
 				Case CheckCondition.CheckIfFieldHasOtherNonNullValue
 					checkFormat = "{0}{1} = {2} OR {3} {4}"
 			End Select
