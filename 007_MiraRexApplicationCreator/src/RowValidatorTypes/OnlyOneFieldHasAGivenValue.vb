@@ -119,19 +119,19 @@ Public Class OnlyOneFieldHasAGivenValue
     If conditionBuilder Is Nothing Then Throw New ArgumentNullException("conditionBuilder")
     ' Only Abort rules contribute a SQL condition. Warn rules are evaluated in CheckRow only.
     If Me.Action = RowValidatorAction.Abort Then
-      Dim conditions As New System.Text.StringBuilder()
       ' Formatted once with the first field's formatting and reused for every column.
       Dim formattedValue As String = myFields(0).FormatValueForSqlServer(Me.Value)
-      For Each field As Field In myFields
-        If conditions.Length > 0 Then
-          conditions.Append(" OR ")
-        End If
-        ' For fields A and B and value 1 this yields "A <> 1 OR B <> 1".
-        conditions.Append(field.Name)
-        conditions.Append(" <> ")
-        conditions.Append(formattedValue)
-      Next field
-      conditionBuilder.AddExpression(conditions.ToString())
+      ' One term per pair of fields, joined with AND. For fields A and B and value 1 this yields
+      ' "A <> 1 OR B <> 1", and a third field C gives "(A <> 1 OR B <> 1) AND (A <> 1 OR C <> 1)
+      ' AND (B <> 1 OR C <> 1)". A single field yields "A <> 1".
+      Dim pairs As New ConditionBuilder()
+      For i As Integer = 0 To myFields.Length - 2
+        For j As Integer = i + 1 To myFields.Length - 1
+          pairs.AddExpression(String.Format("{0} <> {2} OR {1} <> {2}", myFields(i).Name, myFields(j).Name, formattedValue))
+        Next j
+      Next i
+      If myFields.Length = 1 Then pairs.AddExpression(myFields(0).Name & " <> " & formattedValue)
+      conditionBuilder.AddExpression(pairs.ToString())
     End If
   End Sub
 
