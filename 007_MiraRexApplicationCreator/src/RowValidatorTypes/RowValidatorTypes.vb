@@ -453,7 +453,7 @@ Partial Public Class FieldNotNullDependingOnEnumerationFieldValueRowValidator
       Case CheckCondition.CheckIfFieldHasTriggerValue
         expression = "{0}{1} <> {2} OR {3} {4}"
       Case CheckCondition.CheckIfFieldHasOtherValue
-        expression = "{1} = {2} OR {3} {4}"
+        expression = "({1} IS NOT NULL AND {1} = {2}) OR {3} {4}"
       Case CheckCondition.CheckIfFieldHasOtherNonNullValue
         expression = "{0}{1} = {2} OR {3} {4}"
     End Select
@@ -682,7 +682,7 @@ TFromToField As RangeValidatingField, TFromToValue)
         Else
           Dim sb As New System.Text.StringBuilder
           For Each pauseField As TimeSpanTickField In myPauseFields
-            If sb.Length = 0 Then sb.Append(" als die Summe der in den Feldern ") _
+            If sb.Length = 0 Then sb.Append("Summe der in den Feldern ") _
              Else sb.Append(", ")
             sb.Append(pauseField.FriendlyName)
           Next
