@@ -193,9 +193,17 @@ Namespace RuntimeCalculatorTypes
 		''' <remarks>
 		''' <see cref="IsResultValid"/> determines if the calculation is still valid.
 		''' </remarks>
+		<System.Diagnostics.CodeAnalysis.SuppressMessage("Microsoft.Design", "CA1031:DoNotCatchGeneralExceptionTypes")> _
 		Private Sub FilterResult(ByVal args As RuntimeCalculatorInvocationArgs, ByVal result As TResult)
 			If Me.IsResultValid(args) Then
-				Me.ProcessResult(args, result)
+				' This runs in a continuation that nobody observes, so a failure while processing
+				' the result is logged and handled here.
+				Try
+					Me.ProcessResult(args, result)
+				Catch ex As Exception
+					Logging.Log(ex)
+					Me.ProcessException(args, ex)
+				End Try
 			End If
 		End Sub
 
