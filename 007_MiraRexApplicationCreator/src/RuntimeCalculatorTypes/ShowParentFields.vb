@@ -180,13 +180,13 @@ Namespace RuntimeCalculatorTypes
 					End If
 					With parentNode.EnsureFieldInfo(currentField)
 						.DisplayValue = True
-						.AliasName = Me.myParentReference.MasterTable.Name & currentField.Name
+						.AliasName = Me.myParentReference.Name & currentField.Name
 					End With
 				Else
 					' Field belongs to parent table
 					With query.EnsureFieldInfo(currentField, True)
 						.DisplayValue = True
-						.AliasName = currentField.Parent.Name & currentField.Name
+						.AliasName = If(Me.myParentReference Is Nothing, currentField.Parent.Name, Me.myParentReference.Name) & currentField.Name
 					End With
 				End If
 			Next
