@@ -12,7 +12,7 @@ Public MustInherit Class ParameterizedSearchCriteriaBase
         If String.IsNullOrEmpty(parameterName) Then
             Throw New ArgumentNullException("parameterName")
         ElseIf Not parameterName.StartsWith("@") Or parameterName.Length < 2 Then
-            Throw New ArgumentNullException("parameterName must start with an @ sign and have at least 1 character following.", "parameterName")
+            Throw New ArgumentException("parameterName must start with an @ sign and have at least 1 character following.", "parameterName")
         End If
         myParameterName = parameterName
     End Sub
