@@ -202,7 +202,7 @@ Namespace SqlServer
             For Each VP As ViewPart In view.ViewParts
                 Adapter.TableMappings.Add(TableName, VP.Name)
                 I += 1
-                TableName = "Table" + (I + 1).ToString
+                TableName = "Table" + I.ToString
             Next
 
 #End Region 'Table mappings
