@@ -28,6 +28,8 @@ Namespace StringEncrypters
             If Bytes.Length * 8 > sizes.MaxSize Then
                 'too long password:
                 Size = sizes.MaxSize \ 8
+            ElseIf sizes.SkipSize = 0 Then
+                Size = Bytes.Length
             Else
                 Size = (Bytes.Length \ (sizes.SkipSize \ 8)) * (sizes.SkipSize \ 8)
             End If
