@@ -771,8 +771,8 @@ Partial Public Class Table
       If referenceField IsNot Nothing Then
         If referenceField.MasterTable Is referencedTable Then
           Return True
-        Else
-          Return referenceField.MasterTable.ReferencesTable(referencedTable)
+        ElseIf referenceField.MasterTable IsNot Me AndAlso referenceField.MasterTable.ReferencesTable(referencedTable) Then
+          Return True
         End If
       End If
     Next
@@ -1466,7 +1466,7 @@ Partial Public Class Table
     For Each table As Table In Me.Parent.Tables
       ' Die Tabelle selbst und Tabellen ohne Reference Field auf diese Tabelle
       ' werden nicht berücksichtigt.
-      If Not (table Is Me OrElse table.FindReferenceField(Me) Is Nothing) Then
+      If Not (table Is Me OrElse Not table.Fields.OfType(Of ReferenceField)().Any(Function(rf) rf.MasterTable Is Me)) Then
         tables.Add(table)
       End If
     Next
@@ -2288,6 +2288,7 @@ Partial Public Class Table
     doc.TableCell("FieldType")
     doc.TableCell("UserInterface")
     doc.TableCell("Supplement")
+    doc.TableRowEnd()
     For Each sfv As SupplementFieldView In supplements
       For Each field As Field In sfv.ResultFields
         MiraRex.ApplicationCreator.HintTypes.FieldGroupingHint.DocumentTextInTableCell(doc, field)
