@@ -43,6 +43,7 @@ Public Class ShowMapFromOverridingFields
         ' The query is built once on first use and then reused; only the primary key value changes
         ' per call.
         If myQuery Is Nothing Then
+          Try
 
             myQuery = New AdHocAnalysis.QueryDefinition(myTable, False)
 
@@ -112,6 +113,12 @@ Public Class ShowMapFromOverridingFields
                 Next dottedFieldName
             Next commaSeparatedDottedFieldName
 
+          Catch
+            ' A partly built query is discarded so that the next call builds it again.
+            myQuery = Nothing
+            myOutputFields = New OutputFieldCollection()
+            Throw
+          End Try
         End If
 
     End Sub
