@@ -89,10 +89,10 @@ Namespace UpdateActions
             Select Case behaviour
                 Case InsertBehavior.OneRowForEachDetailRow
                     SubActions.Add(New DirectSql(insertedReference.Parent.Parent.Parent, _
-                        String.Format("UPDATE {0} SET {1} = {2}", _
+                        String.Format("UPDATE {0} SET {1} = {2} WHERE {3} IS NOT NULL", _
                             SqlScriptCreator.GetNativeTableName(referenceToChange.Parent), _
                             detailTableOldRefField.Name, _
-                            Database.DefaultPrimaryKeyName)))
+                            Database.DefaultPrimaryKeyName, referenceToChange.Name)))
                 Case InsertBehavior.OneRowForEachDistinctMasterRow
                     SubActions.Add(New DirectSql(insertedReference.Parent.Parent.Parent, _
                         String.Format("UPDATE {0} SET {1} = {2} WHERE {2} IS NOT NULL", _
@@ -194,6 +194,7 @@ Namespace UpdateActions
             Me.CommandTimeoutSeconds = commandTimeoutSeconds
 
             myNewTable = New CaptionTable(newTableName)
+            myNewTable.CaptionField.MaxLength = captionFieldMaxLength
             If Not String.IsNullOrEmpty(newTableFriendlyName) Then myNewTable.FriendlyName = newTableFriendlyName
             SubActions.Add(New AddTable(field.Parent.Parent.Parent, myNewTable))
             If copyPermissions Then field.Parent.EditView.Permissions.CopyPermissionsTo(myNewTable.AddEditView().Permissions, False)
