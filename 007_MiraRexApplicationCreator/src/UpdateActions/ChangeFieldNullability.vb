@@ -33,25 +33,28 @@ Namespace UpdateActions
 			' The model is changed before Check, so the table is validated with the new setting.
 			Me.myField.IsNullable = newIsNullable
 
-			Me.myField.Parent.Check()
+			Try
+				Me.myField.Parent.Check()
+			Catch
+				Me.myField.IsNullable = Not newIsNullable
+				Throw
+			End Try
 
 			Dim indexes As New List(Of Index)
 			' The check constraint is dropped before ALTER COLUMN and re-added afterwards from the
 			' changed field.
 			Me.SubActions.Add(New RemoveFieldCheckConstraint(Me.myField))
 
-			' Indexes containing the column are dropped only when it becomes NOT NULL, and are
-			' re-added after the ALTER.
-			If Not newIsNullable Then
-				For Each fieldIndex As Index In Me.myField.Parent.Indexes
-					If fieldIndex.Contains(Me.myField) Then
-						indexes.Add(fieldIndex)
-					End If
-				Next
-				For Each indexToRemove As Index In indexes
-					Me.SubActions.Add(New RemoveIndex(indexToRemove, CommandTimeoutSeconds, True))
-				Next
-			End If
+			' Indexes containing the column are dropped before the ALTER and are
+			' re-added after it.
+			For Each fieldIndex As Index In Me.myField.Parent.Indexes
+				If fieldIndex.Contains(Me.myField) Then
+					indexes.Add(fieldIndex)
+				End If
+			Next
+			For Each indexToRemove As Index In indexes
+				Me.SubActions.Add(New RemoveIndex(indexToRemove, CommandTimeoutSeconds, True))
+			Next
 
 			Dim isNullableString As String
 			If newIsNullable Then
