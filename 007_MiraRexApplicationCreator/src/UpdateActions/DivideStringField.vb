@@ -26,6 +26,13 @@ Namespace UpdateActions
       Return Char.IsLetterOrDigit(character) OrElse ValidSpecialSeparators.IndexOf(character) >= 0
     End Function
 
+    Private Shared Function EnsureAttached(ByVal sourceField As StringField) As StringField
+      If sourceField.Parent Is Nothing Then
+        Throw New ArgumentException("sourceField must be attachted to a table.", "sourceField")
+      End If
+      Return sourceField
+    End Function
+
     ''' <summary>
     '''   Initializes a new instance with the specified arguments.
     ''' </summary>
@@ -47,7 +54,7 @@ Namespace UpdateActions
     '''   <paramref name="targetField1"/> is <see langword="Nothing"/> (<c>null</c>) in C#).<br/>-or-<br/>
     '''   <paramref name="targetField2"/> is <see langword="Nothing"/> (<c>null</c>) in C#).</exception>
     Public Sub New(ByVal sourceField As StringField, ByVal separator As Char, ByVal targetField1 As StringField, ByVal targetField2 As StringField)
-      MyBase.New(sourceField.Parent.Parent.Parent)
+      MyBase.New(EnsureAttached(sourceField).Parent.Parent.Parent)
 
       ' The separator is written inside N'...' literals in the generated UPDATE, so only this
       ' restricted set is accepted.
