@@ -33,6 +33,7 @@ Namespace UpdateActions
 
 			' Step 3: Create the new table.
 			myNewTable = New CaptionTable(newTableName)
+			myNewTable.CaptionField.MaxLength = captionFieldMaxLength
 			If Not String.IsNullOrEmpty(newTableFriendlyName) Then
 				myNewTable.FriendlyName = newTableFriendlyName
 			End If
