@@ -101,8 +101,8 @@ Namespace UpdateActions
 							temporarilyInsertedReference.Name, referenceToChange.Name)))
 				Case InsertBehavior.OneRowForEachDetailRow
 					Me.SubActions.Add(New DirectSql(insertedReference.Parent.Parent.Parent,
-						String.Format("UPDATE {0} SET {1} = {2}", SqlScriptCreator.GetNativeTableName(referenceToChange.Parent),
-							temporarilyInsertedReference.Name, "ID")))
+						String.Format("UPDATE {0} SET {1} = {2} WHERE {3} IS NOT NULL", SqlScriptCreator.GetNativeTableName(referenceToChange.Parent),
+							temporarilyInsertedReference.Name, "ID", referenceToChange.Name)))
 			End Select
 
 			' Each index holding the old reference is rebuilt with the new reference in its place,
