@@ -9,7 +9,7 @@ Namespace UpdateActions
       MyBase.New(field.Parent.Parent.Parent)
 
       If field Is Nothing Then Throw New ArgumentNullException("field")
-      If Not field.HasDefault Then Throw New ArgumentException(String.Format("Field {0}.{1} has no default value to remove.", field.Name, field.Parent.Name), "field")
+      If Not field.HasDefault Then Throw New ArgumentException(String.Format("Field {0}.{1} has no default value to remove.", field.Parent.Name, field.Name), "field")
 
       ' The statement is built while the field still has its default. The constraint name matches
       ' the one IntroduceDefaultValue creates.
