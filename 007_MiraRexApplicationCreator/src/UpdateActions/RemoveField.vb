@@ -41,8 +41,21 @@ Namespace UpdateActions
           field.Parent.Name, field.Name, "SystemField"))
       End If
 
-      ' Clearing the row sequence setting is a model change, and it happens before the index
-      ' checks below.
+      Dim fieldIndex As Index = field.Parent.Indexes.Find(field)
+      ' Throws if any other index of the table still lists the field.
+      For Each item As Index In field.Parent.Indexes
+        If item Is fieldIndex Then Continue For
+        For Each indexField As IndexField In item.Fields
+          If indexField.Field Is field Then
+            Throw New InvalidOperationException(String.Format( _
+              "Cannot remove field {0}.{1} because it is used in an index.", _
+              field.Parent.Name, field.Name))
+          End If
+        Next
+      Next
+
+      ' Clearing the row sequence setting is a model change, and it happens after the index
+      ' checks above.
       If field Is field.Parent.RowSequenceField Then
         field.Parent.SetRowSequenceField(Nothing)
       End If
@@ -53,20 +66,9 @@ Namespace UpdateActions
         SubActions.Add(New RemoveDefaultValue(defaultable))
       End If
 
-      Dim fieldIndex As Index = field.Parent.Indexes.Find(field)
       If fieldIndex IsNot Nothing Then
         SubActions.Add(New RemoveIndex(fieldIndex))
       End If
-      ' Throws if any index of the table still lists the field.
-      For Each item As Index In field.Parent.Indexes
-        For Each indexField As IndexField In item.Fields
-          If indexField.Field Is field Then
-            Throw New InvalidOperationException(String.Format( _
-              "Cannot remove field {0}.{1} because it is used in an index.", _
-              field.Parent.Name, field.Name))
-          End If
-        Next
-      Next
 
       myField = field
       myTable = myField.Parent
