@@ -216,7 +216,7 @@ Namespace UpdateActions
 
                     If Not v Is table.FindView Then
 
-                        If Not v Is table.GetByImportKeyView Then
+                        If Not v Is table.GetByImportKeyView AndAlso Not v Is table.ReferenceView Then
 
                             Dim detailRef As Boolean = False
                             For Each fld As Field In table.Fields
@@ -289,10 +289,7 @@ Namespace UpdateActions
             ' detail fields leaves the model untouched.
             CheckTables(table)
 
-            ' This is constructed before CheckViews. CheckViews skips the edit, find, get and
-            ' detail views itself, but not the ReferenceView.
-            SubActions.Add(New RemoveTableViews(table))
-
+            ' CheckViews skips the edit, find, get, reference and detail views itself.
             CheckViews(table)
 
             CheckProcedures(table)
@@ -300,6 +297,10 @@ Namespace UpdateActions
             CheckOptions(table, table.Parent.Parent.GeneralOptions, "GeneralOption")
 
             CheckOptions(table, table.Parent.Parent.UserOptions, "UserOption")
+
+            ' This is constructed after every check has passed, so a failed check leaves the
+            ' table's views in the model.
+            SubActions.Add(New RemoveTableViews(table))
 
             myTable = table
 
