@@ -27,7 +27,7 @@ Public Class UpdatePackage
 
   Public Sub New(definitionDate As DateTime, description As String)
     SetDefinitionDate(definitionDate)
-    myDescription = description
+    Me.Description = description
   End Sub
 
 #End Region
