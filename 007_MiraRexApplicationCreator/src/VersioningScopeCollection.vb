@@ -84,6 +84,7 @@ Public Class VersioningScopeCollection
     Next
 
     doc.TableEnd()
+    doc.DecreaseHeadingLevel()
   End Sub
 
 
