@@ -89,7 +89,7 @@ Public Class ViewPart
     Public Function FindFilterField([field] As Field) As ViewField
         Dim result As ViewField
         Dim viewTable As ViewTable
-        For Each viewTable In myViewTables
+        For Each viewTable In ViewTables
             result = viewTable.FilterFields.Find(field)
             If result IsNot Nothing Then
                 Return result
@@ -101,7 +101,7 @@ Public Class ViewPart
     Public Function FindFilterFieldByFieldName(ByVal fieldName As String) As ViewField
         Dim result As ViewField
         Dim viewTable As ViewTable
-        For Each viewTable In myViewTables
+        For Each viewTable In ViewTables
             result = viewTable.FilterFields.FindByFieldName(fieldName)
             If result IsNot Nothing Then
                 Return result
@@ -112,7 +112,7 @@ Public Class ViewPart
     Public Function FindFilterFieldByViewFieldName(ByVal viewFieldName As String) As ViewField
         Dim result As ViewField
         Dim viewTable As ViewTable
-        For Each viewTable In myViewTables
+        For Each viewTable In ViewTables
             result = viewTable.FilterFields.FindByViewFieldName(viewFieldName)
             If result IsNot Nothing Then
                 Return result
@@ -124,7 +124,7 @@ Public Class ViewPart
     Public Function FindDisplayField([field] As Field) As ViewField
         Dim result As ViewField
         Dim viewTable As ViewTable
-        For Each viewTable In myViewTables
+        For Each viewTable In ViewTables
             result = viewTable.DisplayFields.Find([field])
             If result IsNot Nothing Then
                 Return result
@@ -135,7 +135,7 @@ Public Class ViewPart
     Public Function FindDisplayFieldByFieldName(ByVal fieldName As String) As ViewField
         Dim result As ViewField
         Dim viewTable As ViewTable
-        For Each viewTable In myViewTables
+        For Each viewTable In ViewTables
             result = viewTable.DisplayFields.FindByFieldName(fieldName)
             If result IsNot Nothing Then
                 Return result
@@ -146,7 +146,7 @@ Public Class ViewPart
     Public Function FindDisplayFieldByViewFieldName(ByVal viewFieldName As String) As ViewField
         Dim result As ViewField
         Dim viewTable As ViewTable
-        For Each viewTable In myViewTables
+        For Each viewTable In ViewTables
             result = viewTable.DisplayFields.FindByViewFieldName(viewFieldName)
             If result IsNot Nothing Then
                 Return result
@@ -170,7 +170,7 @@ Public Class ViewPart
         Dim viewtable As ViewTable
         Dim viewField As ViewField
 
-        For Each viewtable In myViewTables
+        For Each viewtable In ViewTables
             For Each viewField In viewtable.DisplayFields
                 result.Add(viewField)
             Next viewField
@@ -197,7 +197,7 @@ Public Class ViewPart
         Dim viewtable As ViewTable
         Dim viewField As ViewField
 
-        For Each viewtable In myViewTables
+        For Each viewtable In ViewTables
             For Each viewField In viewtable.[FilterFields]
                 result.Add(viewField)
             Next viewField
@@ -215,7 +215,7 @@ Public Class ViewPart
     ''' Checks the view tables of this part.
     ''' </summary>
     Public Sub Check() Implements ICheckable.Check
-        myViewTables.Check()
+        ViewTables.Check()
     End Sub
 
 End Class
