@@ -241,7 +241,7 @@ Namespace Wizards
 			Protected Overridable Sub Dispose(ByVal disposing As Boolean)
 				If Not Me.disposedValue Then
 					If disposing Then
-						If Data IsNot Nothing Then
+						If AdditionalFieldData IsNot Nothing Then
 							' Unsubscribe before the collection is disposed, so no change is
 							' forwarded from it afterwards.
 							RemoveHandler AdditionalFieldData.PairValueChanged, AddressOf AdditionalFieldValueChangedEventHandler
