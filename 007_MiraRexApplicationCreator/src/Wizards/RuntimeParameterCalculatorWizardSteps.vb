@@ -421,13 +421,13 @@ Namespace Wizards
 
             myInputFields = MyBase.Parent.GetFirstStep(Of AdHocAnalysisRuntimeParameterDefinitionWizardIntroStep)().GetInputFieldsToQueryAtRuntime
 
-            ' Stored names are matched by position i. This relies on the intro's CompleteCondition
-            ' having placed the query definitions first, in this same order.
+            ' Stored names are matched by the input field's name.
             For i As Integer = 0 To myInputFields.Count - 1
                 Dim inputField As InputField = myInputFields(i)
                 Dim previousFriendlyName As String
-                If i < inputField.Parent.RuntimeParameterDefinitions.Count Then
-                    previousFriendlyName = inputField.Parent.RuntimeParameterDefinitions(i).FriendlyName
+                Dim previousDefinition As RuntimeParameterDefinition = inputField.Parent.RuntimeParameterDefinitions(inputField.Name)
+                If previousDefinition IsNot Nothing Then
+                    previousFriendlyName = previousDefinition.FriendlyName
                 Else
                     previousFriendlyName = String.Empty
                 End If
