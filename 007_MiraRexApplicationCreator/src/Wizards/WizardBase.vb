@@ -154,8 +154,8 @@ Namespace Wizards
         Private WithEvents myCurrentStep As WizardStepBase
 
         ''' <summary>
-        ''' Abort is allowed until the current step says otherwise. CanAbort is not copied from a
-        ''' step on entering it and changes only when the current step raises CanAbortChanged. The
+        ''' Abort is allowed until the current step says otherwise. CanAbort is copied from a
+        ''' step on entering it and also changes when the current step raises CanAbortChanged. The
         ''' other flags stay False until the first step is entered.
         ''' </summary>
         Private myCanAbort As Boolean = True
@@ -415,6 +415,7 @@ Namespace Wizards
                 Me.OnCurrentStepIndexChanged()
                 Me.OnCurrentStepChanged()
 
+                Me.SetCanAbort(myCurrentStep.CanAbort)
                 Me.SetCanGoBack(myCurrentStep.CanGoBack)
                 Me.SetCanGoForward(myCurrentStep.CanGoForward)
                 Me.SetCanFinish(myCurrentStep.CanFinish)
@@ -465,7 +466,12 @@ Namespace Wizards
                         ' Every step appended here is counted so a failed initialization can
                         ' remove exactly these appended entries. In-place replacements reuse the
                         ' slot and are not counted.
-                        myCurrentStep = Steps.Add(myCurrentStep.GetNextStep())
+                        Dim nextStep As WizardStepBase = myCurrentStep.GetNextStep()
+                        If (nextStep Is Nothing) Then
+                            myCurrentStep = Nothing
+                            Exit Do
+                        End If
+                        myCurrentStep = Steps.Add(nextStep)
                         hasNewStep = True
                         rolledBackStepCount += 1
                     ElseIf (Not myCurrentStep.IsApplicable) Then
@@ -474,6 +480,7 @@ Namespace Wizards
                         ' GoBack never lands on them. Example: current A at 0, B is added at 1 but
                         ' is not applicable, C overwrites slot 1 and becomes the candidate.
                         myCurrentStep = myCurrentStep.GetNextStep()
+                        If (myCurrentStep Is Nothing) Then Exit Do
                         Steps(myCurrentStepIndex + 1) = myCurrentStep
                         hasNewStep = True
                     End If
@@ -482,8 +489,15 @@ Namespace Wizards
 
                 ' This is reached when GetNextStep yields Nothing. The previous step has already
                 ' been committed at this point.
-                If (myCurrentStep Is Nothing OrElse myCurrentStepIndex >= Steps.Count - 1) Then Throw New InvalidOperationException( _
-                 "There is no next step to invoke.")
+                If (myCurrentStep Is Nothing OrElse myCurrentStepIndex >= Steps.Count - 1) Then
+                    myCurrentStep = previousStep
+                    While rolledBackStepCount > 0
+                        Steps.RemoveAt(Steps.Count - 1)
+                        rolledBackStepCount -= 1
+                    End While
+                    Throw New InvalidOperationException( _
+                     "There is no next step to invoke.")
+                End If
 
                 ' The index moves only after a next step was found. Before the first step it goes
                 ' from -1 to 0.
@@ -521,8 +535,9 @@ Namespace Wizards
 
                 If (successfullyEntered) Then
                     ' The flags are copied from the new step before EnterStep, so handlers of
-                    ' CurrentStepEntered already see the new step's CanGoBack, CanGoForward and
-                    ' CanFinish.
+                    ' CurrentStepEntered already see the new step's CanAbort, CanGoBack,
+                    ' CanGoForward and CanFinish.
+                    Me.SetCanAbort(myCurrentStep.CanAbort)
                     Me.SetCanGoBack(myCurrentStep.CanGoBack)
                     Me.SetCanGoForward(myCurrentStep.CanGoForward)
                     Me.SetCanFinish(myCurrentStep.CanFinish)
