@@ -429,7 +429,6 @@ Namespace Wizards
 
     Protected Sub OnYesNoCancelMessage(e As YesNoCancelMessageEventArgs)
       If (e Is Nothing) Then Throw New System.ArgumentNullException("e")
-      myLastCommitErrorMessage = e.Message
       RaiseEvent YesNoCancelMessage(Me, e)
     End Sub
 
