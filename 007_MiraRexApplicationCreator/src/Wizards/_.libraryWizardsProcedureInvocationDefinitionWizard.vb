@@ -12,7 +12,7 @@ Namespace Wizards
                 ' negative-index check runs after the base constructor.
                 MyBase.New("AutoGenerationParameter" & parameterIndex.ToString(Globalization.CultureInfo.InvariantCulture), template)
                 If parameterIndex < 0 Then
-                    Throw New ArgumentOutOfRangeException("parameterIndex must not be negative.")
+                    Throw New ArgumentOutOfRangeException("parameterIndex", parameterIndex, "parameterIndex must not be negative.")
                 End If
                 myParameterIndex = parameterIndex
             End Sub
