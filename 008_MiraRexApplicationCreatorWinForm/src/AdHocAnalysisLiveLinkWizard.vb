@@ -57,13 +57,13 @@ Public Class AdHocAnalysisLiveLinkWizard
         Using conn As IDbConnection = DefaultObjects.DBFactory.CreateConnection
             For Each entry As String In conn.ConnectionString.Split(";"c)
                 Dim entryParts() As String = entry.Split("="c)
-                ' Keys are compared exactly. If none match, both values stay empty, and the
-                ' resulting string is still non-empty.
-                Select Case entryParts(0)
-                    Case "Data Source", "Server"
-                        dataSource = entryParts(1)
-                    Case "Initial Catalog", "Database"
-                        catalog = entryParts(1)
+                ' Keys are compared ignoring case and surrounding spaces. If none match, both values
+                ' stay empty, and the resulting string is still non-empty.
+                Select Case entryParts(0).Trim().ToUpperInvariant()
+                    Case "DATA SOURCE", "SERVER"
+                        dataSource = entryParts(1).Trim()
+                    Case "INITIAL CATALOG", "DATABASE"
+                        catalog = entryParts(1).Trim()
                 End Select
             Next entry
 
@@ -276,7 +276,7 @@ Public Class AdHocAnalysisLiveLinkWizard
                     Try
                         application = CreateObject(progId)
                     Catch ex2 As Exception
-                        Throw New WizardException(String.Format(CultureInfo.CurrentCulture, "{0} konnte nicht gestartet werden.{1}{1}Bitte stellen Sie sicher, dass {0} installiert ist. Sie können auch versuchen, {0} selbst zu starten, und die Live-Verknüpfung erneut fertig zu stellen.{1}{1}Die genaue Fehlermeldung lautet: {2}", Me.ApplicationName, Environment.NewLine, ex.Message), ex2)
+                        Throw New WizardException(String.Format(CultureInfo.CurrentCulture, "{0} konnte nicht gestartet werden.{1}{1}Bitte stellen Sie sicher, dass {0} installiert ist. Sie können auch versuchen, {0} selbst zu starten, und die Live-Verknüpfung erneut fertig zu stellen.{1}{1}Die genaue Fehlermeldung lautet: {2}", Me.ApplicationName, Environment.NewLine, ex2.Message), ex2)
                     End Try
                 Else
                     Throw New WizardException(String.Format(CultureInfo.CurrentCulture, "{0} konnte nicht angesprochen werden.{1}{1}Bitte stellen Sie sicher, dass {0} gestartet und ein Dokument darin geöffnet ist.{1}{1}Die genaue Fehlermeldung lautet: {2}", Me.ApplicationName, Environment.NewLine, ex.Message), ex)
@@ -652,6 +652,7 @@ Public Class AdHocAnalysisLiveLinkWizard
 
                     Catch ex As System.Runtime.InteropServices.COMException
                         ' Keine passende Formatierung gefunden
+                        MiraRex.Utilities.Logging.Log(ex)
                     End Try
                 End If
             Next
@@ -1204,7 +1205,10 @@ Public Class AdHocAnalysisLiveLinkWizard
                 ' 78 is the Word field type code. The text from GetFieldText supplies its
                 ' switches: \c connection, \d data file, \s SQL, \h header row, \l table format
                 ' and \b applied format parts.
-                range.Fields.Add(range, 78, GetFieldText(args, Me.TempOdcFileName), True) '78=wdFieldTable
+                Dim tableField As Object = range.Fields.Add(range, 78, GetFieldText(args, Me.TempOdcFileName), True) '78=wdFieldTable
+                ' Without automatic refresh the field is turned into plain text, so the data is read once.
+                If Not Me.AutoRefresh Then tableField.Unlink()
+                Me.ReleaseComObject(tableField)
 
             Finally
                 Me.ReleaseComObject(range)
