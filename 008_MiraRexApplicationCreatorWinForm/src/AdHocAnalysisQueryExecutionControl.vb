@@ -517,7 +517,7 @@ Public Class AdHocAnalysisQueryExecutionControl
 				' The menu is shown only when it has at least one entry, but its items were
 				' cleared either way.
 				If (EnableBrowsing = True AndAlso table.MasterForm IsNot Nothing) OrElse tblActions.Count > 0 Then
-					If EnableBrowsing = True Then
+					If EnableBrowsing = True AndAlso table.MasterForm IsNot Nothing Then
 						Me.CContextMenuStrip.Items.Add(table.FriendlyName + " öffnen...", Nothing, _
 							Sub() ApplicationCompleter.DefaultApplicationCompleter.ShowDatabaseForm(table.MasterForm, key) _
 							).Image = GetOpenTableImage(table)
@@ -739,10 +739,10 @@ Public Class AdHocAnalysisQueryExecutionControl
 			End Try
 
 		Finally
-			myIsRunning = False
 			' Re-arms result processing for this run's completion. A CancelExecutingQuery
 			' issued before this point is overridden, and the aborted result is still shown.
 			myProcessResults = True
+			myIsRunning = False
 
 		End Try
 	End Sub
@@ -970,7 +970,7 @@ Public Class AdHocAnalysisQueryExecutionControl
 				If myLastRowReIdentificationFieldInfo IsNot Nothing AndAlso myQueryResult.WasAborted = False AndAlso myQueryResult.RowCount > 0 AndAlso myLastRowReIdentificationValue IsNot Nothing Then
 					'Check if the identification field exists as a query column
 					Dim dataPropertyName As String = myLastRowReIdentificationFieldInfo.AliasName
-					If myQueryResult.UnformattedData.Columns.Contains(dataPropertyName) Then
+					If myQueryResult.UnformattedData IsNot Nothing AndAlso myQueryResult.UnformattedData.Columns.Contains(dataPropertyName) Then
 						'Try to find a row with the same field value or a suitable replacement
 						For i As Integer = 0 To myQueryResult.RowCount - 1
 							Dim myNewRowReIdentificationValue As Object = myQueryResult.UnformattedData.Rows(i).Item(dataPropertyName)
