@@ -285,6 +285,7 @@ Public Class ApplicationCompleter
        Private Sub DisplayNotification(ByVal owner As IWin32Window, ByVal text As String, ByVal code As ExitCode)
            If IsQuitOptionGiven() Then
                Console.WriteLine(text)
+               Environment.ExitCode = code
            Else
                Dim icon As MessageBoxIcon
                ' Only ExitCode.OK gets the information icon.
@@ -741,7 +742,7 @@ Public Class ApplicationCompleter
            Try
                Using splash As New MiraRex.WinForms.StandardForms.SplashScreen
                    ' Preset to GeneralError (1), so every path that ends without an explicit code
-                   ' reports a failure. DisplayNotification overwrites it when it shows a dialog.
+                   ' reports a failure. DisplayNotification overwrites it with the code it reports.
                    Environment.ExitCode = 1
                    DisplaySplashScreen(splash)
                    CheckProcedureInvocationGroupTable()
@@ -816,6 +817,7 @@ Public Class ApplicationCompleter
        Public Function ShowDatabaseForm(ByVal masterForm As MasterForm, ByVal newRowValues As IEnumerable(Of FieldValuePair)) As MasterFormEditor
            If masterForm Is Nothing Then Throw New ArgumentNullException("masterForm")
            If Not newRowValues Is Nothing AndAlso newRowValues.Contains(Nothing) Then Throw New ArgumentException("newRowValues must not contain empty elements.", "newRowValues")
+           If newRowValues Is Nothing Then newRowValues = Enumerable.Empty(Of FieldValuePair)()
            Dim wrongField As Field = (From pair As FieldValuePair In newRowValues Where pair.Field.Parent IsNot masterForm.Table Select pair.Field).FirstOrDefault()
            If wrongField IsNot Nothing Then Throw New ArgumentException("Field " & wrongField.ToString & " does not belong to table " & masterForm.Table.Name & ".")
            Dim result As MasterFormEditor = ShowDatabaseForm(masterForm, True)
