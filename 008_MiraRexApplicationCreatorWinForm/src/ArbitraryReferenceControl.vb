@@ -98,7 +98,8 @@ Public Class ArbitraryReferenceControl
                 End If
             End If
             ' Recomputed on every assignment, including unchanged values.
-            BrowseIsPossible = Not TypeOf (myDatabaseValue) Is DBNull AndAlso TableHasMasterForm(myField.Deserialize(myDatabaseValue).TableName)
+            Dim r As ArbitraryReferenceValue = If(TypeOf (myDatabaseValue) Is DBNull, Nothing, myField.Deserialize(myDatabaseValue))
+            BrowseIsPossible = r IsNot Nothing AndAlso TableHasMasterForm(r.TableName)
         End Set
     End Property
 
