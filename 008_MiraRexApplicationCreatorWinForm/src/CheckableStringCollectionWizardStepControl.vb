@@ -166,6 +166,7 @@ Public Class CheckableStringCollectionWizardStepControl
                 If CGrid.SelectedRows.Count = 1 Then
                     Dim cell = CGrid.SelectedRows(0).Cells(0)
                     cell.Value = Not CBool(cell.Value)
+                    CountRowsSelected()
                     myIgnoreNextBlankKeyPress = True
                 End If
                 e.Handled = True
