@@ -97,7 +97,7 @@ Public Class CheckableTabularDataCollectionWizardStepControl
             row(CheckedColumnName) = item.Checked
         End If
 
-        If myUseWholeSelectedRows AndAlso item.Checked Then
+        If myUseWholeSelectedRows AndAlso item.Checked AndAlso Me.myItemsToSelect IsNot Nothing Then
             Me.myItemsToSelect.Add(item)
         End If
 
@@ -654,8 +654,12 @@ Public Class CheckableTabularDataCollectionWizardStepControl
     Private Sub myWizardStep_UnderlyingDataEntryAdded(ByVal sender As Object, ByVal e As CheckableTabularDataCollectionWizardStep.UnderlyingDataEntryAddedEventArgs) Handles myWizardStep.UnderlyingDataEntryAdded
         If e.NewEntry IsNot Nothing Then
             AddDataItem(e.NewEntry)
-            CGrid.ClearSelection()
-            CGrid.Rows(CGrid.Rows.Count - 1).Selected = True
+            Dim newRow As DataGridViewRow = CGrid.Rows.Cast(Of DataGridViewRow)().FirstOrDefault(Function(row) GetWizardDataItemByDataGridViewRow(row) Is e.NewEntry)
+
+            If newRow IsNot Nothing Then
+                CGrid.ClearSelection()
+                newRow.Selected = True
+            End If
         End If
 
         ' The focus moves on the next idle, after the current event handling ends. The handler
