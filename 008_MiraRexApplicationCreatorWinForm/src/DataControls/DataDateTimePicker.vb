@@ -67,7 +67,7 @@ Public Class DataDateTimePicker
         ' focus, so programmatic changes keep the picker's value.
         If (CHasValue.Checked AndAlso (CHasValue.Focused OrElse Focused)) Then
             CDateTimePicker.Select()
-            CDateTimePicker.Value = myField.TrimToUsage(Date.Now())
+            CDateTimePicker.Value = If(myField Is Nothing, Date.Now(), myField.TrimToUsage(Date.Now()))
         End If
 
         OnDatabaseValueChanged()
@@ -137,7 +137,7 @@ Public Class DataDateTimePicker
             ' The picker keeps its last value while hidden; it is reported only when the box is
             ' ticked.
             If myHasValue Then
-                Return myField.TrimToUsage(CDateTimePicker.Value)
+                Return If(myField Is Nothing, CDateTimePicker.Value, myField.TrimToUsage(CDateTimePicker.Value))
             Else
                 Return DBNull.Value
             End If
@@ -149,7 +149,7 @@ Public Class DataDateTimePicker
             Dim DateTimeValue As Date
             If Not Convert.IsDBNull(Value) Then
                 ' A non-null value must be a Date; any other type makes DirectCast throw.
-                DateTimeValue = myField.TrimToUsage(DirectCast(Value, Date))
+                DateTimeValue = If(myField Is Nothing, DirectCast(Value, Date), myField.TrimToUsage(DirectCast(Value, Date)))
             End If
 
             ' Act only if the null state changes, or both values are set and the trimmed new value
