@@ -126,9 +126,12 @@ Partial Public Class DataEncryptedTextBox
 		End Get
 		Set(ByVal Value As Boolean)
 
+			' Setting the same value again raises no event.
+			Dim changed As Boolean = CPassword1.Enabled = Value
 			CPassword1.Enabled = Not Value
             CPassword2.Enabled = Not Value
             CWindowsPassword.Enabled = Not Value
+			If changed Then OnNoEditChanged()
 
 		End Set
 	End Property
