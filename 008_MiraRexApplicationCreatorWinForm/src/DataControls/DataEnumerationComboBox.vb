@@ -70,7 +70,7 @@ Namespace DataControls
         End Sub
 
         Private Sub DataEnumerationComboBox_HandleCreated(sender As Object, e As EventArgs) Handles Me.HandleCreated
-            handleVisibleChanged = True
+            If useSupposedValue Then handleVisibleChanged = True
         End Sub
 
         Private Sub DataEnumerationComboBox_VisibleChanged(sender As Object, e As EventArgs) Handles Me.VisibleChanged
