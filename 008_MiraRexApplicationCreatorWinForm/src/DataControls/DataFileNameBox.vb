@@ -10,7 +10,7 @@ Namespace DataControls
         ''' The ClearEnabled and SearchEnabled values a caller last set, so leaving NoEdit restores
         ''' them instead of forcing both buttons on.
         ''' </summary>
-        Private wasClearEnabled, wasSearchEnabled As Boolean
+        Private wasClearEnabled As Boolean = True, wasSearchEnabled As Boolean = True
 
         Public Event ContentChanged As EventHandler Implements IDataControl.ContentChanged
         Protected Sub OnContentChanged()
