@@ -118,6 +118,9 @@ Public Class DataNumericTextBox
         Catch ex As FormatException
           Beep()
           Return DBNull.Value
+        Catch ex As OverflowException
+          Beep()
+          Return DBNull.Value
         End Try
       End If
     End Get
