@@ -494,8 +494,10 @@ Public Class DataOverviewControl
       Return True
     ElseIf keyData = (Keys.Control Or Keys.PageDown) Then
       CtlQueryExecution.SelectLastRow()
+      Return True
     ElseIf keyData = (Keys.Control Or Keys.PageUp) Then
       CtlQueryExecution.SelectFirstRow()
+      Return True
     Else
       Return MyBase.ProcessCmdKey(msg, keyData)
     End If
