@@ -83,16 +83,16 @@ Public Class DataOverviewForm
             Next Child
         End With
 
-        ' Example: opening "Orders" with no "Orders" window open sets the counter to 1 and
-        ' adds no suffix. Opening it again gives "Orders (2)", then "Orders (3)". Because the
-        ' counter is shared, opening any definition that has no open window resets it to 1.
+        ' Example: opening "Orders" with no "Orders" window open adds no suffix and keeps the
+        ' counter (at least 1). Opening it again gives "Orders (2)", then "Orders (3)". The counter
+        ' is shared and never goes down, so its numbers keep rising across definitions.
         If SameEditorExists Then
             highestFormNumber += 1
             With NewEditor
                 .Text += " (" + highestFormNumber.ToString + ")"
             End With
         Else
-            highestFormNumber = 1
+            highestFormNumber = System.Math.Max(highestFormNumber, 1)
         End If
 
         ' The form is attached to the main form and shown before loading. Data is loaded only
