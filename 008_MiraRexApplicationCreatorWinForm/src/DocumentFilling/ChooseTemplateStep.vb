@@ -110,12 +110,14 @@ Namespace DocumentFilling
             myDocumentFiller = Nothing
             ' The first filler that accepts the type is used, so the order of DocumentFillers
             ' decides between fillers for the same type.
-            For Each documentFiller As IDocumentFiller In ApplicationCompleter.DefaultApplicationCompleter.DocumentFillers
-               If documentFiller.CanHandle(typeName) Then
-                  myDocumentFiller = documentFiller
-                  Exit For
-               End If
-            Next
+            If ApplicationCompleter.DefaultApplicationCompleter IsNot Nothing Then
+               For Each documentFiller As IDocumentFiller In ApplicationCompleter.DefaultApplicationCompleter.DocumentFillers
+                  If documentFiller.CanHandle(typeName) Then
+                     myDocumentFiller = documentFiller
+                     Exit For
+                  End If
+               Next
+            End If
             ' Returning False keeps the user on this step to pick another file.
             If myDocumentFiller Is Nothing Then
                DisplayErrorMessage("Dateien dieses Typs können leider nicht ausgefüllt werden.")
