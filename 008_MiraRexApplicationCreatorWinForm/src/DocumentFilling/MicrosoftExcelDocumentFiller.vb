@@ -38,6 +38,7 @@ Namespace DocumentFilling
 
 			'Ersetzung in Formeln und Konstanten:
 			Dim cell As Object = cells.Find(What:="{", LookAt:=2, SearchOrder:=1, MatchCase:=False, SearchFormat:=False)
+			Dim visitedAddresses As New HashSet(Of String)()
 			While Not cell Is Nothing
 				Dim formula As String = cell.Formula
 				Dim valueAssigned As Boolean = False
@@ -73,11 +74,12 @@ Namespace DocumentFilling
 					If formula <> replaced Then cell.Formula = replaced
 				End If
 
-				' The address is kept before the cell is reassigned, to detect FindNext returning
-				' the same cell.
+				' Every processed address is kept, to detect FindNext returning a cell that was
+				' already processed.
 				Dim cellAddress As Object = cell.Address
+				visitedAddresses.Add(CStr(cellAddress))
 				cell = cells.FindNext(After:=cell)
-				If cell IsNot Nothing AndAlso cellAddress = cell.Address Then
+				If cell IsNot Nothing AndAlso visitedAddresses.Contains(CStr(cell.Address)) Then
 					' zusätzliche Sicherung gegen Endlosschleife - z.B. wenn FindNext unerwarteterweise sofort wieder den FirstCell findet
 					cell = Nothing
 				End If
