@@ -64,16 +64,20 @@ Friend Class DragDropListBox
 			' and then a move to 2 gives B C A D.
 			Dim idx As Integer = Me.SelectedIndex
 			If Not idx = oldIndex Then
-				SetItem(idx, savedItems(Me.dragStartIndex))
-				If idx > oldIndex And idx <= Me.dragStartIndex Then
-					SetItem(oldIndex, savedItems(oldIndex))
-				ElseIf idx < oldIndex And idx >= Me.dragStartIndex Then
-					SetItem(oldIndex, savedItems(oldIndex))
-				Else
-					SetItem(oldIndex, savedItems(idx))
-				End If
+				Dim target As Integer = idx
+				Do While oldIndex <> target
+					idx = oldIndex + Math.Sign(target - oldIndex)
+					SetItem(idx, savedItems(Me.dragStartIndex))
+					If idx > oldIndex And idx <= Me.dragStartIndex Then
+						SetItem(oldIndex, savedItems(oldIndex))
+					ElseIf idx < oldIndex And idx >= Me.dragStartIndex Then
+						SetItem(oldIndex, savedItems(oldIndex))
+					Else
+						SetItem(oldIndex, savedItems(idx))
+					End If
+					oldIndex = idx
+				Loop
 				FillData()
-				oldIndex = idx
 			End If
 		End If
 	End Sub
@@ -101,6 +105,7 @@ Friend Class DragDropListBox
 	End Sub
 
 	Protected Overrides Sub OnKeyDown(ByVal e As System.Windows.Forms.KeyEventArgs)
+		MyBase.OnKeyDown(e)
 		If Me.isDragging And e.KeyCode = Keys.Escape Then
 			Me.Cursor = Cursors.Default
 			Me.isDragging = False
