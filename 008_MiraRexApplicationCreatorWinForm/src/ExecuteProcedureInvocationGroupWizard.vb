@@ -350,8 +350,8 @@ Public Class ExecuteProcedureInvocationGroupWizard
               Dim parameter = procedure.Parameters(i)
               Dim value As Object
               If invocationInfo.ParameterValues.Contains(parameter.Name) Then
-                ' The value is read by position i, while presence is checked by parameter name.
-                value = invocationInfo.ParameterValues(i).Value
+                ' The value is read by parameter name, the same key used to check presence.
+                value = invocationInfo.ParameterValues(parameter.Name).Value
               Else
                 value = DBNull.Value
               End If
