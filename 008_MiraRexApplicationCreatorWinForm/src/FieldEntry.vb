@@ -526,7 +526,7 @@ Partial Public Class FieldEntry : Inherits UserControl : Implements IFieldValueR
 								' Records the row index and line count. The percent height for
 								' these rows is set in CreateEntryControls once the total is
 								' known.
-								myLargeStringFieldLinesByTableRow.Add(New Tuple(Of Integer, Integer)(CtlTable.RowCount - 1, layoutHint.DisplayLines))
+								myLargeStringFieldLinesByTableRow.Add(New Tuple(Of Integer, Integer)(If(info.AddLabel, myLastUsedRow, myLastUsedRow + 1), layoutHint.DisplayLines))
 								mySumOfLargeStringFieldLines += layoutHint.DisplayLines
 								info.Control.Anchor = info.Control.Anchor Or AnchorStyles.Bottom
 							End If
@@ -560,15 +560,26 @@ Partial Public Class FieldEntry : Inherits UserControl : Implements IFieldValueR
 		Next
 	End Sub
 
+	''' <summary>
+	''' Collect the table's labels, grouping headers and description, which are not in the control maps.
+	''' </summary>
+	Private Function CollectNonEditableTableControls() As List(Of Control)
+		Dim result As New List(Of Control)
+		For Each ctrl As Control In CtlTable.Controls
+			If Not myEntryFieldsByEditableControl.ContainsKey(ctrl) Then result.Add(ctrl)
+		Next
+		Return result
+	End Function
+
     Private Sub FieldEntry_VisibleChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.VisibleChanged
         If Me.Visible Then
             ' Runs every time the control becomes visible and overwrites entered values of fields
             ' with UseDefaultValue and a default. FieldValue indexes the control map directly, so
-            ' each such field needs a created control.
+            ' fields without a created control are skipped.
             For Each entryField As EntryField In myEntryFields
                 Dim defaultable As DefaultableField = TryCast(entryField.Field, DefaultableField)
                 if defaultable IsNot Nothing Then
-                    If entryField.UseDefaultValue Then
+                    If entryField.UseDefaultValue AndAlso EntryControl(entryField) IsNot Nothing Then
                         If defaultable.HasDefault Then _
                           FieldValue(entryField) = defaultable.UntypedDefaultValue
                     End If
@@ -676,7 +687,11 @@ Partial Public Class FieldEntry : Inherits UserControl : Implements IFieldValueR
 		Me.SuspendLayout()
 
 		'Clear the table
+		Dim oldTableControls As List(Of Control) = CollectNonEditableTableControls()
 		CtlTable.Controls.Clear()
+		For Each oldCtrl As Control In oldTableControls
+			oldCtrl.Dispose()
+		Next
 		CtlTable.RowStyles.Clear()
 		CtlTable.RowCount = 0
 		' -1 means no row is used yet. The first new row makes it 0, unless CreateDescription has
@@ -774,10 +789,12 @@ Partial Public Class FieldEntry : Inherits UserControl : Implements IFieldValueR
         myEntryFields.Clear()
 
         'Clear the table
+        controls.AddRange(CollectNonEditableTableControls())
         CtlTable.Controls.Clear()
         CtlTable.RowStyles.Clear()
         CtlTable.RowCount = 0
         myLastUsedRow = -1
+        CtlDescriptionLabel = Nothing
         CtlToolTip.RemoveAll()
 
         ResetState()
