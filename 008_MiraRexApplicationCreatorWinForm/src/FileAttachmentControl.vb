@@ -124,12 +124,18 @@ Public Class FileAttachmentControl
         Process.Start(Environment.GetFolderPath(Environment.SpecialFolder.Personal))
     End Sub
 
+    <Diagnostics.CodeAnalysis.SuppressMessage("Microsoft.Design", "CA1031:DoNotCatchGeneralExceptionTypes")> _
     Private Sub LoadFile(ByVal fileName As String)
         ' Requires a ParentForm; a file that fails to load leaves the current value untouched
         ' because DatabaseValue is only set afterwards.
         ParentForm.ValidateChildren()
         Dim v As FileAttachmentValue = myField.CreateAttachmentValue()
-        v.Load(fileName)
+        Try
+            v.Load(fileName)
+        Catch ex As Exception
+            MessageBox.Show(Me, ex.Message, "Anlage laden", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Return
+        End Try
         DatabaseValue = v
         ParentForm.ValidateChildren()
     End Sub
