@@ -57,6 +57,7 @@ Partial Class FindMaxRowsDialog
 		'
 		'CCancel
 		'
+		Me.CCancel.CausesValidation = False
 		Me.CCancel.DialogResult = System.Windows.Forms.DialogResult.Cancel
 		Me.CCancel.Location = New System.Drawing.Point(176, 56)
 		Me.CCancel.Name = "CCancel"
