@@ -81,9 +81,6 @@ Public Class GraphWizardStepControl
         ' the fix would be to change it to Graph != null &&... but who changed the sources?
         ' as a workaround we set Transform to null
         CtlGraphViewer.Transform = Nothing
-        If CtlGraphViewer.Transform Is Nothing Then
-            Throw New NullReferenceException("Transform was not recomputed.")
-        End If
 
     End Sub
 
