@@ -10,8 +10,8 @@ Namespace Hints
 
         Public Sub New(row As Integer, column As Integer)
             ' Zero is allowed and any negative index throws.
-            If row < 0 Then Throw New ArgumentNullException("row")
-            If column < 0 Then Throw New ArgumentNullException("column")
+            If row < 0 Then Throw New ArgumentOutOfRangeException("row")
+            If column < 0 Then Throw New ArgumentOutOfRangeException("column")
             Me.myRow = row
             Me.myColumn = column
 
