@@ -56,6 +56,9 @@ Public Class JetDataMigrationDialog
 			Case ".mdb" : providerString = "Microsoft.Jet.OLEDB.4.0"
 			Case ".accdb" : providerString = "Microsoft.ACE.OLEDB.12.0"
 			Case Else
+				MessageBox.Show("Bitte wählen Sie eine Quelldatenbank mit der Endung .mdb oder .accdb.", Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Information)
+				cSourceDatabaseName.Focus()
+				Return False
 		End Select
 
 		' The provider is argument {5} although it leads the string. The connection is only
@@ -63,12 +66,16 @@ Public Class JetDataMigrationDialog
 		sourceConnection = New System.Data.OleDb.OleDbConnection(
 					String.Format(
 						"Provider={5};Data Source={0};Jet OLEDB:System database={1};User ID={2};Password={3};Jet OLEDB:Database Password={4}",
-						cSourceDatabaseName.FileName, cSystemDatabaseName.FileName, cLogOnName.Text, cLogOnPassword.Text, cDatabasePassword.Text, providerString
+						QuoteValue(cSourceDatabaseName.FileName), QuoteValue(cSystemDatabaseName.FileName), QuoteValue(cLogOnName.Text), QuoteValue(cLogOnPassword.Text), QuoteValue(cDatabasePassword.Text), providerString
 					)
 				)
 
 		Return True
 
+	End Function
+
+	Private Shared Function QuoteValue(ByVal value As String) As String
+		Return """" & value.Replace("""", """""") & """"
 	End Function
 
 End Class
