@@ -34,6 +34,7 @@ Public Class LogAndFinishWorkWizardStepControl
                 ' empty description hides the label instead of leaving a blank row.
                 If myWizardStep.Description.Length > 0 Then
                     CtlDescription.Text = myWizardStep.Description
+                    CtlDescription.Visible = True
                 Else
                     CtlDescription.Visible = False
                 End If
