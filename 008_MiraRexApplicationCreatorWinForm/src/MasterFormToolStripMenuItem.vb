@@ -35,9 +35,10 @@ End Class
 Public Class ProcedureToolStripMenuItem
     Inherits ToolStripMenuItem
     Public Sub New(ByVal procedure As Procedure)
-        MyBase.New(procedure.FriendlyName & "...")
+        MyBase.New()
         If procedure Is Nothing Then Throw New ArgumentNullException("procedure")
         myProcedure = procedure
+        MyBase.Text = procedure.FriendlyName & "..."
     End Sub
     Private myProcedure As Procedure
     Public ReadOnly Property Procedure() As Procedure
