@@ -208,11 +208,11 @@ Partial Public Class MembershipTableEditor
         ' Centres the two buttons vertically in the list area below TopAlignment.
         cButtonAdd.Top = cListNonmembers.Top + cListNonmembers.TopAlignment + _
               (cListNonmembers.Height - cListNonmembers.TopAlignment - _
-                    2 * cButtonAdd.Height - 4) \ 2
+                    2 * cButtonAdd.Height - 8) \ 2
         cButtonRemove.Left = cButtonAdd.Left
         cButtonRemove.Top = cButtonAdd.Top + cButtonAdd.Height + 8
 
-        cListMembers.Top = 8
+        cListMembers.Top = 8 + MarginTop
         cListMembers.Width = cListNonmembers.Width
         cListMembers.Height = cListNonmembers.Height
         cListMembers.Left = Width - 8 - cListMembers.Width - MarginLeft
