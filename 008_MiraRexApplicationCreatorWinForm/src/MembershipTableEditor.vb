@@ -108,12 +108,13 @@ Public Class MembershipTableEditor
                     DetailReferenceField, DetailReferenceValue)
                 newRow.Item(myDataSourceField.Name) = key
 
-                ' Only a Warning asks the user, showing the row error. If the user cancels,
-                ' the new row is removed again so no pending link is left behind.
-                If DataAccessor.CheckRowDataIsValid(newRow, True, DataAccessor.DefaultTransaction) <> DataCheckResult.Warning OrElse _
+                ' Only a Warning asks the user, showing the row error; an error only shows it. After
+                ' an error or a cancel the new row is removed again so no pending link is left behind.
+                Dim checkResult As DataCheckResult = DataAccessor.CheckRowDataIsValid(newRow, True, DataAccessor.DefaultTransaction)
+                If checkResult <> DataCheckResult.ErrorInData AndAlso (checkResult <> DataCheckResult.Warning OrElse _
                     DataAccessor.QueryConfirmation(newRow.RowError & Environment.NewLine & _
                     Environment.NewLine & "Möchten Sie trotzdem fortfahren?", _
-                    IUserInterfaceConnector.ConfirmationStyle.OKCancel) Then
+                    IUserInterfaceConnector.ConfirmationStyle.OKCancel)) Then
 
                     FillListBoxes()
 
@@ -133,6 +134,7 @@ Public Class MembershipTableEditor
 
                     OnDataChanged(System.EventArgs.Empty)
                 Else
+                    If checkResult = DataCheckResult.ErrorInData Then MessageBox.Show(ParentForm, newRow.RowError, DataForm.Table.FriendlyName, MessageBoxButtons.OK, MessageBoxIcon.Error)
                     DataAccessor.FirstTable.Rows.Remove(newRow)
                 End If
 
@@ -380,12 +382,12 @@ Public Class MembershipTableEditor
 
         cButtonAdd.Left = cListNonmembers.Left + cListNonmembers.Width
         ' Centres the two buttons vertically in the list area below its TopAlignment.
-        cButtonAdd.Top = cListNonmembers.Top + cListNonmembers.TopAlignment + (cListNonmembers.Height - cListNonmembers.TopAlignment - 2 * cButtonAdd.Height - 4) \ 2
+        cButtonAdd.Top = cListNonmembers.Top + cListNonmembers.TopAlignment + (cListNonmembers.Height - cListNonmembers.TopAlignment - 2 * cButtonAdd.Height - 8) \ 2
 
         cButtonRemove.Left = cButtonAdd.Left
         cButtonRemove.Top = cButtonAdd.Top + cButtonAdd.Height + 8
 
-        cListMembers.Top = 8
+        cListMembers.Top = 8 + borderHeight
         cListMembers.Width = cListNonmembers.Width
         cListMembers.Height = cListNonmembers.Height
         ' Right-aligns the member list with the same 8-pixel margin as the left list.
