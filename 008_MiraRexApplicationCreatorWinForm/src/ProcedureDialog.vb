@@ -877,9 +877,9 @@ Public Class ProcedureDialog
 
     ' build child controls
     Me.SuspendLayout()
-    ' This overrides the visibility set for query-only mode above: the wizard button shows
-    ' whenever an invocation group procedure exists and this is not that procedure.
-    Me.CLaunchWizard.Visible = IsProcedureInvocationPossible()
+    ' Outside query-only mode, the wizard button shows whenever an invocation group procedure
+    ' exists and this is not that procedure.
+    Me.CLaunchWizard.Visible = Not Me.myQueryParametersOnly AndAlso IsProcedureInvocationPossible()
     Me.ScaleFormToScaleFactor()
     Me.CreateControls()
     ' Label widths are only known after every label has been measured, so label width is added
@@ -1088,7 +1088,7 @@ Public Class ProcedureDialog
 
           Me.Cursor = Cursors.Default
 
-          If Me.myProcedure.ReturnsRows Then
+          If Me.myProcedure.ReturnsRows AndAlso Me.fileNameControl IsNot Nothing Then
             Dim resultFileName As String = Me.fileNameControl.FileName()
             If IO.File.Exists(resultFileName) Then
               If MessageBox.Show(Me, String.Format("{0:N0} Datensätze wurden in die Datei {1} geschrieben. Möchten Sie sie sehen?", recordsExported, resultFileName), Me.Text(), MessageBoxButtons.YesNo, MessageBoxIcon.Information) = DialogResult.Yes Then
