@@ -26,7 +26,7 @@ Public Class ReferenceTextBox
     Private Sub cText_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs) Handles CText.KeyDown
         ' Reset on every key, so an earlier shortcut never suppresses later typing.
         keyDownWasHandled = False
-        If (e.KeyCode = Keys.Multiply) Then
+        If (e.KeyCode = Keys.Multiply And Me.cSearch.Enabled) Then
             keyDownWasHandled = True
             e.Handled = True
             Me.Search()
