@@ -47,6 +47,7 @@ Public Partial Class ReportPreviewWindow
             Finally
                 Me.UseWaitCursor = False
             End Try
+            Return True
         End If
     End Function
 #End Region
