@@ -176,6 +176,7 @@ Public Class ReportPrinter
                 End If
             Next
 
+            If myReportViewer IsNot Nothing Then myReportViewer.Dispose()
             myReportViewer = New ReportViewer()
 
 
@@ -196,6 +197,7 @@ Public Class ReportPrinter
 
             ' An empty render prints nothing and raises no error.
             If myFirstPageContent IsNot Nothing AndAlso myFirstPageContent.Length > 0 Then
+                If myPrintDocument IsNot Nothing Then myPrintDocument.Dispose()
                 myPrintDocument = New PrintDocument
                 ' StandardPrintController prints without the progress dialog that the default
                 ' controller shows.
@@ -207,10 +209,10 @@ Public Class ReportPrinter
 
                 ' Hard margins are in hundredths of an inch, the same unit as PageBounds. A hard
                 ' margin of 25 moves the image 25 units up or left.
+                myPrintDocument.DefaultPageSettings.Landscape = useLandscape
+
                 myRenderingOffsetX = -CInt(myPrintDocument.DefaultPageSettings.HardMarginX)
                 myRenderingOffsetY = -CInt(myPrintDocument.DefaultPageSettings.HardMarginY)
-
-                myPrintDocument.DefaultPageSettings.Landscape = useLandscape
 
                 If myPrintDocument.PrinterSettings.IsValid Then
                     ' Reset before each print, so PrintPage starts from the buffered first page.
@@ -233,9 +235,13 @@ Public Class ReportPrinter
 
     ' IDisposable
     Protected Overridable Sub Dispose(ByVal disposing As Boolean)
-        ' Only the ReportViewer is released here.
+        ' The ReportViewer and the PrintDocument are released here.
         If Not Me.disposedValue Then
             If disposing Then
+                If myPrintDocument IsNot Nothing Then
+                    myPrintDocument.Dispose()
+                    myPrintDocument = Nothing
+                End If
                 If myReportViewer IsNot Nothing Then
                     myReportViewer.Dispose()
                     myReportViewer = Nothing
