@@ -82,6 +82,7 @@ Public Class KeyFieldsStep
 
     Public Overrides Function CommitStep() As Boolean
         If MyBase.CommitStep() Then
+            If Data.Count = 0 Then Return True
             For i As Int32 = 0 To Data.Count - 1
                 ' don't allow the user to use the same key as the source dataset to be duplicated
                 If Not Field.AreValuesEqual(Data(i).Value, myOldKeyFieldValues(i)) Then Return True
