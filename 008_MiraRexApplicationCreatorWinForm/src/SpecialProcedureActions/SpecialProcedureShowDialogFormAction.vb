@@ -31,8 +31,12 @@ Namespace SpecialProcedureActions
 			Dim form As TForm = Activator.CreateInstance(Of TForm)()
 			' Must be set before ShowDialog, which blocks and runs the form's load handling.
 			' Arguments assigned afterwards would arrive only after the form has closed.
-			form.ExecutionArguments = args
-			form.ShowDialog(args.ParameterDialog)
+			Try
+				form.ExecutionArguments = args
+				form.ShowDialog(args.ParameterDialog)
+			Finally
+				form.Dispose()
+			End Try
 
 		End Sub
 
