@@ -27,11 +27,12 @@ Namespace SpecialProcedureActions
         Protected Overrides Sub Execute(ByVal args As SpecialProcedureWinFormsArguments)
 
             ' create the form instance and show it
-            Dim form As TForm = Activator.CreateInstance(Of TForm)()
-            ' Blocks until the form is closed. Unlike the MDI variants, no access restriction is
-            ' checked and no arguments reach the form. The parameter dialog, possibly Nothing,
-            ' becomes the owner.
-            form.ShowDialog(args.ParameterDialog)
+            Using form As TForm = Activator.CreateInstance(Of TForm)()
+                ' Blocks until the form is closed. Unlike the MDI variants, no access restriction is
+                ' checked and no arguments reach the form. The parameter dialog, possibly Nothing,
+                ' becomes the owner.
+                form.ShowDialog(args.ParameterDialog)
+            End Using
 
         End Sub
 
