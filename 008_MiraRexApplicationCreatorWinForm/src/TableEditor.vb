@@ -620,7 +620,7 @@ Public Class TableEditor
     ' CanAddNewRow is checked again for every file. Each accepted file gets a new row at the end,
     ' and its serialized attachment is written into it.
     If Me.CanAddNewRow AndAlso IsValidForDragDrop(fileName) Then
-      Me.AddNewRow()
+      If Not Me.AddNewRow() Then Return
 
       Dim field As FieldTypes.AttachmentFieldBase = DirectCast(Me.DataForm.Table, TableTypes.AttachmentTableBase).AttachmentField
 
@@ -1481,7 +1481,7 @@ Public Class TableEditor
           Return minHeight
         End If
       Else
-        Return VisualStyleForm.ScaleForUser(defaultValue)
+        Return defaultValue
       End If
     End Get
   End Property
