@@ -69,6 +69,9 @@ Public Class TaskPaneItemBaseCollectionControl
         If factory Is Nothing Then Throw New ArgumentNullException("factory")
 
         ' Each call rebuilds the layout, so row panels from an earlier call are removed first.
+        For idx As Integer = Me.CColumnFlowLayoutPanel.Controls.Count - 1 To 0 Step -1
+            Me.CColumnFlowLayoutPanel.Controls(idx).Dispose()
+        Next
         Me.CColumnFlowLayoutPanel.Controls.Clear()
 
         Dim itemsCreated As Integer, lastFlowLayoutPanel As FlowLayoutPanel = Nothing
@@ -104,7 +107,7 @@ Public Class TaskPaneItemBaseCollectionControl
                         .TaskPaneItem = i
                         ' A control is only added when it reports success. The row panel already
                         ' exists by then, so a row can end up holding no controls.
-                        If .CreateTaskPaneControls(factory) Then lastFlowLayoutPanel.Controls.Add(ctl)
+                        If .CreateTaskPaneControls(factory) Then lastFlowLayoutPanel.Controls.Add(ctl) Else ctl.Dispose()
                     End With
 
                 End If
