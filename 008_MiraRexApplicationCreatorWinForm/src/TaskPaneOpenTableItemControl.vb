@@ -23,10 +23,12 @@ Partial Public Class TaskPaneOpenTableItemControl
     Public Overrides Function CreateTaskPaneControls(ByVal factory As TaskPaneControlFactory) As Boolean
         If MyBase.CreateTaskPaneControls(factory) Then
             ' The table's own icon hint replaces any icon the base took from the item. Without
-            ' one, a default is chosen, so a successful call always leaves an icon set.
+            ' either, a default is chosen, so a successful call always leaves an icon set.
             Dim iconHint = Hints.TableIconHint.Find(CType(Me.TaskPaneItem, OpenTableItem).Table.Hints)
             If iconHint IsNot Nothing Then
                 Me.Icon = iconHint.IconAsBitmap
+            ElseIf Me.Icon IsNot Nothing Then
+                ' Keep the icon the base took from the item.
             ElseIf CType(Me.TaskPaneItem, OpenTableItem).Table.ManyRowsExpected Then
                 Me.Icon = My.Resources.DefaultSearchTableTaskPaneIcon.ToBitmap()
             Else
