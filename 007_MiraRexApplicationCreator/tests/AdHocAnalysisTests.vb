@@ -60,6 +60,25 @@ Public Class AdHocAnalysisTests
     Assert.Equal("", query.GetSqlStatement(SqlStatementStyles.None))
   End Sub
 
+  ''' <summary>
+  ''' A run cancelled at the ask is asked for again on the next run; a name left empty there asks for the orders of
+  ''' customers without a name.
+  ''' </summary>
+  <Fact>
+  Public Sub CancelledRuntimeParametersAreAskedAgainAndAnEmptyAnswerMeansIsNull()
+    Dim query As QueryDefinition = OrdersQuery(True)
+    Dim asked As Integer
+    AddHandler query.QueryRuntimeParameterValues,
+      Sub(sender, e)
+        asked += 1
+        If asked = 1 Then e.Cancel = True Else e.RuntimeParameterValues(0).Value = DBNull.Value
+      End Sub
+    Assert.Equal("", query.GetSqlStatement(SqlStatementStyles.UseLiteralValuesForParameters))
+    Dim sql As String = query.GetSqlStatement(SqlStatementStyles.UseLiteralValuesForParameters)
+    Assert.Equal(2, asked)
+    Assert.Contains("AND ((T1.CustomerName IS NULL))", sql)
+  End Sub
+
   <Theory>
   <InlineData(DateRuntimeParameterCalculatorStartPoint.Day, -1, "2024-05-17")>
   <InlineData(DateRuntimeParameterCalculatorStartPoint.FirstInQuarter, DayOfWeek.Wednesday, "2024-04-03")>
