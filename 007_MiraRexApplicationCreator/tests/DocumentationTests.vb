@@ -16,6 +16,9 @@ Public Class DocumentationTests
     Assert.Contains("CloseOldOrders", html)
     Assert.Contains("CustomerName", IO.File.ReadAllText(IO.Path.Combine(folder, "Content", "Customer.html")))
     Assert.True(IO.File.Exists(IO.Path.Combine(folder, "Content", "SampleShopDb_WithoutInfrastructureTables.gif")))
+    ' Every role shows its diagram without infrastructure tables first, as its contents list does, and every table cell is closed.
+    Assert.True(html.IndexOf("RolePermissions_Manager_Stripped.gif") < html.IndexOf("RolePermissions_Manager_Full.gif"))
+    Assert.Equal(Text.RegularExpressions.Regex.Matches(html, "<td[ >]").Count, Text.RegularExpressions.Regex.Matches(html, "</td>").Count)
     IO.Directory.Delete(folder, True)
   End Sub
 
