@@ -89,9 +89,8 @@ Namespace FieldTypes
           Dim stringValue As String = DirectCast(value, String)
 
           For index As Integer = 0 To stringValue.Length - 1
-            ' Char.IsDigit also accepts Unicode digits other than 0 - 9. The SQL check below
-            ' admits only 0 - 9.
-            If (Not ((Char.IsDigit(stringValue.Chars(index))) Or ((Me.AllowSingleCharWildcard) And (stringValue.Chars(index) = "?"c)) Or ((Me.AllowMultipleCharWildcard) And (stringValue.Chars(index) = "*"c)))) Then
+            ' Only 0 - 9, as in the SQL check below.
+            If (Not (((stringValue.Chars(index) >= "0"c) And (stringValue.Chars(index) <= "9"c)) Or ((Me.AllowSingleCharWildcard) And (stringValue.Chars(index) = "?"c)) Or ((Me.AllowMultipleCharWildcard) And (stringValue.Chars(index) = "*"c)))) Then
               Dim result As StringBuilder
 
 
