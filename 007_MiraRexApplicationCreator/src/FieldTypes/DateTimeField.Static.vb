@@ -14,7 +14,7 @@ Partial Public Class DateTimeField
             Case DateTimeUsage.DateAndHourMinute
                 Me.FormatString = "f"
             Case DateTimeUsage.DateAndTime
-                Me.FormatString = "g"
+                Me.FormatString = "G"
         End Select
     End Sub
 
@@ -50,7 +50,7 @@ Partial Public Class DateTimeField
         ' A default outside the new range is cleared. One inside is reassigned so that the
         ' DefaultValue setter trims it to the current usage.
         If Me.HasDefault Then
-            If Me.DefaultValue < minValue Or Me.DefaultValue > maxValue Then
+            If Me.DefaultValue < Me.MinValue Or Me.DefaultValue > Me.MaxValue Then
                 Me.UntypedDefaultValue = Nothing
             Else
                 Me.DefaultValue = Me.DefaultValue
@@ -107,16 +107,16 @@ Partial Public Class DateTimeField
 
     Public Sub New(ByVal name As String, ByVal isNullable As Boolean, ByVal minValue As Date, ByVal maxValue As Date, ByVal usage As DateTimeUsage)
         MyBase.New(name, isNullable)
-        Me.SetRange(minValue, maxValue)
         Me.myUsage = usage
+        Me.SetRange(minValue, maxValue)
         Me.DetermineFormatString()
     End Sub
 
     Public Sub New(ByVal name As String, ByVal isNullable As Boolean, ByVal minValue As Date, ByVal maxValue As Date, ByVal defaultValue As Date, ByVal usage As DateTimeUsage)
         MyBase.New(name, isNullable)
+        Me.myUsage = usage
         Me.SetRange(minValue, maxValue)
         Me.DefaultValue = defaultValue
-        Me.myUsage = usage
         Me.DetermineFormatString()
     End Sub
 
@@ -215,7 +215,7 @@ Partial Public Class DateTimeField
         Else
             ' Backslashes escape #, / and : so the VB date literal keeps those characters whatever
             ' separators the current culture uses.
-            Return String.Format("{0:\#M\/d\/yyyy hh\:mm\:ss\.fffffff\#}", _
+            Return String.Format("{0:\#M\/d\/yyyy HH\:mm\:ss\.fffffff\#}", _
             CType(value, Date))
         End If
     End Function
