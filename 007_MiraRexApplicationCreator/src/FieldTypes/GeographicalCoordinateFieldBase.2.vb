@@ -115,6 +115,8 @@ Namespace FieldTypes
                 End If
 
               End If
+            Else
+              Return False
             End If
 
           Else
@@ -158,17 +160,26 @@ Namespace FieldTypes
 
       Dim [integer] As Double
       [integer] = Math.Truncate(value)
-      result.Append([integer].ToString("0", provider))
-      result.Append("° ")
 
       ' The fraction is multiplied by 60 at each step: 12.504166... gives 30.25 minutes, which
-      ' becomes 30 minutes and then 0.25 * 60 = 15 seconds.
+      ' becomes 30 minutes and then 0.25 * 60 = 15 seconds. Seconds that round to 60 carry over.
       value = (value - [integer]) * 60
-      [integer] = Math.Truncate(value)
+      Dim minutes As Double = Math.Truncate(value)
+      value = Math.Round((value - minutes) * 60, decimalDigitsForSeconds, MidpointRounding.AwayFromZero)
+      If value >= 60 Then
+        value = 0
+        minutes += 1
+        If minutes >= 60 Then
+          minutes = 0
+          [integer] += 1
+        End If
+      End If
+
       result.Append([integer].ToString("0", provider))
+      result.Append("° ")
+      result.Append(minutes.ToString("0", provider))
       result.Append("' ")
 
-      value = (value - [integer]) * 60
       result.Append(value.ToString("N" & decimalDigitsForSeconds.ToString(CultureInfo.InvariantCulture), provider))
       result.Append(Chr(34))
 
