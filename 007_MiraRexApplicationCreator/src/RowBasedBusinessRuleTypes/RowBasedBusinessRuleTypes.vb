@@ -382,7 +382,9 @@ Namespace RowBasedBusinessRuleTypes
             Dim oneToOneTargetRows() As System.Guid = Me.OneToOneReferenceField.Parent.FindPrimaryKeys(args.Transaction, Me.OneToOneReferenceField, changedRow.Item("ID"), 1, False)
 
             ' Equality decides, not truth. With TrueMeansCreateFalseMeansDelete set to False, a
-            ' False value creates the detail row and a True value deletes it.
+            ' False value creates the detail row and a True value deletes it. An empty field counts
+            ' as False, like a missing referenced row (Nothing).
+            If Convert.IsDBNull(referencedFieldValue) Then referencedFieldValue = Nothing
             If CType(referencedFieldValue, Boolean) = Me.TrueMeansCreateFalseMeansDelete Then
                 If oneToOneTargetRows.Length = 0 Then
                     '.............. Create the detail row
