@@ -83,6 +83,28 @@ Public Class FieldRuleTests
     Assert.Contains("zwischen 4 und 20 Zeichen", row.GetColumnError("Secret"))
   End Sub
 
+  ''' <summary>
+  ''' A nullable secret may stay empty, kept as the empty text that ConvertToPoor gives. Only the letter case that the
+  ''' field allows passes, and a demanded case is met only by a letter of that case.
+  ''' </summary>
+  <Fact>
+  Public Sub EncryptedStringMayStayEmptyAndChecksTheLetterCase()
+    Dim accessor As DataAccessor = ContactAccessor()
+    Dim secret As EncryptedStringField = DirectCast(accessor.Table.Fields("Secret"), EncryptedStringField)
+    Dim row As DataRow = RowWith(accessor, "Secret", secret.ConvertToPoor(""))
+    Assert.Equal("", row.GetColumnError("Secret"))
+
+    secret.AllowedCharacterTypes = EncryptedStringField.CharacterTypes.UppercaseAsciiLetter Or EncryptedStringField.CharacterTypes.Digit
+    row("Secret") = secret.Encrypt("ABcd12")
+    Assert.Equal("Das Feld Secret darf nur Zeichen aus folgenden Gruppen enthalten: Ziffern, Grossbuchstaben A - Z.", row.GetColumnError("Secret"))
+    secret.AllowedCharacterTypes = EncryptedStringField.CharacterTypes.All
+    secret.DemandedCharacterTypes = EncryptedStringField.CharacterTypes.UppercaseAsciiLetter
+    row("Secret") = secret.Encrypt("abcd12")
+    Assert.Contains("mindestens ein Zeichen", row.GetColumnError("Secret"))
+    row("Secret") = secret.Encrypt("abcD12")
+    Assert.Equal("", row.GetColumnError("Secret"))
+  End Sub
+
   <Fact>
   Public Sub RowValidatorsReportTheFirstFailingRule()
     Dim accessor As DataAccessor = ContactAccessor()
