@@ -105,6 +105,31 @@ Public Class FieldRuleTests
     Assert.Equal("", row.GetColumnError("Secret"))
   End Sub
 
+  ''' <summary>
+  ''' A letter address rule given no title fields builds the address from the gender, given name and surname as they
+  ''' are entered.
+  ''' </summary>
+  <Fact>
+  Public Sub LetterAddressIsBuiltWithoutTitleFields()
+    Dim person As Table = New DatabaseDefinition("RuleDb").Tables.Add("Person")
+    Dim gender As New GenderField(True)
+    Dim givenName As New StringField("GivenName", True, 1, 40)
+    Dim surname As New StringField("Surname", False, 1, 40)
+    Dim address As New StringField("LetterAddress", True, 1, 120)
+    person.Fields.Add(gender)
+    person.Fields.Add(givenName)
+    person.Fields.Add(surname).CreateIndex(True, True).SetRowDescribing()
+    person.Fields.Add(address)
+    person.FieldBasedBusinessRules.Add(New FieldBasedBusinessRuleTypes.BuildLetterAddress(gender, givenName, surname, Nothing, Nothing, Nothing, Nothing, Nothing, address))
+    person.AddEditView()
+    Dim accessor As New DataAccessor(New SqlFactory(New ConstantConnectionStringGetter("Data Source=localhost")), person.EditView)
+    Dim row As DataRow = accessor.AddNewRow()
+    row("Geschlecht") = 1
+    row("GivenName") = "Erika"
+    row("Surname") = "Muster"
+    Assert.Equal("Frau" & Environment.NewLine & "Erika Muster", row("LetterAddress"))
+  End Sub
+
   <Fact>
   Public Sub RowValidatorsReportTheFirstFailingRule()
     Dim accessor As DataAccessor = ContactAccessor()
