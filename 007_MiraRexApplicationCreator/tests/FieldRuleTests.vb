@@ -130,6 +130,20 @@ Public Class FieldRuleTests
     Assert.Equal("Frau" & Environment.NewLine & "Erika Muster", row("LetterAddress"))
   End Sub
 
+  ''' <summary>
+  ''' Coordinates as a coordinate text box reads and shows them: a number after the degree sign needs its minute or
+  ''' second mark, and seconds that round up to a full minute carry over.
+  ''' </summary>
+  <Fact>
+  Public Sub GeographicalCoordinatesAreReadAndShownInDegreesMinutesSeconds()
+    Dim value As Double
+    Assert.True(GeographicalCoordinateFieldBase.TryParse("7° 30' 36""", value))
+    Assert.Equal(7.51, value, 10)
+    Assert.False(GeographicalCoordinateFieldBase.TryParse("7° 30", value))
+    Assert.Equal(7.51, value, 10)
+    Assert.Equal("-8° 0' 0.0000""", GeographicalCoordinateFieldBase.FormatAsDegreesMinutesSeconds(-7.99999999, 4, Globalization.CultureInfo.InvariantCulture))
+  End Sub
+
   <Fact>
   Public Sub RowValidatorsReportTheFirstFailingRule()
     Dim accessor As DataAccessor = ContactAccessor()
