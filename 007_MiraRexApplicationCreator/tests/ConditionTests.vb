@@ -45,4 +45,11 @@ Public Class ConditionTests
     Assert.Equal("(a=1 AND b=2) OR (" & sql & ")", builder.ToString())
   End Sub
 
+  <Fact>
+  Public Sub ExistsRestrictionWritesACrossJoinWithoutOn()
+    DefaultObjects.ApplicationDescription = SampleDescription.Create()
+    Dim restriction As New RowRestrictionBuilder("EXISTS(SalesOrder.Customer ~ Customer.ID)")
+    Assert.Equal("EXISTS(SELECT * FROM dbo.SalesOrder CROSS JOIN dbo.Customer)", restriction.GetSqlServerCondition(NativeArgs))
+  End Sub
+
 End Class
