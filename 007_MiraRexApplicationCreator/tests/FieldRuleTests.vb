@@ -166,6 +166,30 @@ Public Class FieldRuleTests
   End Sub
 
   <Fact>
+  Public Sub RowValidatorsRefuseWhatTheirCheckConstraintsRefuse()
+    Dim accessor As DataAccessor = ContactAccessor()
+    Dim table As Table = accessor.Table
+    Dim validFrom As DateTimeField = DirectCast(table.Fields("ValidFrom"), DateTimeField)
+    Dim validTo As DateTimeField = DirectCast(table.Fields("ValidTo"), DateTimeField)
+    validFrom.Usage = DateTimeField.DateTimeUsage.DateAndHourMinute
+    validTo.Usage = DateTimeField.DateTimeUsage.DateAndHourMinute
+    Dim dateRange As New DateRangeNotTooLongRowValidator(RowValidatorAction.Abort, validFrom, validTo, 1)
+    table.RowValidators.Add(dateRange)
+    Dim row As DataRow = RowWith(accessor, "ValidFrom", #2024-01-01 6:00:00 PM#)
+    row("ValidTo") = #2024-01-03 9:00:00 AM#
+    Dim constraint As New ConditionBuilder()
+    dateRange.AddSqlServerCheckExpression(constraint)
+    Assert.Equal("(ValidFrom IS NULL) OR (ValidTo IS NULL) OR (DATEDIFF(D, ValidFrom, ValidTo) <= 1)", constraint.ToString())
+    Assert.Equal(DataCheckResult.ErrorInData, accessor.CheckRowDataIsValid(row, True, Nothing))
+    Assert.Equal("Das Feld ValidTo darf nicht mehr als 1 Tage hinter ValidFrom liegen.", row.GetColumnError("ValidTo"))
+
+    Dim onlyOne As New OnlyOneFieldHasAGivenValue(RowValidatorAction.Abort, 1, table.Fields("Month"), table.Fields("Hour"), table.Fields("Weekday"))
+    constraint = New ConditionBuilder()
+    onlyOne.AddSqlServerCheckExpression(constraint)
+    Assert.Equal("(Month <> 1 OR Hour <> 1) AND (Month <> 1 OR Weekday <> 1) AND (Hour <> 1 OR Weekday <> 1)", constraint.ToString())
+  End Sub
+
+  <Fact>
   Public Sub RowBasedRuleFillsAnEmptyFieldOfTheRowsToSave()
     Dim accessor As DataAccessor = ContactAccessor()
     Dim table As Table = accessor.Table
