@@ -46,10 +46,12 @@ Public Class ConditionTests
   End Sub
 
   <Fact>
-  Public Sub ExistsRestrictionWritesACrossJoinWithoutOn()
+  Public Sub ExistsRestrictionWritesACrossJoinWithoutOnOrWithItsCondition()
     DefaultObjects.ApplicationDescription = SampleDescription.Create()
     Dim restriction As New RowRestrictionBuilder("EXISTS(SalesOrder.Customer ~ Customer.ID)")
     Assert.Equal("EXISTS(SELECT * FROM dbo.SalesOrder CROSS JOIN dbo.Customer)", restriction.GetSqlServerCondition(NativeArgs))
+    restriction = New RowRestrictionBuilder("EXISTS(SalesOrder.Customer ~ Customer.ID [ISTRUE(IsActive)])")
+    Assert.Equal("EXISTS(SELECT * FROM dbo.SalesOrder INNER JOIN dbo.Customer ON (dbo.Customer.IsActive = 1))", restriction.GetSqlServerCondition(NativeArgs))
   End Sub
 
 End Class
