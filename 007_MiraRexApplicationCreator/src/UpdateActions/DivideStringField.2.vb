@@ -15,7 +15,7 @@ Namespace UpdateActions
     ''' <param name="targetField1">The first target string field</param>
     ''' <param name="targetField2">The second target string field</param>
     Public Sub New(sourceField As StringField, separator As Char, targetField1 As StringField, targetField2 As StringField)
-      MyBase.New(sourceField.Parent.Parent.Parent)
+      MyBase.New(EnsureAttached(sourceField).Parent.Parent.Parent)
       ' The separator is placed unescaped inside an N'...' literal, so it must pass
       ' IsCharValidForSql.
       If Not IsCharValidForSql(separator) Then Throw New ArgumentException("separator must be a letter, digit or one of the characters  !#$%&()*+,-./:;<=>?@[\]^_{|}~", "separator")
@@ -32,6 +32,11 @@ Namespace UpdateActions
       Me.myTargetField2 = targetField2
       Me.mySeparator = separator
     End Sub
+
+    Private Shared Function EnsureAttached(sourceField As StringField) As StringField
+      If sourceField.Parent Is Nothing Then Throw New ArgumentException("sourceField must be attachted to a table.", "sourceField")
+      Return sourceField
+    End Function
 
     ''' <summary>
     ''' returns whether there is valid string sql server representastion that when converted to nchar stays the same
