@@ -26,7 +26,7 @@ Namespace Wizards
 			Friend Sub New(ByVal parameterIndex As Integer, ByVal template As ReferenceField)
 				' The index is part of the step name, so each parameter's step gets its own name.
 				MyBase.New("AutoGenerationParameter" & parameterIndex.ToString(CultureInfo.InvariantCulture), template)
-				If parameterIndex < 0 Then Throw New ArgumentOutOfRangeException("parameterIndex must not be negative.")
+				If parameterIndex < 0 Then Throw New ArgumentOutOfRangeException("parameterIndex", parameterIndex, "parameterIndex must not be negative.")
 				myParameterIndex = parameterIndex
 			End Sub
 #End Region
