@@ -326,7 +326,7 @@ Partial Public Class ProcedureInvocationDefinitionWizard
             MyBase.New("AutoGenerationParameter" & parameterIndex.ToString(CultureInfo.InvariantCulture))
 
             If parameterIndex < 0 Then
-                Throw New ArgumentOutOfRangeException("parameterIndex must not be negative.")
+                Throw New ArgumentOutOfRangeException("parameterIndex", parameterIndex, "parameterIndex must not be negative.")
             End If
 
             myParameterIndex = parameterIndex
@@ -480,7 +480,7 @@ Partial Public Class ProcedureInvocationDefinitionWizard
             MyBase.New("AutoGenerationParameter" & parameterIndex.ToString(CultureInfo.InvariantCulture))
 
             If parameterIndex < 0 Then
-                Throw New ArgumentOutOfRangeException("parameterIndex must not be negative.")
+                Throw New ArgumentOutOfRangeException("parameterIndex", parameterIndex, "parameterIndex must not be negative.")
             End If
 
             myParameterIndex = parameterIndex
