@@ -26,11 +26,38 @@ Public Class WizardTests
     End Sub
   End Class
 
+  Private Class NoAbortStep
+    Inherits FieldValuePairWizardStep
+    Public Sub New()
+      MyBase.New("NoAbortStep")
+      CanAbort = False
+      CanGoForward = True
+    End Sub
+    Public Overrides Function GetNextStep() As WizardStepBase
+      Return New SkippedStep()
+    End Function
+  End Class
+
+  Private Class SkippedStep
+    Inherits FieldValuePairWizardStep
+    Public Sub New()
+      MyBase.New("SkippedStep")
+    End Sub
+    Public Overrides ReadOnly Property IsApplicable As Boolean
+      Get
+        Return False
+      End Get
+    End Property
+  End Class
+
   Private Class NameWizard
     Inherits WizardBase
     Public WorkDone As Boolean
     Public Sub New()
       MyBase.New(New NameStep())
+    End Sub
+    Public Sub New(firstStep As WizardStepBase)
+      MyBase.New(firstStep)
     End Sub
     Public Overrides ReadOnly Property Title As String
       Get
@@ -65,6 +92,20 @@ Public Class WizardTests
     Assert.True(wizard.GoForward())
     Assert.True(wizard.Finish())
     Assert.True(wizard.WorkDone)
+  End Sub
+
+  ''' <summary>
+  ''' The wizard takes CanAbort from the step it enters, and where no applicable step follows, the wizard stays on the current one.
+  ''' </summary>
+  <Fact>
+  Public Sub WizardFollowsTheCurrentStepAndStaysOnItWithoutAnApplicableNextStep()
+    SampleDescription.Create()
+    Dim wizard As New NameWizard(New NoAbortStep())
+    wizard.Invoke()
+    Assert.False(wizard.CanAbort)
+    Assert.Throws(Of InvalidOperationException)(Function() wizard.GoForward())
+    Assert.IsType(Of NoAbortStep)(wizard.CurrentStep)
+    Assert.Equal(1, wizard.Steps.Count)
   End Sub
 
 End Class
