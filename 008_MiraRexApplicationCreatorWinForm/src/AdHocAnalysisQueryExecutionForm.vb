@@ -102,9 +102,11 @@ Public Class AdHocAnalysisQueryExecutionForm
         Select Case command
             Case IDataDocument.DataDocumentCommand.Reload
                 Me.Reload()
+                Return True
 
             Case IDataDocument.DataDocumentCommand.Copy
                 Me.Copy()
+                Return True
         End Select
     End Function
 
