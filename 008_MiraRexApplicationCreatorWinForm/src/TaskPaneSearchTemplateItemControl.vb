@@ -45,8 +45,8 @@ Public Class TaskPaneSearchTemplateItemControl
     ''' Sets <see cref="LinkItemControlBase.Icon" /> to the bitmap form the 
     ''' <see cref="TableIconHint" /> in
     ''' the <see cref="Table" /> returned by the <see cref="TableItemBase.Table" /> method of
-    ''' <see cref="TaskPaneItem" />. If there is no such hint, <see cref="My.Resources.DefaultSearchTableTaskPaneIcon" />
-    ''' is used.
+    ''' <see cref="TaskPaneItem" />. If there is no such hint, the icon of the item's own hint stays, or else
+    ''' <see cref="My.Resources.DefaultSearchTableTaskPaneIcon" /> is used.
     ''' </summary>
     ''' <param name="factory">The factory for creating controls. Must not be Nothing.</param>
     ''' <returns>True if the method was executed successfully, False otherwise.</returns>
@@ -56,9 +56,11 @@ Public Class TaskPaneSearchTemplateItemControl
             ' Here the item must be an OpenTableItem, because the icon comes from its table's
             ' hints; otherwise CType throws.
             Dim tableIconHint As TableIconHint = TableIconHint.Find(CType(Me.TaskPaneItem, OpenTableItem).Table.Hints)
-            ' A table without an icon hint gets the default search icon.
+            ' A table without an icon hint keeps the item's icon, else gets the default search icon.
             If Not tableIconHint Is Nothing Then
                 Me.Icon = tableIconHint.IconAsBitmap
+            ElseIf Me.Icon IsNot Nothing Then
+                ' Keep the icon the base took from the item.
             Else
                 Me.Icon = My.Resources.DefaultSearchTableTaskPaneIcon.ToBitmap()
             End If
