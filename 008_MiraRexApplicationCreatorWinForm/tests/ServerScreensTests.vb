@@ -28,4 +28,34 @@ Public Class ServerScreensTests
     completer.MainForm.Close()
   End Sub
 
+  ''' <summary>
+  ''' The find dialog's limit dialog, opened without a limit, closes with Abbrechen: leaving the empty box for the
+  ''' Abbrechen button neither keeps the focus in the box nor shows the error message.
+  ''' </summary>
+  <Fact>
+  Public Sub FindMaxRowsDialogCancelsWithAnEmptyBox()
+    Dim messages As New List(Of String)
+    Dim focused As Control = Nothing
+    Dim result As DialogResult
+    Dialogs.Answer(Of FindMaxRowsDialog)(
+      Sub(dialog)
+        Dim cancel As Button = Program.ControlsOf(Of Button)(dialog).First(Function(b) b.Text = "Abbrechen")
+        Program.ControlsOf(Of ComboBox)(dialog).Single.Focus()
+        Dialogs.Answer(Of Form)(Sub(box)
+                                  messages.Add(box.Text)
+                                  box.Close()
+                                End Sub, Sub() cancel.Focus())
+        focused = dialog.ActiveControl
+        cancel.PerformClick()
+      End Sub,
+      Sub()
+        Using dialog As New FindMaxRowsDialog
+          result = dialog.ShowDialog()
+        End Using
+      End Sub)
+    Assert.Empty(messages)
+    Assert.IsType(Of Button)(focused)
+    Assert.Equal(DialogResult.Cancel, result)
+  End Sub
+
 End Class
