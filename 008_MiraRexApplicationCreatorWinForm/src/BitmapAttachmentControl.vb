@@ -281,15 +281,21 @@ Public Class BitmapAttachmentControl
     End Sub
 
     ''' <summary>
-    ''' Exceptions from Load are not caught here and reach the calling event handler.
+    ''' A file that fails to load is reported, and the current value stays.
     ''' </summary>
+    <System.Diagnostics.CodeAnalysis.SuppressMessage("Microsoft.Design", "CA1031:DoNotCatchGeneralExceptionTypes")> _
     Private Sub LoadFile(ByVal fileName As String)
         ' Validate to handle any errors from previous operations.
         Me.ParentForm.ValidateChildren()
 
         ' Create a new checked out copy and load it with the image.
         Dim value As BitmapAttachmentValue = Me.myField.CreateAttachmentValue()
-        value.Load(fileName)
+        Try
+            value.Load(fileName)
+        Catch ex As Exception
+            MessageBox.Show(Me, ex.Message, "Anlage laden", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Return
+        End Try
 
         ' Put it into our data source.
         Me.DatabaseValue = value
