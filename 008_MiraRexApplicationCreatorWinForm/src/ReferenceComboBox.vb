@@ -107,8 +107,8 @@ Public Class ReferenceComboBox
     Private useSupposedValue As Boolean = True
     Private handleVisibleChanged As Boolean
     Private Sub CheckVisibility()
-        ' This proceeds once per handle creation and only while visible. The Idle, VisibleChanged
-        ' and property hooks just retry until then.
+        ' This proceeds once, after the first handle creation, and only while visible. The Idle,
+        ' VisibleChanged and property hooks just retry until then.
         If Not (handleVisibleChanged AndAlso Visible) Then Return
         ' The flag is cleared first so the nested CheckVisibility calls made by the setters below
         ' return at once.
@@ -127,7 +127,7 @@ Public Class ReferenceComboBox
         CheckVisibility()
     End Sub
     Private Sub ReferenceComboBox_HandleCreated(ByVal sender As Object, ByVal e As EventArgs) Handles Me.HandleCreated
-        handleVisibleChanged = True
+        If useSupposedValue Then handleVisibleChanged = True
     End Sub
     Private Sub ReferenceComboBox_VisibleChanged(ByVal sender As Object, ByVal e As EventArgs) Handles Me.VisibleChanged
         CheckVisibility()
