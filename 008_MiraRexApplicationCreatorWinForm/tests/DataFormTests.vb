@@ -61,4 +61,18 @@ Public Class DataFormTests
     completer.MainForm.Close()
   End Sub
 
+  ''' <summary>
+  ''' A file name box that a form sets read-only, and then editable again, gets its clear and search buttons back.
+  ''' </summary>
+  <Fact>
+  Public Sub FileNameBoxGetsItsButtonsBackAfterReadOnly()
+    Dim completer As ApplicationCompleter = Program.Start(Program.CreateDescription())
+    Dim box = DirectCast(completer.ControlCreators.CreateControl(New ControlCreatorInfo(New FieldTypes.FileNameField("Vorlage", True), True, False)), DataControls.DataFileNameBox)
+    box.NoEdit = True
+    Assert.False(box.ClearEnabled)
+    box.NoEdit = False
+    Assert.True(box.ClearEnabled)
+    Assert.True(box.SearchEnabled)
+  End Sub
+
 End Class
