@@ -131,6 +131,7 @@ namespace MiraRex.Compression {
 							i = mySource.ReadByte();
 							if (i < 0) throw new LzwDataException("CRC nicht vorgefunden");
 							tempCrc += bitValue * i;
+							bytesReadSoFar ++;
 							bitValue *= 256;
 						}
 						if (tempCrc != crcGenerator.Crc) throw new LzwDataException("CRC-Fehler");
