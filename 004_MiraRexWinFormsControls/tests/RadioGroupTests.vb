@@ -28,6 +28,11 @@ Public Class RadioGroupTests
             group.SelectedDBIndex = 0
             Assert.True(buttons(0).Checked)
             Assert.False(buttons(2).Checked)
+
+            ' After the index was set by code, a click on the entry clicked before is a change too.
+            table.Rows(0)("Choice") = 0
+            buttons(2).PerformClick()
+            Assert.Equal(DBNull.Value, table.Rows(0)("Choice"))
         End Using
     End Sub
 
