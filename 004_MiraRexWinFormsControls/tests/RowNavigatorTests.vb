@@ -22,6 +22,17 @@ Public Class RowNavigatorTests
             Assert.Equal(" von 5", Find(Of TextBox)(navigator, "cTxtRowCount").Text)
             Assert.False(Find(Of Button)(navigator, "cBtnMoveLast").Enabled)
             Assert.True(Find(Of Button)(navigator, "cBtnMoveFirst").Enabled)
+
+            ' Losing the current (last) row goes back to the first one.
+            navigator.RowCount = 4
+            Assert.Equal(0, navigator.RowNumber)
+            Assert.Equal("1", number.Text)
+
+            ' From a thousand rows on, the box shows the number grouped, and Enter takes it so.
+            navigator.SetRowCountAndNumber(1500, 0)
+            number.Text = String.Format("{0:N0}", 1234)
+            Raise(number, "OnKeyDown", New KeyEventArgs(Keys.Enter))
+            Assert.Equal(1233, navigator.RowNumber)
         End Using
     End Sub
 
