@@ -6,6 +6,8 @@ Public Class ReferenceBoxTests
     Public Sub ReferenceBoxRaisesButtonClicksAndLaysOutVisibleButtons()
         Dim box As New ReferenceBox With {.Width = 240, .ButtonDirection = ReferenceBox.ButtonDirectionStyle.Horizontal}
         Using f = Host(box)
+            ' Nothing to browse to yet.
+            Assert.False(Find(Of Button)(box, "cBrowse").Enabled)
             Dim searched As Integer
             AddHandler box.SearchClicked, Sub() searched += 1
             Find(Of Button)(box, "cSearch").PerformClick()
