@@ -6,6 +6,9 @@ Public Class HierarchicalLoggerTests
     Public Sub NestsMessagesUnderTheRunningActions()
         Dim logger As New HierarchicalLogger
         Using f = Host(logger)
+            ' Copying an empty log leaves an empty clipboard.
+            logger.CopyLogToClipboard()
+            Assert.False(Clipboard.ContainsText())
             logger.ActionStarted("Import")
             logger.LogMessage("file" & vbCrLf & "one")
             logger.ActionStarted("Check")
