@@ -37,6 +37,13 @@ Public Class PersistentFormsTests
       Using form As New PersistentAppearanceForm With {.Text = "Persisted"}
         form.Show()
         Assert.Equal(New Rectangle(area.Right - 300, area.Top, 300, area.Height), form.Bounds)
+        ' Partly off the left edge: moved in, the size kept.
+        form.Bounds = New Rectangle(-50, area.Top + 30, 300, 200)
+        form.Close()
+      End Using
+      Using form As New PersistentAppearanceForm With {.Text = "Persisted"}
+        form.Show()
+        Assert.Equal(New Rectangle(0, area.Top + 30, 300, 200), form.Bounds)
         form.Close()
       End Using
     Finally
