@@ -10,7 +10,8 @@ Public Class StandardFormsTests
   Public Sub ShortcutGeneratorGivesControlsAndMenuItemsUniqueMnemonics()
     Using form As New Form
       form.Menu = New MainMenu(New MenuItem() {New MenuItem("Datei"), New MenuItem("Daten"), New MenuItem("Drucken")})
-      Dim labels As Label() = {New Label With {.Text = "Name"}, New Label With {.Text = "Nummer"}, New Label With {.Text = "Notiz"}}
+      ' "&Zahl" already carries a mnemonic.
+      Dim labels As Label() = {New Label With {.Text = "Name"}, New Label With {.Text = "Nummer"}, New Label With {.Text = "Notiz"}, New Label With {.Text = "&Zahl"}}
       form.Controls.AddRange(labels)
       form.Show()
       Dim generator As New ShortcutGenerator
@@ -30,6 +31,7 @@ Public Class StandardFormsTests
     Dim mnemonics As New HashSet(Of Char)
     For Each text As String In texts
       Assert.Contains("&", text)
+      Assert.DoesNotContain("&&", text)
       Assert.True(mnemonics.Add(Char.ToUpper(text(text.IndexOf("&"c) + 1))), text)
     Next
   End Sub
