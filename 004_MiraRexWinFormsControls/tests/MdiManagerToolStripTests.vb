@@ -18,6 +18,10 @@ Public Class MdiManagerToolStripTests
 
             second.Close()
             Assert.Single(strip.Items.OfType(Of MdiManagerToolStrip.MdiChildToolStripButton)())
+
+            ' A strip that manages no window any more shows no buttons.
+            strip.ManagedMdiParent = Nothing
+            Assert.Empty(strip.Items.OfType(Of MdiManagerToolStrip.MdiChildToolStripButton)())
         End Using
     End Sub
 
