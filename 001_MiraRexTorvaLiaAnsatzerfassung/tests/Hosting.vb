@@ -74,14 +74,14 @@ Friend Module Hosting
     End Function
 
     ''' <summary>
-    ''' Answers the next modal window (a message box, the print preview, a wizard) once it shows:
-    ''' answer gets the form and closes it.
+    ''' Answers the next modal window (a message box, the print preview, a wizard) once it shows,
+    ''' a wizard once its first step is shown: answer gets the form and closes it.
     ''' </summary>
     Sub AnswerNextDialog(ByVal answer As Action(Of Form))
         Dim timer As New Timer With {.Interval = 50}
         Dim known As Form() = Application.OpenForms.Cast(Of Form)().ToArray()
         AddHandler timer.Tick, Sub()
-                                   Dim dialog As Form = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) Not known.Contains(f) AndAlso f.Visible)
+                                   Dim dialog As Form = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) Not known.Contains(f) AndAlso f.Visible AndAlso Not (TypeOf f Is WizardDialog AndAlso DirectCast(f, WizardDialog).Wizard.CurrentStep Is Nothing))
                                    If dialog IsNot Nothing Then
                                        timer.Stop()
                                        timer.Dispose()
