@@ -79,6 +79,16 @@ Public Class AdHocAnalysisTests
     Assert.Contains("AND ((T1.CustomerName IS NULL))", sql)
   End Sub
 
+  ''' <summary>
+  ''' The VB code copied from the designer sets an inverted condition inside its own With block.
+  ''' </summary>
+  <Fact>
+  Public Sub VisualBasicCodeSetsAnInvertedConditionInsideItsWithBlock()
+    Dim query As QueryDefinition = OrdersQuery(False)
+    query.EnsureFieldInfo(DefaultObjects.ApplicationDescription.Database.Tables("Customer").Fields("CustomerName"), False).Conditions(0).Inverted = True
+    Assert.Contains("(InsertExpectedCondition))" & Environment.NewLine & ".Inverted = True" & Environment.NewLine & "End With", query.GetVBCode())
+  End Sub
+
   <Theory>
   <InlineData(DateRuntimeParameterCalculatorStartPoint.Day, -1, "2024-05-17")>
   <InlineData(DateRuntimeParameterCalculatorStartPoint.FirstInQuarter, DayOfWeek.Wednesday, "2024-04-03")>
