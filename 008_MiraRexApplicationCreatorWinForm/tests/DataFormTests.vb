@@ -75,4 +75,15 @@ Public Class DataFormTests
     Assert.True(box.SearchEnabled)
   End Sub
 
+  ''' <summary>
+  ''' A number too large for an integer, typed into the search box of a server-numbered field, reads as no value.
+  ''' </summary>
+  <Fact>
+  Public Sub NumberTooLargeForTheFieldReadsAsNoValue()
+    Dim completer As ApplicationCompleter = Program.Start(Program.CreateDescription())
+    Dim box = DirectCast(completer.ControlCreators.CreateControl(New ControlCreatorInfo(New FieldTypes.IdentityField("Nummer"), True, False)), DataControls.DataNumericTextBox)
+    box.Text = "9999999999"
+    Assert.Equal(DBNull.Value, box.DatabaseValue)
+  End Sub
+
 End Class
