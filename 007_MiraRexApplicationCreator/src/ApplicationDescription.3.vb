@@ -108,21 +108,12 @@ Partial Public Class ApplicationDescription
        Sub(indexRange, loopState, index)
          Dim docST As New HtmlDocumenter(doc.HeadingLevel, doc.Folder, True)
          Dim docMT As New HtmlDocumenter(doc.HeadingLevel, doc.Folder, True)
-         Dim doc0 As HtmlDocumenter
-         Dim doc1 As HtmlDocumenter
          For i = indexRange.Item1 To indexRange.Item2 - 1
-           If (i Mod 2 = 0) Then
-             doc0 = docST
-             doc1 = docMT
-           Else
-             doc0 = docST
-             doc1 = docMT
-           End If
            ' Indices run from 0 to Roles.Count - 1, so RolesByName must hold the same number of
            ' entries as Roles.
            Dim role = RolesByName(i)
-           doc0.WriteHtml(GetRoleDiagramHtml(3, role, False, diagramFolderName))
-           doc1.WriteHtml(GetRoleDiagramHtml(3, role, True, diagramFolderName))
+           docST.WriteHtml(GetRoleDiagramHtml(3, role, False, diagramFolderName))
+           docMT.WriteHtml(GetRoleDiagramHtml(3, role, True, diagramFolderName))
            documentedPermissionByRoleNameST(role) = docST.GetHtml()
            documentedPermissionByRoleNameMT(role) = docMT.GetHtml()
          Next
