@@ -46,15 +46,18 @@ Public Class TaskPaneTitleItemControl
         Me.SubitemsVisible = visible
     End Sub
 
+    Private mySubitemsVisible As Boolean = True
+
     ''' <summary>
-    ''' The visibility of the child collection is the only stored state, so the icon and the
+    ''' The requested visibility of the child collection is the only stored state, so the icon and the
     ''' persisted hidden list both follow it.
     ''' </summary>
     Overrides Property SubitemsVisible() As Boolean
         Get
-            Return CTaskPaneItemBaseCollectionControl.Visible
+            Return mySubitemsVisible
         End Get
         Set(ByVal Value As Boolean)
+            mySubitemsVisible = Value
             CTaskPaneItemBaseCollectionControl.Visible = Value
             SetShowHideIcon()
         End Set
