@@ -366,7 +366,9 @@ Public Class UndoLoggedRowChangeWizard
         End Function
 
         Public Sub SaveChanges()
-            SaveChanges(True)
+            If Not SaveChanges(True) Then
+                Throw New InvalidOperationException("The changes could not be saved.")
+            End If
         End Sub
 
         Public Overrides Function GetNextStep() As Wizards.WizardStepBase
