@@ -248,7 +248,7 @@ Namespace Banking.Dtaus
     ''' Every record is formatted, then padded with spaces or cut to exactly RecordLength
     ''' characters. A change to one field width shifts every field after it.
     ''' </summary>
-    Private Const baseAHeaderRecord As String = "0128ALK{0:00000000}00000000{1}{2:ddMMyy}    {3:0000000000}                                                         {4}"
+    Private Const baseAHeaderRecord As String = "0128A{5}K{0:00000000}00000000{1}{2:ddMMyy}    {3:0000000000}                                                         {4}"
 
     ''' <summary>
     ''' Writes the A header record required to start a DTAUS file.
@@ -259,7 +259,8 @@ Namespace Banking.Dtaus
       ' The creation date is the day of writing, in the form ddMMyy.
       myTargetStream.Write(String.Format(CultureInfo.InvariantCulture, baseAHeaderRecord, _
               Me.mySenderBlz, GetDtausString(Me.mySenderName, 27), _
-              DateTime.Today, Me.mySenderAccountNumber, Me.GetCurrencyCharacter()).PadRight(RecordLength).Substring(0, RecordLength))
+              DateTime.Today, Me.mySenderAccountNumber, Me.GetCurrencyCharacter(), _
+              If(Me.myTransferType = DtausTransferType.UeberweisungsGutschrift, "G", "L")).PadRight(RecordLength).Substring(0, RecordLength))
 
       ' Transfers or the footer may follow, so a file with no transfers is possible.
       Me.myValidDtausRecords = DtausRecords.CTransfer Or DtausRecords.EFooter
