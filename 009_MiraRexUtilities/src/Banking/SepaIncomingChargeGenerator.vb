@@ -194,7 +194,7 @@ Namespace Banking
       ' write header
       s = My.Resources.Sepa.SepaIncomingChargeHeaderXmlTemplate.Trim()
       ' This is local time, written without an offset.
-      s = s.Replace("{CreationDateTime}", DateTime.Now.ToString("yyyy-MM-dd'T'HH:mm:ss"))
+      s = s.Replace("{CreationDateTime}", DateTime.Now.ToString("yyyy-MM-dd'T'HH:mm:ss", CultureInfo.InvariantCulture))
       s = s.Replace("{NumberOfTransactions}", Transactions.Count.ToString(CultureInfo.InvariantCulture))
       ' The sum is written with two decimals and a point, so 1234.5 becomes 1234.50.
       s = s.Replace("{ControlSum}", Transactions.GetSumOfInstructedAmountInEuro().ToString("0.00", CultureInfo.InvariantCulture))
@@ -203,7 +203,7 @@ Namespace Banking
       s = s.Replace("{InitiatingPartyName}", EncodeTextForSepaXml(Me.InitiatingPartyName, MaxCreditorNameLength))
       s = s.Replace("{MessageId}", EncodeTextForSepaXml(Me.MessageIdentification, 35))
       s = s.Replace("{PaymentInformationIdentification}", EncodeTextForSepaXml(Me.PaymentInformationIdentification, 35))
-      s = s.Replace("{RequestedCollectionDate}", Me.RequestedCollectionDate.ToString("yyyy-MM-dd"))
+      s = s.Replace("{RequestedCollectionDate}", Me.RequestedCollectionDate.ToString("yyyy-MM-dd", CultureInfo.InvariantCulture))
       s = s.Replace("{CreditorName}", EncodeTextForSepaXml(Me.CreditorName, MaxCreditorNameLength))
       s = s.Replace("{CreditorIban}", EncodeTextForSepaXml(Me.CreditorIban, 27))
       s = s.Replace("{CreditorBic}", EncodeTextForSepaXml(Me.CreditorBic, 11))
@@ -218,7 +218,7 @@ Namespace Banking
         s = templateXml
         s = s.Replace("{InstructedAmountInEuro}", transaction.InstructedAmountInEuro.ToString("0.00", CultureInfo.InvariantCulture))
         s = s.Replace("{MandateIdentification}", EncodeTextForSepaXml(transaction.MandateIdentification, 35))
-        s = s.Replace("{DateOfSignature}", transaction.DateOfSignature.ToString("yyyy-MM-dd"))
+        s = s.Replace("{DateOfSignature}", transaction.DateOfSignature.ToString("yyyy-MM-dd", CultureInfo.InvariantCulture))
         s = s.Replace("{DebitorIban}", EncodeTextForSepaXml(transaction.DebitorIban, 27))
         ' An empty debitor BIC writes the NOTPROVIDED identifier in place of a BIC element.
         If transaction.DebitorBic.Length = 0 Then
