@@ -144,14 +144,14 @@ Namespace Banking
 
       ' write header
       s = My.Resources.Sepa.SepaOutgoingTransferHeaderXmlTemplate.Trim()
-      s = s.Replace("{CreationDateTime}", DateTime.Now.ToString("yyyy-MM-dd'T'HH:mm:ss"))
+      s = s.Replace("{CreationDateTime}", DateTime.Now.ToString("yyyy-MM-dd'T'HH:mm:ss", CultureInfo.InvariantCulture))
       s = s.Replace("{NumberOfTransactions}", Transactions.Count.ToString(CultureInfo.InvariantCulture))
       s = s.Replace("{ControlSum}", Transactions.GetSumOfInstructedAmountInEuro().ToString("0.00", CultureInfo.InvariantCulture))
       ' The initiating party name uses the same 70-character limit as the debitor name.
       s = s.Replace("{InitiatingPartyName}", EncodeTextForSepaXml(Me.InitiatingPartyName, MaxDebitorNameLength))
       s = s.Replace("{MessageId}", EncodeTextForSepaXml(Me.MessageIdentification, 35))
       s = s.Replace("{PaymentInformationIdentification}", EncodeTextForSepaXml(Me.PaymentInformationIdentification, 35))
-      s = s.Replace("{RequestedExecutionDate}", Me.RequestedExecutionDate.ToString("yyyy-MM-dd"))
+      s = s.Replace("{RequestedExecutionDate}", Me.RequestedExecutionDate.ToString("yyyy-MM-dd", CultureInfo.InvariantCulture))
       s = s.Replace("{DebitorIban}", EncodeTextForSepaXml(Me.DebitorIban, 27))
       s = s.Replace("{DebitorBic}", EncodeTextForSepaXml(Me.DebitorBic, 11))
       s = s.Replace("{DebitorName}", EncodeTextForSepaXml(Me.DebitorName, MaxDebitorNameLength))
