@@ -57,9 +57,9 @@ Namespace Collections
 
 		Protected Overrides Sub SetItem(ByVal index As Integer, ByVal item As TItem)
 			Dim existingItem As IParented(Of TParent) = Me(index)
+			MyBase.SetItem(index, item)
 			Dim noParent As TParent
 			existingItem.Parent = noParent
-			MyBase.SetItem(index, item)
 			item.Parent = Parent
 		End Sub
 
