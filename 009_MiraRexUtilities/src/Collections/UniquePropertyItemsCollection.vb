@@ -12,8 +12,9 @@ Namespace Collections
 
 		''' <summary>
 		''' Runs before an item's unique property changes. A conflicting value throws
-		''' NonUniqueItemException back to the item raising the event. Otherwise the item is
-		''' re-indexed under the suggested value.
+		''' NonUniqueItemException, and a value missing from ValidUniquePropertiesCollection throws
+		''' ItemUniquePropertyNotInValidPropertiesException, back to the item raising the event.
+		''' Otherwise the item is re-indexed under the suggested value.
 		''' </summary>
 		Private Sub UniquePropertyChangingHandler(ByVal sender As Object, ByVal e As UniquePropertyChangingEventArgs(Of TUniqueProperty))
 			Dim changingItem As TItem = DirectCast(sender, TItem)
@@ -25,6 +26,7 @@ Namespace Collections
 			Dim occupiedItem As TItem = Me(e.SuggestedValue)
 			' Suggesting the value the item already holds is not a conflict.
 			If occupiedItem IsNot Nothing AndAlso occupiedItem IsNot changingItem Then Throw New NonUniqueItemException(GetNonUniqueItemExceptionMessage(changingItem))
+			If myValidUniquePropertiesCollection IsNot Nothing AndAlso Not myValidUniquePropertiesCollection.Contains(e.SuggestedValue) Then Throw New ItemUniquePropertyNotInValidPropertiesException("The suggested unique property value is not in the ValidUniquePropertyValuesCollection.")
 			' Dictionary.Remove ignores a missing key, so items left out of the index cause no
 			' error.
 			myItemsByUniqueProperty.Remove(changingItem.UniquePropertyValue)
@@ -45,7 +47,9 @@ Namespace Collections
 		End Sub
 
 		Protected Overrides Sub InsertItem(ByVal index As System.Int32, ByVal item As TItem)
+			Dim countBefore As Integer = Count
 			MyBase.InsertItem(index, item)
+			If Count = countBefore Then Exit Sub
 			' Dictionary.Add throws on an existing key; the ItemExistsAlready check in Validate is
 			' what keeps the key free beforehand.
 			If ShallUniquePropertyBeIndexed(item.UniquePropertyValue) Then myItemsByUniqueProperty.Add(item.UniquePropertyValue, item)
@@ -59,9 +63,15 @@ Namespace Collections
 			'Altes Element aus Index-Liste entfernen:
 			myItemsByUniqueProperty.Remove(existingItem.UniquePropertyValue)
 			If CheckChanges Then RemoveHandler existingItem.UniquePropertyChanging, AddressOf UniquePropertyChangingHandler
-			MyBase.SetItem(index, item)
-			If ShallUniquePropertyBeIndexed(item.UniquePropertyValue) Then myItemsByUniqueProperty.Add(item.UniquePropertyValue, item)
-			If CheckChanges Then AddHandler item.UniquePropertyChanging, AddressOf UniquePropertyChangingHandler
+			Try
+				MyBase.SetItem(index, item)
+			Finally
+				' Where validation throws or skips a duplicate, the old item stays and is indexed and
+				' watched again.
+				If Me(index) IsNot item Then item = existingItem
+				If ShallUniquePropertyBeIndexed(item.UniquePropertyValue) Then myItemsByUniqueProperty.Add(item.UniquePropertyValue, item)
+				If CheckChanges Then AddHandler item.UniquePropertyChanging, AddressOf UniquePropertyChangingHandler
+			End Try
 		End Sub
 
 		Protected Overrides Sub RemoveItem(ByVal index As Integer)
@@ -89,9 +99,9 @@ Namespace Collections
 		'Wenn die eindeutige Eigenschaft nicht zulässig ist
 		'Wenn die eindeutige Eigenschaft nicht in den gültigen Eigenschaften gefunden wurde
 		Protected Overrides Function Validate(ByVal targetIndex As Integer, ByVal item As TItem) As Boolean
+			' Nothing is rejected because it cannot serve as a dictionary key.
+			If item IsNot Nothing AndAlso item.UniquePropertyValue Is Nothing Then Throw New UniquePropertyNullException("The unique property of the item to add must not be Nothing.")
 			If MyBase.Validate(targetIndex, item) Then
-				' Nothing is rejected because it cannot serve as a dictionary key.
-				If item.UniquePropertyValue Is Nothing Then Throw New UniquePropertyNullException("The unique property of the item to add must not be Nothing.")
 				' With no valid-values list set, any value other than Nothing is accepted.
 				If myValidUniquePropertiesCollection IsNot Nothing AndAlso Not myValidUniquePropertiesCollection.Contains(item.UniquePropertyValue) Then Throw New ItemUniquePropertyNotInValidPropertiesException("This item has a unique property value which is not in the ValidUniquePropertyValuesCollection.")
 				Return True
