@@ -187,8 +187,9 @@ Public Class CsvReader
                     End If
                 End While
 
-                ' Leaving the loop here leaves the reader at the start of the next row.
-                Exit While
+                ' Leaving the loop here leaves the reader at the start of the next row. A row
+                ' with no value is skipped, so a blank line is not taken for the end of the stream.
+                If values IsNot Nothing Then Exit While
             Else
                 ' A pending quote followed by an ordinary character was a literal quote inside
                 ' the value, so it is stored before that character.
@@ -204,8 +205,7 @@ Public Class CsvReader
         ' This stores the last value of the row or of the stream.
         TakeValue(currentValue, values)
 
-        ' Nothing when the row produced no value at all. This happens at end of stream and
-        ' also for a row with no characters before its separator.
+        ' Nothing when no row with a value is left before the end of the stream.
         Return values
     End Function
 End Class
