@@ -10,21 +10,25 @@ Imports System.Text.RegularExpressions
 Public Module DirectoryServices
 
     ''' <summary>
-    ''' Puts a backslash before each of *, (, ), \ and / so the name is not read as filter syntax;
-    ''' "a*b" becomes "a\*b". Nothing returns an empty string.
+    ''' Replaces each of *, (, ), \, / and NUL with a backslash and its two-digit hex code so the name
+    ''' is not read as filter syntax; "a*b" becomes "a\2ab". Nothing returns an empty string.
     ''' </summary>
     Public Function GetLdapForm(ByVal name As String) As String
         If name Is Nothing Then Return String.Empty
         Dim Str As New StringBuilder
         For Each c As Char In name
-            If ("*()\/".IndexOf(c) >= 0) Then Str.Append("\"c)
-            Str.Append(c)
+            If c = ChrW(0) OrElse ("*()\/".IndexOf(c) >= 0) Then
+                Str.Append("\"c).Append(AscW(c).ToString("x2", CultureInfo.InvariantCulture))
+            Else
+                Str.Append(c)
+            End If
         Next c
         Return Str.ToString
     End Function
 
     <System.Diagnostics.CodeAnalysis.SuppressMessage("Microsoft.Design", "CA1031:DoNotCatchGeneralExceptionTypes")> _
     Public Function IsCurrentUserWindowsPasswordCorrect(ByVal password As String) As Boolean
+        If String.IsNullOrEmpty(password) Then Return False
         Try
             My.User.InitializeWithWindowsUser()
             Dim userName As String = System.Threading.Thread.CurrentPrincipal.Identity.Name
@@ -45,7 +49,7 @@ Public Module DirectoryServices
         End Try
     End Function
 
-    Private Const emailAddressExp As String = "^([\w-\.]+)@((\[[0-9]{1,3}\.[0-9]{1,3}\.[0-9]{1,3}\.)|(([\w-]+\.)+))([a-zA-Z]{2,5}|[0-9]{1,3})(\]?)$"
+    Private Const emailAddressExp As String = "^([\w-\.]+)@((\[[0-9]{1,3}\.[0-9]{1,3}\.[0-9]{1,3}\.)|(([\w-]+\.)+))([a-zA-Z]{2,}|[0-9]{1,3})(\]?)$"
 
     Public Function IsValidSmtpMailAddress(ByVal address As String) As Boolean
         If String.IsNullOrEmpty(address) Then Return False
