@@ -64,7 +64,7 @@ Public Class DtausGenerator
             .Replace("É", "E")
         Dim result As New StringBuilder
         For Each c As Char In unformattedString
-            If Char.IsLetterOrDigit(c) OrElse " .c&-/+*%$".IndexOf(c) >= 0 Then result.Append(c)
+            If Char.IsLetterOrDigit(c) OrElse " .,&-/+*%$".IndexOf(c) >= 0 Then result.Append(c)
         Next
         Return result.ToString.PadRight(length).Substring(0, length)
     End Function
