@@ -24,7 +24,7 @@ Public Class FileDuplicateFinder
 
     Public Overloads Function GetHashCode(ByVal obj As System.IO.FileInfo) As Integer Implements IEqualityComparer(Of System.IO.FileInfo).GetHashCode
       If obj Is Nothing Then Throw New ArgumentNullException("obj")
-      Return obj.GetHashCode
+      Return obj.FullName.GetHashCode
     End Function
 
   End Class
@@ -59,6 +59,10 @@ Public Class FileDuplicateFinder
     Protected Sub OnFilesComparedAbortable(ByVal e As FilesComparedAbortableEventArgs)
       If e Is Nothing Then Throw New ArgumentNullException("e")
       RaiseEvent FilesComparedAbortable(Me, e)
+    End Sub
+
+    Friend Sub ResetAbort()
+      isAborted = False
     End Sub
 
     Public Function Compare(ByVal x As System.IO.FileInfo, ByVal y As System.IO.FileInfo) As Integer Implements IComparer(Of System.IO.FileInfo).Compare
@@ -162,6 +166,7 @@ Public Class FileDuplicateFinder
 
     myIsRunning = True
     myIsAborted = False
+    myComparer.ResetAbort()
 
     Try
       Dim fileNames_Sorted As New List(Of System.IO.FileInfo)
