@@ -196,6 +196,7 @@ Public Class FileInfoSearcher
             myIsAborted = True
         End If
         If e.ThrowException Then
+            myReportedException = ex
             Throw ex
         End If
     End Sub
@@ -241,12 +242,12 @@ Public Class FileInfoSearcher
                         If myIsAborted Then
                             Exit For
                         End If
-                    Catch ex As Exception
+                    Catch ex As Exception When ex IsNot myReportedException
                         CheckException(ex)
                         If myIsAborted Then Exit For
                     End Try
                 Next
-            Catch ex As Exception
+            Catch ex As Exception When ex IsNot myReportedException
                 CheckException(ex)
             End Try
         End If
@@ -476,6 +477,7 @@ Public Class FileInfoSearcher
 
     Private myIsRunning As Boolean
     Private myIsAborted As Boolean
+    Private myReportedException As Exception
 
     Public Class FileInfoCollection
         Inherits UniqueReferenceItemsCollection(Of FileInfo)
@@ -502,11 +504,14 @@ Public Class FileInfoSearcher
             ' The abort flag is reset per run, so an Abort called before Search has no effect on
             ' it.
             myIsAborted = False
+            myReportedException = Nothing
             If StartFolderName.Length = 0 Then
-                StartFolderName = Directory.GetCurrentDirectory()
+                myStartFolderName = Directory.GetCurrentDirectory()
+                OnStartFolderNameChanged()
             End If
             If FileNamePattern.Length = 0 Then
-                FileNamePattern = "*"
+                myFileNamePattern = "*"
+                OnFileNamePatternChanged()
             End If
             ' Sizes are stored in the chosen unit and converted only here, so changing
             ' FileSizeUnit never has to rescale the stored bounds.
