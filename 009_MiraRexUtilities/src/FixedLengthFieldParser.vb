@@ -149,9 +149,14 @@ Public Class FixedLengthFieldParser
         ' GetString moves the index past the field before the value is parsed or range
         ' checked, so the start is kept here for the error message.
         Dim fieldStart As Integer = myCurrentIndex
-        ' Any text the Parse call rejects, including a blank field, raises the Parse exception
-        ' with the index already past the field.
-        GetInteger = Int32.Parse(GetString(length), myNumberStyles, myFormatProvider)
+        ' Any text the TryParse call rejects, including a blank field, moves the index back to
+        ' the start of the field and raises a FixedLengthFieldFormatException.
+        Dim value As Integer
+        If Not Int32.TryParse(GetString(length), myNumberStyles, myFormatProvider, value) Then
+            myCurrentIndex = fieldStart
+            Throw New FixedLengthFieldFormatException(String.Format(CultureInfo.CurrentCulture, "Expected an integer at index {0:N0} in line '{1}'.", fieldStart, Line))
+        End If
+        GetInteger = value
         ' Both bounds are inclusive, so a value equal to minValue or maxValue is accepted.
         If GetInteger < minValue OrElse GetInteger > maxValue Then Throw New FixedLengthFieldFormatException(String.Format(CultureInfo.CurrentCulture, "Integer {0:N0} found at index {1:N0} is not in the valid range from {2:N0} to {3:N0}.", GetInteger, fieldStart, minValue, maxValue))
     End Function
@@ -361,7 +366,11 @@ Public Class FixedLengthFieldParser
         ' from consecutive positions. The day is checked only against 1 to 31 here; the Date
         ' constructor itself rejects year 0 and a day past the end of its month, such as day
         ' 31 in a 30-day month.
-        GetDateYYYYMMDD = New Date(GetInteger(4, 0, 9999), GetInteger(2, 1, 12), GetInteger(2, 1, 31))
+        Try
+            GetDateYYYYMMDD = New Date(GetInteger(4, 0, 9999), GetInteger(2, 1, 12), GetInteger(2, 1, 31))
+        Catch ex As ArgumentOutOfRangeException
+            Throw New FixedLengthFieldFormatException(String.Format(CultureInfo.CurrentCulture, "Invalid date found at index {0:N0} in line '{1}'.", fieldStart, Line), ex)
+        End Try
         If GetDateYYYYMMDD < minValue OrElse GetDateYYYYMMDD > maxValue Then Throw New FixedLengthFieldFormatException(String.Format(CultureInfo.CurrentCulture, "Date {0} found at index {1:N0} is not in the valid range from {2} to {3}.", GetDateYYYYMMDD, fieldStart, minValue, maxValue))
     End Function
 
