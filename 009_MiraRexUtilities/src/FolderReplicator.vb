@@ -41,6 +41,8 @@ Public Class FolderReplicator
 
     Private myIgnoreTimeStamps As Boolean
 
+    Private myRecursive As Boolean
+
 #Region "Events"
 
 #Region "ReplicationStart"
@@ -600,6 +602,10 @@ Public Class FolderReplicator
                             myErrors += 1
                             OnFileCopied(New ObjectReplicatedEventArgs(localSourceFile.FullName, localTargetFolder, ex))
                             Log("CopyError", ex.Message)
+                        Catch ex As UnauthorizedAccessException
+                            myErrors += 1
+                            OnFileCopied(New ObjectReplicatedEventArgs(localSourceFile.FullName, localTargetFolder, New System.IO.IOException(ex.Message, ex)))
+                            Log("CopyError", ex.Message)
                         End Try
                     Else
                         TestCheckEvent()
@@ -646,6 +652,10 @@ Public Class FolderReplicator
                             myErrors += 1
                             OnFileDeleted(New ObjectDeletedEventArgs(localTargetFile.FullName, ex))
                             Log("DeleteFileError", ex.Message)
+                        Catch ex As UnauthorizedAccessException
+                            myErrors += 1
+                            OnFileDeleted(New ObjectDeletedEventArgs(localTargetFile.FullName, New System.IO.IOException(ex.Message, ex)))
+                            Log("DeleteFileError", ex.Message)
                         End Try
                     Else
                         TestCheckEvent()
@@ -659,7 +669,7 @@ Public Class FolderReplicator
             End If
 
             ' Unterordner
-            If (Not myIsAborted) Then
+            If (Not myIsAborted) AndAlso myRecursive Then
                 Log("ReplicateSubFoldersStart", sourceFolder.FullName)
                 For Each localSourceFolder In sourceFolder.GetDirectories()
                     ' make sure subfolder exists in target
@@ -820,9 +830,10 @@ Public Class FolderReplicator
         localSourceFolder = New System.IO.DirectoryInfo(sourceFolderName)
         localTargetFolder = New System.IO.DirectoryInfo(targetFolderName)
 
-        ' Only the abort state is reset here. The counters keep adding up across runs until
-        ' ResetCounters is called.
+        ' Only the abort state and the recursion flag are set here. The counters keep adding
+        ' up across runs until ResetCounters is called.
         myIsAborted = False
+        myRecursive = recursive
         OnReplicationStart(New ReplicationStartEventArgs( _
             localSourceFolder.FullName, _
             localTargetFolder.FullName, _
@@ -833,6 +844,20 @@ Public Class FolderReplicator
         Log("TargetFolder", targetFolderName)
         Log("Recursive", recursive.ToString())
         Log("SimulateOnly", SimulateOnly.ToString())
+
+        If (Not myIsAborted) AndAlso (Not mySimulateOnly) AndAlso Not System.IO.Directory.Exists(localTargetFolder.FullName) Then
+            ' A target that cannot be created is counted and logged; the copies into it then
+            ' fail one by one and are reported through FileCopied.
+            Try
+                System.IO.Directory.CreateDirectory(localTargetFolder.FullName)
+            Catch ex As System.IO.IOException
+                myErrors += 1
+                Log("CreateFolderError", ex.Message)
+            Catch ex As UnauthorizedAccessException
+                myErrors += 1
+                Log("CreateFolderError", ex.Message)
+            End Try
+        End If
 
         ReplicateFolder(localSourceFolder, localTargetFolder)
 
