@@ -113,10 +113,9 @@ Public Class HistoryNavigator(Of TNode)
 	''' and <c>CurrentNodeChanged</c> is raised in any case.
 	''' </remarks>
 	Public Sub Record(ByVal item As TNode)
-		' Value-type nodes are boxed separately for ReferenceEquals, so they never count as
-		' equal and every call pushes. For reference types, only the same instance is skipped;
-		' an equal but distinct instance is still pushed.
-		If ReferenceEquals(CurrentNode, item) Then Exit Sub
+		' A node that equals the current node, by value or by its own Equals, is skipped.
+		' Against an empty backlog, only a Nothing reference counts as the current node.
+		If ReferenceEquals(CurrentNode, item) OrElse (myBackLog.Count > 0 AndAlso EqualityComparer(Of TNode).Default.Equals(CurrentNode, item)) Then Exit Sub
 		myBackLog.Push(item)
 		' A count of exactly 2 means this push moved CanGoBack from False to True. Later
 		' pushes leave it True, so no event is raised for them.
