@@ -99,7 +99,7 @@ Public Class HtmlDocumenter
             Return myHeadingLevel
         End Get
         Set(ByVal value As Integer)
-            If value < -1 Or value > MaxHeadingLevel Then Throw New PropertyOutOfRangeException("HeadingLevel")
+            If value < 1 Or value > MaxHeadingLevel Then Throw New PropertyOutOfRangeException("HeadingLevel")
             myHeadingLevel = value
         End Set
     End Property
@@ -475,7 +475,7 @@ Public Class HtmlDocumenter
         ' Names are given without "#", the same way hrefs are given to BookmarkLinkBegin.
         If name.Chars(0) = "#"c Then Throw New ArgumentException("name must not begin with a # sign.")
         With myStringBuilder
-            .Append("<a name=""#")
+            .Append("<a name=""")
             .Append(name)
             .Append(""" />")
         End With
@@ -562,7 +562,7 @@ Public Class HtmlDocumenter
 
         ' For example left 10, top 20, right 110, bottom 60 gives coords "10,20,110,60". Only
         ' the text is encoded.
-        myStringBuilder.Append(String.Format(CultureInfo.InvariantCulture, "<area shape=""rect"" coords=""{0},{1},{2},{3}"" href={4} alt=""{5}"" title=""{5}"" />", left, top, right, bottom, href, HttpUtility.HtmlEncode(text)))
+        myStringBuilder.Append(String.Format(CultureInfo.InvariantCulture, "<area shape=""rect"" coords=""{0},{1},{2},{3}"" href=""{4}"" alt=""{5}"" title=""{5}"" />", left, top, right, bottom, href, HttpUtility.HtmlEncode(text)))
     End Sub
 
     Public Sub MapAreaPolygon(ByVal href As String, ByVal text As String, ByVal ParamArray points() As Point)
@@ -581,7 +581,7 @@ Public Class HtmlDocumenter
             myStringBuilder.Append(","c)
             myStringBuilder.Append(areaPoint.Y.ToString(CultureInfo.InvariantCulture))
         Next areaPoint
-        myStringBuilder.Append(String.Format(CultureInfo.InvariantCulture, """ href={0} alt=""{1}"" title=""{1}"" />", href, HttpUtility.HtmlEncode(text)))
+        myStringBuilder.Append(String.Format(CultureInfo.InvariantCulture, """ href=""{0}"" alt=""{1}"" title=""{1}"" />", href, HttpUtility.HtmlEncode(text)))
     End Sub
 
     Public Sub WriteHtml(ByVal html As String)
