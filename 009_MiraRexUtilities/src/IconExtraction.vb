@@ -51,7 +51,9 @@ Public Module IconExtraction
         If result.ToInt64 = 0 Then
             Return Nothing
         Else
-            Return Icon.FromHandle(fileInfo.hIcon)
+            Dim ownedIcon As Icon = CType(Icon.FromHandle(fileInfo.hIcon).Clone(), Icon)
+            NativeMethods.DestroyIcon(fileInfo.hIcon)
+            Return ownedIcon
         End If
     End Function
 
@@ -77,6 +79,8 @@ Public Module IconExtraction
             ByRef psfi As SHFILEINFO, _
             ByVal cbSizeFileInfo As UInt32, _
             ByVal uFlags As UInt32) As IntPtr
+        Friend Declare Function DestroyIcon Lib "user32.dll" Alias "DestroyIcon" _
+        (ByVal hIcon As IntPtr) As Boolean
 
         Friend Structure SHFILEINFO
             Dim hIcon As IntPtr ' The handle to the icon that represents the file
