@@ -19,7 +19,7 @@ Public Class PropertyOutOfRangeException : Inherits ArgumentOutOfRangeException
     End Sub
 
     Public Sub New(ByVal message As String, ByVal propertyName As String)
-        MyBase.New(message, propertyName)
+        MyBase.New(propertyName, message)
     End Sub
 
     ''' <summary>
