@@ -14,7 +14,7 @@ Public Class PropertyValueException : Inherits ArgumentException
     End Sub
 
     Public Sub New(ByVal propertyName As String)
-        MyBase.New("value", String.Format(Globalization.CultureInfo.CurrentCulture, "{0} kann nicht auf diesen Wert gesetzt werden.", propertyName))
+        MyBase.New(String.Format(Globalization.CultureInfo.CurrentCulture, "{0} kann nicht auf diesen Wert gesetzt werden.", propertyName), "value")
     End Sub
 
     ''' <summary>
