@@ -55,10 +55,10 @@ Public Module StreamComparer
                 If byte1 > byte2 Then Return ComparisonResult.ContentGreater
             Next
 
-            ' A short read marks the end. With a length that is an exact multiple of
-            ' bufferSize, one more pass reads 0 bytes; for example 131072 bytes with 65536
+            ' A read of 0 bytes marks the end. After the last data is read, one more pass
+            ' reads 0 bytes; for example 131072 bytes with 65536
             ' reads 65536, 65536, 0 and then returns Identical.
-            If byteCount1 < bufferSize Then Return ComparisonResult.Identical
+            If byteCount1 = 0 Then Return ComparisonResult.Identical
         End While
     End Function
 
