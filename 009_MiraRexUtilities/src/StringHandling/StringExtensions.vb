@@ -1,4 +1,5 @@
 Imports System.Text
+Imports System.Text.RegularExpressions
 Imports System.Web
 Namespace StringHandling
 
@@ -54,18 +55,18 @@ Namespace StringHandling
 							' Handle replacements in case LastOccuranceOnly = True
 							Dim builder As New StringBuilder
 							builder.Append(value.Substring(0, index))
-							If builder.Length > 0 Then value = value.Replace( _
-							  builder.ToString, String.Empty)
+							If builder.Length > 0 Then value = value.Substring( _
+							  index)
 							If myKeepCaseOnReplace Then
 								builder.Append(ReplaceAndKeepCase( _
 								  value, _
-								  searchString, _
+								  realSearchString, _
 								  myReplaceString, _
 								  myIgnoreCaseOnSearch))
 							Else
-								builder.Append(value.ToLower.Replace( _
-								  searchString, _
-								  myReplaceString))
+								builder.Append(myReplaceString + _
+								  value.Substring( _
+								  realSearchString.Length))
 							End If
 							value = builder.ToString
 						End If
@@ -76,13 +77,14 @@ Namespace StringHandling
 							If myKeepCaseOnReplace Then
 								value = ReplaceAndKeepCase( _
 								  value, _
-								  searchString, _
+								  realSearchString, _
 								  myReplaceString, _
 								  myIgnoreCaseOnSearch)
 							Else
-								value = baseString.Replace( _
-								  searchString, _
-								  myReplaceString)
+								value = Regex.Replace(value, _
+								  Regex.Escape(searchString), _
+								  myReplaceString.Replace("$", "$$"), _
+								  If(myIgnoreCaseOnSearch, RegexOptions.IgnoreCase, RegexOptions.None))
 							End If
 						End If
 					End If
@@ -294,8 +296,8 @@ Namespace StringHandling
 					Case Else
 						' FormD splits a character such as "é" into its base letter and a
 						' combining accent. Keeping only the first character drops the accent.
-						Dim sNormalized As String = _
-						  text.Substring(i, 1).Normalize(System.Text.NormalizationForm.FormD)
+						Dim sNormalized As String = If(Char.IsSurrogate(text.Chars(i)), _
+						  text.Substring(i, 1), text.Substring(i, 1).Normalize(System.Text.NormalizationForm.FormD))
 						builder.Append(sNormalized.Chars(0))
 				End Select
 			Next
