@@ -243,7 +243,7 @@ Public Class FieldInfo
          Return mySortDirection
       End Get
       Set(value As SortDirectionType)
-         If value <> SortDirectionType.None AndAlso Not IsSortingPossible Then Throw New ArgumentException("SortDirection", "Sorting is not possible for this field.")
+         If value <> SortDirectionType.None AndAlso Not IsSortingPossible Then Throw New ArgumentException("Sorting is not possible for this field.", "SortDirection")
          mySortDirection = value
          If mySortDirection <> SortDirectionType.None Then
             DisplayValue = True
