@@ -19,6 +19,11 @@ Public Class DocumentationTests
     ' Every role shows its diagram without infrastructure tables first, as its contents list does, and every table cell is closed.
     Assert.True(html.IndexOf("RolePermissions_Manager_Stripped.gif") < html.IndexOf("RolePermissions_Manager_Full.gif"))
     Assert.Equal(Text.RegularExpressions.Regex.Matches(html, "<td[ >]").Count, Text.RegularExpressions.Regex.Matches(html, "</td>").Count)
+    ' Every in-page link finds its bookmark.
+    Dim bookmarks = Text.RegularExpressions.Regex.Matches(html, "<a name=""([^""]*)""").Cast(Of Text.RegularExpressions.Match).Select(Function(m) m.Groups(1).Value).ToList()
+    Dim links = Text.RegularExpressions.Regex.Matches(html, "<a href=""#([^""]*)""").Cast(Of Text.RegularExpressions.Match).Select(Function(m) m.Groups(1).Value).ToList()
+    Assert.NotEmpty(links)
+    Assert.All(links, Sub(link) Assert.Contains(link, bookmarks))
     IO.Directory.Delete(folder, True)
   End Sub
 
