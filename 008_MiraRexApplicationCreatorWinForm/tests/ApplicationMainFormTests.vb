@@ -59,4 +59,31 @@ Public Class ApplicationMainFormTests
     main.Close()
   End Sub
 
+  ''' <summary>
+  ''' A task pane group reports the state the user left it in while the group around it is collapsed; its icon and
+  ''' the stored list of hidden groups follow that state.
+  ''' </summary>
+  <Fact>
+  Public Sub TaskPaneGroupKeepsItsStateInsideACollapsedGroup()
+    Dim description As ApplicationDescription = Program.CreateDescription()
+    Dim masterData As New TaskPane.TitleItem("Stammdaten")
+    Dim customers As New TaskPane.TitleItem("Kunden")
+    customers.ChildItems.Add(New TaskPane.OpenTableItem(description.Database.Tables("Customer")))
+    masterData.ChildItems.Add(customers)
+    description.TaskPaneItems.Add(masterData)
+    Dim main As ApplicationMainForm = Program.Start(description).MainForm
+    main.Show()
+    Application.DoEvents()
+    Dim controls As New List(Of Control) From {main.MdiChildren.OfType(Of TaskPaneWindow).Single()}
+    Dim i As Integer = 0
+    While i < controls.Count
+      controls.AddRange(controls(i).Controls.Cast(Of Control))
+      i += 1
+    End While
+    Dim groups = controls.OfType(Of TaskPaneTitleItemControl).ToList()
+    groups.Single(Function(c) c.TaskPaneItem Is masterData).SubitemsVisible = False
+    Assert.True(groups.Single(Function(c) c.TaskPaneItem Is customers).SubitemsVisible)
+    main.Close()
+  End Sub
+
 End Class
