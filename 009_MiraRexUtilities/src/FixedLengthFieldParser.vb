@@ -192,8 +192,14 @@ Public Class FixedLengthFieldParser
     Public Function GetLong(ByVal length As Integer, ByVal minValue As Long, ByVal maxValue As Long) As Long
         ' The start is captured before GetString advances, as in GetInteger.
         Dim fieldStart As Integer = myCurrentIndex
-        ' Values outside the Long range fail inside Long.Parse before the range check runs.
-        GetLong = Long.Parse(GetString(length), myNumberStyles, myFormatProvider)
+        ' Text that TryParse rejects, including a blank field or a value outside the Long range,
+        ' moves the index back to the start of the field, as in GetInteger.
+        Dim value As Long
+        If Not Long.TryParse(GetString(length), myNumberStyles, myFormatProvider, value) Then
+            myCurrentIndex = fieldStart
+            Throw New FixedLengthFieldFormatException(String.Format(CultureInfo.CurrentCulture, "Expected a long integer at index {0:N0} in line '{1}'.", fieldStart, Line))
+        End If
+        GetLong = value
         If GetLong < minValue OrElse GetLong > maxValue Then Throw New FixedLengthFieldFormatException(String.Format(CultureInfo.CurrentCulture, "Long integer {0:N0} found at index {1:N0} is not in the valid range from {2:N0} to {3:N0}.", GetLong, fieldStart, minValue, maxValue))
     End Function
 
@@ -226,7 +232,12 @@ Public Class FixedLengthFieldParser
     Public Function GetDecimal(ByVal length As Integer, ByVal minValue As Decimal, ByVal maxValue As Decimal) As Decimal
         ' The start is captured before GetString advances, as in GetInteger.
         Dim fieldStart As Integer = myCurrentIndex
-        GetDecimal = Decimal.Parse(GetString(length), myNumberStyles, myFormatProvider)
+        Dim value As Decimal
+        If Not Decimal.TryParse(GetString(length), myNumberStyles, myFormatProvider, value) Then
+            myCurrentIndex = fieldStart
+            Throw New FixedLengthFieldFormatException(String.Format(CultureInfo.CurrentCulture, "Expected a decimal at index {0:N0} in line '{1}'.", fieldStart, Line))
+        End If
+        GetDecimal = value
         If GetDecimal < minValue OrElse GetDecimal > maxValue Then Throw New FixedLengthFieldFormatException(String.Format(CultureInfo.CurrentCulture, "Decimal {0:N0} found at index {1:N0} is not in the valid range from {2:N0} to {3:N0}.", GetDecimal, fieldStart, minValue, maxValue))
     End Function
 
@@ -259,7 +270,12 @@ Public Class FixedLengthFieldParser
     Public Function GetSingle(ByVal length As Integer, ByVal minValue As Single, ByVal maxValue As Single) As Single
         ' The start is captured before GetString advances, as in GetInteger.
         Dim fieldStart As Integer = myCurrentIndex
-        GetSingle = Single.Parse(GetString(length), myNumberStyles, myFormatProvider)
+        Dim value As Single
+        If Not Single.TryParse(GetString(length), myNumberStyles, myFormatProvider, value) Then
+            myCurrentIndex = fieldStart
+            Throw New FixedLengthFieldFormatException(String.Format(CultureInfo.CurrentCulture, "Expected a single at index {0:N0} in line '{1}'.", fieldStart, Line))
+        End If
+        GetSingle = value
         If GetSingle < minValue OrElse GetSingle > maxValue Then Throw New FixedLengthFieldFormatException(String.Format(CultureInfo.CurrentCulture, "Single {0:N0} found at index {1:N0} is not in the valid range from {2:N0} to {3:N0}.", GetSingle, fieldStart, minValue, maxValue))
     End Function
 
@@ -292,7 +308,12 @@ Public Class FixedLengthFieldParser
     Public Function GetDouble(ByVal length As Integer, ByVal minValue As Double, ByVal maxValue As Double) As Double
         ' The start is captured before GetString advances, as in GetInteger.
         Dim fieldStart As Integer = myCurrentIndex
-        GetDouble = Double.Parse(GetString(length), myNumberStyles, myFormatProvider)
+        Dim value As Double
+        If Not Double.TryParse(GetString(length), myNumberStyles, myFormatProvider, value) Then
+            myCurrentIndex = fieldStart
+            Throw New FixedLengthFieldFormatException(String.Format(CultureInfo.CurrentCulture, "Expected a double at index {0:N0} in line '{1}'.", fieldStart, Line))
+        End If
+        GetDouble = value
         If GetDouble < minValue OrElse GetDouble > maxValue Then Throw New FixedLengthFieldFormatException(String.Format(CultureInfo.CurrentCulture, "Double {0:N0} found at index {1:N0} is not in the valid range from {2:N0} to {3:N0}.", GetDouble, fieldStart, minValue, maxValue))
     End Function
 
@@ -327,7 +348,12 @@ Public Class FixedLengthFieldParser
         Dim fieldStart As Integer = myCurrentIndex
         ' The accepted date and time layouts depend on FormatProvider and DateTimeStyles.
         ' NumberStyles plays no part in parsing dates.
-        GetDateTime = Date.Parse(GetString(length), myFormatProvider, myDateTimeStyles)
+        Dim value As Date
+        If Not Date.TryParse(GetString(length), myFormatProvider, myDateTimeStyles, value) Then
+            myCurrentIndex = fieldStart
+            Throw New FixedLengthFieldFormatException(String.Format(CultureInfo.CurrentCulture, "Expected a date at index {0:N0} in line '{1}'.", fieldStart, Line))
+        End If
+        GetDateTime = value
         ' Both bounds are inclusive and compare the full value, including its time of day.
         If GetDateTime < minValue OrElse GetDateTime > maxValue Then Throw New FixedLengthFieldFormatException(String.Format(CultureInfo.CurrentCulture, "Date {0} found at index {1:N0} is not in the valid range from {2} to {3}.", GetDateTime, fieldStart, minValue, maxValue))
     End Function
