@@ -82,6 +82,9 @@ Namespace DirectoryServices
         ''' user exists, <c>false</c> is returned.</returns>
         <System.Diagnostics.CodeAnalysis.SuppressMessage("Microsoft.Design", "CA1031:DoNotCatchGeneralExceptionTypes")> _
         Public Function IsCurrentUserWindowsPasswordCorrect(ByVal password As String) As Boolean
+            ' An empty password would make the bind fall back to the logon session, so it never
+            ' counts as correct.
+            If String.IsNullOrEmpty(password) Then Return False
             Try
                 ' This sets My.User from the Windows identity of the process before the principal
                 ' name is read.
