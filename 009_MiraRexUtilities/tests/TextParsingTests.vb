@@ -23,6 +23,14 @@ Public Class TextParsingTests
   End Sub
 
   <Fact>
+  Public Sub CsvReaderGoesOnAfterABlankLine()
+    Dim reader As New CsvReader(New IO.StringReader("a;b" & vbCrLf & vbCrLf & "c" & vbCrLf), ";"c, vbCrLf, """"c)
+    Assert.Equal({"a", "b"}, reader.ReadLineValues().Cast(Of String)())
+    Assert.Equal({"c"}, reader.ReadLineValues().Cast(Of String)())
+    Assert.Null(reader.ReadLineValues())
+  End Sub
+
+  <Fact>
   Public Sub FixedLengthFieldsAreReadInTurn()
     Dim parser As New FixedLengthFieldParser("ABC  00042 20240131")
     Assert.Equal("ABC", parser.GetString(5))
