@@ -19,6 +19,7 @@ Public Class BankingTests
     Dim file As String = target.ToString()
     Assert.Equal(128 + 2 * 256 + 128, file.Length)
     Assert.StartsWith("0128A", file)
+    Assert.Equal("GK", file.Substring(5, 2))
     Assert.Contains("MUELLER GMBH", file)
     Assert.Contains("51000", file.Substring(128, 128))
     Assert.Equal(13D, generator.SumAmount)
@@ -81,6 +82,35 @@ Public Class BankingTests
     generator.Transactions(1).InstructedAmountInEuro = 1D
     generator.Transactions(1).CreditorBic = "INGD"
     Assert.Throws(Of PropertyValueException)(Sub() generator.WriteSepaXml(New StringWriter))
+  End Sub
+
+  <Fact>
+  Public Sub SepaDatesAreGregorianUnderAnyCulture()
+    Dim culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+    Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("th-TH")
+    Try
+      Dim charge As New SepaIncomingChargeGenerator With {.InitiatingPartyName = "Verein", .PrivateIdentification = "DE98ZZZ09999999999",
+        .CreditorName = "Verein", .CreditorIban = "DE89370400440532013000", .CreditorBic = "COBADEFFXXX", .RequestedCollectionDate = New Date(2013, 6, 1)}
+      charge.Transactions.Add(NewCharge(5D, "DE44500105175407324931", "INGDDEFFXXX"))
+      Dim writer As New StringWriter
+      charge.WriteSepaXml(writer)
+      Dim document As XDocument = XDocument.Parse(writer.ToString())
+      Dim ns As XNamespace = "urn:iso:std:iso:20022:tech:xsd:pain.008.001.02"
+      Assert.Equal("2013-06-01", document.Descendants(ns + "ReqdColltnDt").Single().Value)
+      Assert.Equal("2013-05-01", document.Descendants(ns + "DtOfSgntr").Single().Value)
+      Assert.StartsWith(Date.Today.ToString("yyyy", Globalization.CultureInfo.InvariantCulture), document.Descendants(ns + "CreDtTm").Single().Value)
+
+      Dim transfer As New SepaOutgoingTransferGenerator With {.InitiatingPartyName = "Firma", .DebitorName = "Firma",
+        .DebitorIban = "DE89370400440532013000", .DebitorBic = "COBADEFFXXX", .RequestedExecutionDate = New Date(2013, 6, 3)}
+      transfer.Transactions.Add(New SepaOutgoingTransferTransaction With {.CreditorName = "Handwerker",
+        .CreditorIban = "DE44500105175407324931", .CreditorBic = "INGDDEFFXXX", .InstructedAmountInEuro = 1D})
+      writer = New StringWriter
+      transfer.WriteSepaXml(writer)
+      ns = "urn:iso:std:iso:20022:tech:xsd:pain.001.001.03"
+      Assert.Equal("2013-06-03", XDocument.Parse(writer.ToString()).Descendants(ns + "ReqdExctnDt").Single().Value)
+    Finally
+      Threading.Thread.CurrentThread.CurrentCulture = culture
+    End Try
   End Sub
 
   <Fact>
