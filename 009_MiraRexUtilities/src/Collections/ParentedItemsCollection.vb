@@ -56,10 +56,10 @@ Namespace Collections
 
 		Protected Overrides Sub SetItem(ByVal index As Integer, ByVal item As TItem)
 			Dim existingItem As IParented(Of TParent) = Me(index)
-			Dim noParent As TParent
-			' The replaced item loses its parent, set to Nothing, before it leaves the list.
-			existingItem.Parent = noParent
 			MyBase.SetItem(index, item)
+			Dim noParent As TParent
+			' The replaced item loses its parent, set to Nothing, once it has left the list.
+			existingItem.Parent = noParent
 			item.Parent = Parent
 		End Sub
 
