@@ -1,6 +1,7 @@
 Imports MiraRex.Utilities
 Imports MiraRex.Utilities.Compiler
 Imports MiraRex.Utilities.DirectoryServices
+Imports MiraRex.Utilities.StringHandling
 Imports Xunit
 
 Public Class TextParsingTests
@@ -60,6 +61,12 @@ Public Class TextParsingTests
     broken.ElementFinders.Add(New IntegerFinder())
     Assert.False(broken.NextSymbol())
     Assert.Equal("Ziffer erwartet.", broken.LastErrorMessage)
+  End Sub
+
+  <Fact>
+  Public Sub SubstringReplacerKeepsTheTextAroundTheMatch()
+    Assert.Equal("5 bis 5", New SubstringReplacer({"-"}, " bis ", False, False, True).ProcessString("5-5"))
+    Assert.Equal("Muster GmbH, Köln", New SubstringReplacer({"GMBH"}, "GmbH", True, False, False).ProcessString("Muster gmbh, Köln"))
   End Sub
 
 End Class
