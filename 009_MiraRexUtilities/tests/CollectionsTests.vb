@@ -89,6 +89,18 @@ Public Class CollectionsTests
   End Sub
 
   <Fact>
+  Public Sub AFailedReplacementLeavesTheOldItemInPlace()
+    Dim owner As New Object
+    Dim items As New ParentedItemsCollection(Of Object, String, NamedItem)(True, owner)
+    Dim a As New NamedItem("a")
+    items.Add(a)
+    items.Add(New NamedItem("b"))
+    Assert.Throws(Of NonUniqueItemException)(Sub() items(0) = New NamedItem("b"))
+    Assert.Same(a, items("a"))
+    Assert.Same(owner, a.Parent)
+  End Sub
+
+  <Fact>
   Public Sub TreeNodesKnowTheirParentAndAreFiltered()
     Dim tree As New Tree(Of Integer)
     Dim root As New Node(Of Integer)(1)
