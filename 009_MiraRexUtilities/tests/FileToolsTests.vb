@@ -34,6 +34,17 @@ Public Class FileToolsTests
   End Sub
 
   <Fact>
+  Public Sub FolderReplicatorCreatesTheTargetAndLeavesSubfoldersWhenNotRecursive()
+    NewFile("source/a.txt", "a")
+    NewFile("source/sub/b.txt", "b")
+    Dim replicator As New FolderReplicator()
+    replicator.Replicate(IO.Path.Combine(myFolder, "source"), IO.Path.Combine(myFolder, "target"), False)
+    Assert.Equal("a", File.ReadAllText(IO.Path.Combine(myFolder, "target/a.txt")))
+    Assert.False(Directory.Exists(IO.Path.Combine(myFolder, "target/sub")))
+    Assert.Equal(0, replicator.Errors)
+  End Sub
+
+  <Fact>
   Public Sub SearchersFindFilesByPatternAndSize()
     NewFile("a.txt", "12345")
     NewFile("b.log", "1")
@@ -47,11 +58,30 @@ Public Class FileToolsTests
   End Sub
 
   <Fact>
+  Public Sub FileInfoSearcherTakesAnEmptyPatternAsEveryFile()
+    NewFile("a.txt", "1")
+    NewFile("sub/b.log", "1")
+    Dim searcher As New FileInfoSearcher() With {.StartFolderName = myFolder, .FileNamePattern = ""}
+    Assert.Equal(2, searcher.Search().Count)
+  End Sub
+
+  <Fact>
   Public Sub DuplicateFinderGroupsIdenticalFiles()
     Dim files = {NewFile("1.txt", "same"), NewFile("2.txt", "other"), NewFile("sub/3.txt", "same"), NewFile("4.txt", "samf")}
     Dim groups = New FileDuplicateFinder().FindDuplicateFiles(files.Select(Function(name) New FileInfo(name)))
     Assert.Equal(1, groups.Count)
     Assert.Equal({"1.txt", "3.txt"}, groups(0).Select(Function(info) info.Name).OrderBy(Function(name) name))
+  End Sub
+
+  <Fact>
+  Public Sub DuplicateFinderSearchesAgainAfterAnAbort()
+    Dim files = {NewFile("1.txt", "same"), NewFile("2.txt", "samf"), NewFile("3.txt", "same")}.Select(Function(name) New FileInfo(name)).ToList()
+    Dim finder As New FileDuplicateFinder()
+    Dim abort As EventHandler(Of FilesComparedEventArgs) = Sub(sender, e) finder.Abort()
+    AddHandler finder.FilesCompared, abort
+    Assert.Null(finder.FindDuplicateFiles(files))
+    RemoveHandler finder.FilesCompared, abort
+    Assert.Equal({"1.txt", "3.txt"}, finder.FindDuplicateFiles(files).Single().Select(Function(info) info.Name))
   End Sub
 
   <Fact>
