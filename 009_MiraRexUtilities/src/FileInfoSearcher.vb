@@ -396,7 +396,7 @@ Public Class FileInfoSearcher
             Return myMaximumFileSize
         End Get
         Set(ByVal value As Long)
-            If value < 0 Then Throw New PropertyOutOfRangeException("MaximumFileSize", "MaximumFileSize must not be negative.")
+            If value < 0 Then Throw New PropertyOutOfRangeException("MaximumFileSize must not be negative.", "MaximumFileSize")
             If value <> myMaximumFileSize Then
                 myMaximumFileSize = value
                 OnMaximumFileSizeChanged()
