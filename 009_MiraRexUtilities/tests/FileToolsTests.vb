@@ -66,6 +66,19 @@ Public Class FileToolsTests
   End Sub
 
   <Fact>
+  Public Sub FileInfoSearcherReportsAnErrorInANestedFolderOnce()
+    NewFile("sub/deeper/a.txt", "a")
+    Dim searcher As New FileInfoSearcher(myFolder, True)
+    Dim errors As Integer
+    AddHandler searcher.SearchError, Sub(sender, e) errors += 1
+    AddHandler searcher.EnterDirectory, Sub(sender, e)
+                                          If e.Directory.Name = "deeper" Then Throw New IOException("deeper")
+                                        End Sub
+    Assert.Throws(Of IOException)(Function() searcher.Search())
+    Assert.Equal(1, errors)
+  End Sub
+
+  <Fact>
   Public Sub DuplicateFinderGroupsIdenticalFiles()
     Dim files = {NewFile("1.txt", "same"), NewFile("2.txt", "other"), NewFile("sub/3.txt", "same"), NewFile("4.txt", "samf")}
     Dim groups = New FileDuplicateFinder().FindDuplicateFiles(files.Select(Function(name) New FileInfo(name)))
