@@ -138,6 +138,13 @@ Public Class FixedLengthFieldParser
     End Function
 
 
+    ''' <summary>Moves the index back to the start of a field that could not be parsed and
+    ''' raises a FixedLengthFieldFormatException naming what was expected there.</summary>
+    Private Sub ThrowNotParsed(ByVal fieldStart As Integer, ByVal expected As String)
+        myCurrentIndex = fieldStart
+        Throw New FixedLengthFieldFormatException(String.Format(CultureInfo.CurrentCulture, "Expected {0} at index {1:N0} in line '{2}'.", expected, fieldStart, Line))
+    End Sub
+
     ''' <summary>Gets an integer field of specified length.</summary>
     ''' <param name="length">Length of the integer field to retrieve.  Must be greater than 0.</param>
     ''' <param name="minValue">Minimum valid value for the integer field.</param>
@@ -152,10 +159,7 @@ Public Class FixedLengthFieldParser
         ' Any text the TryParse call rejects, including a blank field, moves the index back to
         ' the start of the field and raises a FixedLengthFieldFormatException.
         Dim value As Integer
-        If Not Int32.TryParse(GetString(length), myNumberStyles, myFormatProvider, value) Then
-            myCurrentIndex = fieldStart
-            Throw New FixedLengthFieldFormatException(String.Format(CultureInfo.CurrentCulture, "Expected an integer at index {0:N0} in line '{1}'.", fieldStart, Line))
-        End If
+        If Not Int32.TryParse(GetString(length), myNumberStyles, myFormatProvider, value) Then ThrowNotParsed(fieldStart, "an integer")
         GetInteger = value
         ' Both bounds are inclusive, so a value equal to minValue or maxValue is accepted.
         If GetInteger < minValue OrElse GetInteger > maxValue Then Throw New FixedLengthFieldFormatException(String.Format(CultureInfo.CurrentCulture, "Integer {0:N0} found at index {1:N0} is not in the valid range from {2:N0} to {3:N0}.", GetInteger, fieldStart, minValue, maxValue))
@@ -195,10 +199,7 @@ Public Class FixedLengthFieldParser
         ' Text that TryParse rejects, including a blank field or a value outside the Long range,
         ' moves the index back to the start of the field, as in GetInteger.
         Dim value As Long
-        If Not Long.TryParse(GetString(length), myNumberStyles, myFormatProvider, value) Then
-            myCurrentIndex = fieldStart
-            Throw New FixedLengthFieldFormatException(String.Format(CultureInfo.CurrentCulture, "Expected a long integer at index {0:N0} in line '{1}'.", fieldStart, Line))
-        End If
+        If Not Long.TryParse(GetString(length), myNumberStyles, myFormatProvider, value) Then ThrowNotParsed(fieldStart, "a long integer")
         GetLong = value
         If GetLong < minValue OrElse GetLong > maxValue Then Throw New FixedLengthFieldFormatException(String.Format(CultureInfo.CurrentCulture, "Long integer {0:N0} found at index {1:N0} is not in the valid range from {2:N0} to {3:N0}.", GetLong, fieldStart, minValue, maxValue))
     End Function
@@ -233,10 +234,7 @@ Public Class FixedLengthFieldParser
         ' The start is captured before GetString advances, as in GetInteger.
         Dim fieldStart As Integer = myCurrentIndex
         Dim value As Decimal
-        If Not Decimal.TryParse(GetString(length), myNumberStyles, myFormatProvider, value) Then
-            myCurrentIndex = fieldStart
-            Throw New FixedLengthFieldFormatException(String.Format(CultureInfo.CurrentCulture, "Expected a decimal at index {0:N0} in line '{1}'.", fieldStart, Line))
-        End If
+        If Not Decimal.TryParse(GetString(length), myNumberStyles, myFormatProvider, value) Then ThrowNotParsed(fieldStart, "a decimal")
         GetDecimal = value
         If GetDecimal < minValue OrElse GetDecimal > maxValue Then Throw New FixedLengthFieldFormatException(String.Format(CultureInfo.CurrentCulture, "Decimal {0:N0} found at index {1:N0} is not in the valid range from {2:N0} to {3:N0}.", GetDecimal, fieldStart, minValue, maxValue))
     End Function
@@ -271,10 +269,7 @@ Public Class FixedLengthFieldParser
         ' The start is captured before GetString advances, as in GetInteger.
         Dim fieldStart As Integer = myCurrentIndex
         Dim value As Single
-        If Not Single.TryParse(GetString(length), myNumberStyles, myFormatProvider, value) Then
-            myCurrentIndex = fieldStart
-            Throw New FixedLengthFieldFormatException(String.Format(CultureInfo.CurrentCulture, "Expected a single at index {0:N0} in line '{1}'.", fieldStart, Line))
-        End If
+        If Not Single.TryParse(GetString(length), myNumberStyles, myFormatProvider, value) Then ThrowNotParsed(fieldStart, "a single")
         GetSingle = value
         If GetSingle < minValue OrElse GetSingle > maxValue Then Throw New FixedLengthFieldFormatException(String.Format(CultureInfo.CurrentCulture, "Single {0:N0} found at index {1:N0} is not in the valid range from {2:N0} to {3:N0}.", GetSingle, fieldStart, minValue, maxValue))
     End Function
@@ -309,10 +304,7 @@ Public Class FixedLengthFieldParser
         ' The start is captured before GetString advances, as in GetInteger.
         Dim fieldStart As Integer = myCurrentIndex
         Dim value As Double
-        If Not Double.TryParse(GetString(length), myNumberStyles, myFormatProvider, value) Then
-            myCurrentIndex = fieldStart
-            Throw New FixedLengthFieldFormatException(String.Format(CultureInfo.CurrentCulture, "Expected a double at index {0:N0} in line '{1}'.", fieldStart, Line))
-        End If
+        If Not Double.TryParse(GetString(length), myNumberStyles, myFormatProvider, value) Then ThrowNotParsed(fieldStart, "a double")
         GetDouble = value
         If GetDouble < minValue OrElse GetDouble > maxValue Then Throw New FixedLengthFieldFormatException(String.Format(CultureInfo.CurrentCulture, "Double {0:N0} found at index {1:N0} is not in the valid range from {2:N0} to {3:N0}.", GetDouble, fieldStart, minValue, maxValue))
     End Function
@@ -349,10 +341,7 @@ Public Class FixedLengthFieldParser
         ' The accepted date and time layouts depend on FormatProvider and DateTimeStyles.
         ' NumberStyles plays no part in parsing dates.
         Dim value As Date
-        If Not Date.TryParse(GetString(length), myFormatProvider, myDateTimeStyles, value) Then
-            myCurrentIndex = fieldStart
-            Throw New FixedLengthFieldFormatException(String.Format(CultureInfo.CurrentCulture, "Expected a date at index {0:N0} in line '{1}'.", fieldStart, Line))
-        End If
+        If Not Date.TryParse(GetString(length), myFormatProvider, myDateTimeStyles, value) Then ThrowNotParsed(fieldStart, "a date")
         GetDateTime = value
         ' Both bounds are inclusive and compare the full value, including its time of day.
         If GetDateTime < minValue OrElse GetDateTime > maxValue Then Throw New FixedLengthFieldFormatException(String.Format(CultureInfo.CurrentCulture, "Date {0} found at index {1:N0} is not in the valid range from {2} to {3}.", GetDateTime, fieldStart, minValue, maxValue))
