@@ -850,10 +850,7 @@ Public Class FolderReplicator
             ' fail one by one and are reported through FileCopied.
             Try
                 System.IO.Directory.CreateDirectory(localTargetFolder.FullName)
-            Catch ex As System.IO.IOException
-                myErrors += 1
-                Log("CreateFolderError", ex.Message)
-            Catch ex As UnauthorizedAccessException
+            Catch ex As Exception When TypeOf ex Is System.IO.IOException OrElse TypeOf ex Is UnauthorizedAccessException
                 myErrors += 1
                 Log("CreateFolderError", ex.Message)
             End Try
