@@ -124,27 +124,7 @@ Public Class EncryptedStringField
 
 
   Private Function IsInCharacterTypes(ByVal ch As Char, ByVal types As CharacterTypes) As Boolean
-    If ch = " "c _
-    Then
-      Return (types And CharacterTypes.Blank) <> CharacterTypes.None
-    ElseIf Char.IsDigit(ch) _
-    Then
-      Return (types And CharacterTypes.Digit) <> CharacterTypes.None
-    ElseIf Asc(ch) >= Asc("a"c) And Asc(ch) <= Asc("z"c) _
-    Then
-      Return (types And CharacterTypes.LowercaseAsciiLetter) <> CharacterTypes.None
-    ElseIf Asc(ch) >= Asc("A"c) And Asc(ch) <= Asc("Z"c) _
-    Then
-      Return (types And CharacterTypes.UppercaseAsciiLetter) <> CharacterTypes.None
-    ElseIf Char.IsLower(ch) _
-    Then
-      Return (types And CharacterTypes.LowercaseCultureLetter) <> CharacterTypes.None
-    ElseIf Char.IsUpper(ch) _
-    Then
-      Return (types And CharacterTypes.UppercaseCultureLetter) <> CharacterTypes.None
-    Else
-      Return (types And CharacterTypes.SpecialCharacter) <> CharacterTypes.None
-    End If
+    Return (types And CharacterType(ch)) <> CharacterTypes.None
   End Function 'IsInCharacterTypes
 
 
