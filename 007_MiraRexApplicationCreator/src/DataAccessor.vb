@@ -1149,7 +1149,7 @@ Public Class DataAccessor
         ' the table without a key when the first display field is not the table's primary key
         ' field.
         Dim row As DataRow = Nothing
-        If myData.Tables.Count > 0 Then row = myData.Tables(0).Rows.Find(keyValues)
+        If Me.FirstTable IsNot Nothing Then row = Me.FirstTable.Rows.Find(keyValues)
         If row Is Nothing Then
 
             ' If FilterFields was using DefaultValues we must not call LoadData for just any data access of the dal.
@@ -1168,7 +1168,7 @@ Public Class DataAccessor
             End If
 
             ' Still Nothing if the database has no matching row.
-            If myData.Tables.Count > 0 Then row = myData.Tables(0).Rows.Find(keyValues)
+            If Me.FirstTable IsNot Nothing Then row = Me.FirstTable.Rows.Find(keyValues)
         End If
         Return row
     End Function
