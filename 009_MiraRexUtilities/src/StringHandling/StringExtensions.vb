@@ -55,8 +55,7 @@ Namespace StringHandling
 							' Handle replacements in case LastOccuranceOnly = True
 							Dim builder As New StringBuilder
 							builder.Append(value.Substring(0, index))
-							If builder.Length > 0 Then value = value.Substring( _
-							  index)
+							value = value.Substring(index)
 							If myKeepCaseOnReplace Then
 								builder.Append(ReplaceAndKeepCase( _
 								  value, _
