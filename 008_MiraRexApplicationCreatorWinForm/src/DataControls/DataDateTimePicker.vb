@@ -28,6 +28,14 @@ Public Class DataDateTimePicker
     Private myIsNullable As Boolean
     Private myHasValue As Boolean
 
+    ''' <summary>
+    ''' The value trimmed to the field's usage; without a field it stays as it is.
+    ''' </summary>
+    Private Function TrimToFieldUsage(ByVal value As Date) As Date
+        If myField Is Nothing Then Return value
+        Return myField.TrimToUsage(value)
+    End Function
+
     Private Sub LayoutSubControls()
         Me.SuspendLayout()
         Try
@@ -67,7 +75,7 @@ Public Class DataDateTimePicker
         ' focus, so programmatic changes keep the picker's value.
         If (CHasValue.Checked AndAlso (CHasValue.Focused OrElse Focused)) Then
             CDateTimePicker.Select()
-            CDateTimePicker.Value = If(myField Is Nothing, Date.Now(), myField.TrimToUsage(Date.Now()))
+            CDateTimePicker.Value = TrimToFieldUsage(Date.Now())
         End If
 
         OnDatabaseValueChanged()
@@ -137,7 +145,7 @@ Public Class DataDateTimePicker
             ' The picker keeps its last value while hidden; it is reported only when the box is
             ' ticked.
             If myHasValue Then
-                Return If(myField Is Nothing, CDateTimePicker.Value, myField.TrimToUsage(CDateTimePicker.Value))
+                Return TrimToFieldUsage(CDateTimePicker.Value)
             Else
                 Return DBNull.Value
             End If
@@ -149,7 +157,7 @@ Public Class DataDateTimePicker
             Dim DateTimeValue As Date
             If Not Convert.IsDBNull(Value) Then
                 ' A non-null value must be a Date; any other type makes DirectCast throw.
-                DateTimeValue = If(myField Is Nothing, DirectCast(Value, Date), myField.TrimToUsage(DirectCast(Value, Date)))
+                DateTimeValue = TrimToFieldUsage(DirectCast(Value, Date))
             End If
 
             ' Act only if the null state changes, or both values are set and the trimmed new value
