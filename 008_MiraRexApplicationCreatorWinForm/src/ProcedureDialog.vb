@@ -870,6 +870,10 @@ Public Class ProcedureDialog
     ' set up for query-only operation if required
     If Me.myQueryParametersOnly Then
       Me.CLaunchWizard.Visible = False
+    Else
+      ' Otherwise the wizard button shows whenever an invocation group procedure exists and this
+      ' is not that procedure.
+      Me.CLaunchWizard.Visible = IsProcedureInvocationPossible()
     End If
 
     ' set form title
@@ -877,9 +881,6 @@ Public Class ProcedureDialog
 
     ' build child controls
     Me.SuspendLayout()
-    ' Outside query-only mode, the wizard button shows whenever an invocation group procedure
-    ' exists and this is not that procedure.
-    Me.CLaunchWizard.Visible = Not Me.myQueryParametersOnly AndAlso IsProcedureInvocationPossible()
     Me.ScaleFormToScaleFactor()
     Me.CreateControls()
     ' Label widths are only known after every label has been measured, so label width is added
