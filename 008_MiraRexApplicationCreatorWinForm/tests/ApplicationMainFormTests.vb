@@ -74,13 +74,7 @@ Public Class ApplicationMainFormTests
     Dim main As ApplicationMainForm = Program.Start(description).MainForm
     main.Show()
     Application.DoEvents()
-    Dim controls As New List(Of Control) From {main.MdiChildren.OfType(Of TaskPaneWindow).Single()}
-    Dim i As Integer = 0
-    While i < controls.Count
-      controls.AddRange(controls(i).Controls.Cast(Of Control))
-      i += 1
-    End While
-    Dim groups = controls.OfType(Of TaskPaneTitleItemControl).ToList()
+    Dim groups = Program.ControlsOf(Of TaskPaneTitleItemControl)(main.MdiChildren.OfType(Of TaskPaneWindow).Single())
     groups.Single(Function(c) c.TaskPaneItem Is masterData).SubitemsVisible = False
     Assert.True(groups.Single(Function(c) c.TaskPaneItem Is customers).SubitemsVisible)
     main.Close()
