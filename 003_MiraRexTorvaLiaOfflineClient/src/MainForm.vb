@@ -55,6 +55,13 @@ Public Class MainForm
         MenuItemRefresh.Enabled = enable
     End Sub
 
+    ''' <summary>
+    ''' The window title names the file being edited (opened, or saved under a new name).
+    ''' </summary>
+    Private Sub ShowFileNameInTitle(ByVal fileName As String)
+        Text = System.IO.Path.GetFileNameWithoutExtension(fileName) & " - SF Buchungsplan Offline"
+    End Sub
+
     Private Sub CloseFile()
         If Not myErfassung Is Nothing Then
             Me.Controls.Remove(myErfassung)
@@ -81,7 +88,7 @@ Public Class MainForm
             myErfassung.Store = myStore
             Me.Controls.Add(myErfassung)
             EnableMenuItems(True)
-            Text = System.IO.Path.GetFileNameWithoutExtension(fileName) & " - SF Buchungsplan Offline"
+            ShowFileNameInTitle(fileName)
             myErfassung.CheckComments(True, False)
         Finally
             Cursor = Cursors.Default
@@ -137,7 +144,7 @@ Public Class MainForm
             ' FileName is set before Save so that the store writes to the chosen path.
             myStore.FileName = SaveDialog.FileName
             myErfassung.PerformCommand(IDataDocument.DataDocumentCommand.Save, False)
-            Text = System.IO.Path.GetFileNameWithoutExtension(SaveDialog.FileName) & " - SF Buchungsplan Offline"
+            ShowFileNameInTitle(SaveDialog.FileName)
         Finally
             Cursor = Cursors.Default
         End Try
