@@ -490,11 +490,7 @@ Namespace Wizards
                 ' This is reached when GetNextStep yields Nothing. The previous step has already
                 ' been committed at this point.
                 If (myCurrentStep Is Nothing OrElse myCurrentStepIndex >= Steps.Count - 1) Then
-                    myCurrentStep = previousStep
-                    While rolledBackStepCount > 0
-                        Steps.RemoveAt(Steps.Count - 1)
-                        rolledBackStepCount -= 1
-                    End While
+                    Me.RollBackToPreviousStep(previousStep, rolledBackStepCount)
                     Throw New InvalidOperationException( _
                      "There is no next step to invoke.")
                 End If
@@ -521,11 +517,7 @@ Namespace Wizards
                         ' is not re-entered. The exception is logged and shown as an error
                         ' message, not rethrown, so GoForward returns False.
                         myCurrentStepIndex -= 1
-                        myCurrentStep = previousStep
-                        While rolledBackStepCount > 0
-                            Steps.RemoveAt(Steps.Count - 1)
-                            rolledBackStepCount -= 1
-                        End While
+                        Me.RollBackToPreviousStep(previousStep, rolledBackStepCount)
                         Me.OnCurrentStepIndexChanged()
                         Me.OnCurrentStepChanged()
 
@@ -553,6 +545,18 @@ Namespace Wizards
             End If
             Return False
         End Function
+
+        ''' <summary>
+        ''' Makes previousStep the current step again and removes the steps that GoForward appended
+        ''' after it.
+        ''' </summary>
+        Private Sub RollBackToPreviousStep(ByVal previousStep As WizardStepBase, ByVal rolledBackStepCount As Integer)
+            myCurrentStep = previousStep
+            While rolledBackStepCount > 0
+                Steps.RemoveAt(Steps.Count - 1)
+                rolledBackStepCount -= 1
+            End While
+        End Sub
 
         ''' <summary>
         ''' Requests to abort the wizard.
