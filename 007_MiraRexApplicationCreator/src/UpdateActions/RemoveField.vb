@@ -44,14 +44,11 @@ Namespace UpdateActions
       Dim fieldIndex As Index = field.Parent.Indexes.Find(field)
       ' Throws if any other index of the table still lists the field.
       For Each item As Index In field.Parent.Indexes
-        If item Is fieldIndex Then Continue For
-        For Each indexField As IndexField In item.Fields
-          If indexField.Field Is field Then
-            Throw New InvalidOperationException(String.Format( _
-              "Cannot remove field {0}.{1} because it is used in an index.", _
-              field.Parent.Name, field.Name))
-          End If
-        Next
+        If item IsNot fieldIndex AndAlso item.Contains(field) Then
+          Throw New InvalidOperationException(String.Format( _
+            "Cannot remove field {0}.{1} because it is used in an index.", _
+            field.Parent.Name, field.Name))
+        End If
       Next
 
       ' Clearing the row sequence setting is a model change, and it happens after the index
