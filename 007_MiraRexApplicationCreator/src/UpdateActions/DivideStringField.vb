@@ -68,9 +68,6 @@ Namespace UpdateActions
       If targetField2 Is Nothing Then
         Throw New ArgumentNullException("targetField2")
       End If
-      If sourceField.Parent Is Nothing Then
-        Throw New ArgumentException("sourceField must be attachted to a table.", "sourceField")
-      End If
       If sourceField.Parent IsNot targetField1.Parent Then
         Throw New ArgumentException("sourceField and targetField1 must belong to the same table.")
       End If
