@@ -253,18 +253,14 @@ Public NotInheritable Class ReferenceDataCache
         End Sub
 
         ''' <summary>
-        ''' Returns True only on the call that created the accessor. The accessor always uses
-        ''' DefaultObjects.DBFactory and the table's ReferenceView.
+        ''' The accessor always uses DefaultObjects.DBFactory and the table's ReferenceView.
         ''' </summary>
-        Protected Function EnsureAccessor() As Boolean
+        Protected Sub EnsureAccessor()
             If myAccessor Is Nothing Then
                 myAccessor = New DataAccessor(DefaultObjects.DBFactory, myTable.ReferenceView)
                 myAccessor.IgnoreArbitraryRestrictions = myIgnoreArbitraryRestrictions
-                Return True
-            Else
-                Return False
             End If
-        End Function
+        End Sub
 
         Protected ReadOnly Property Accessor() As DataAccessor
             Get
