@@ -71,7 +71,7 @@ Namespace RowValidatorTypes
       ' whether any key is found matters. The lookup runs in the row's own transaction, and the
       ' error is raised when that existence equals TriggerIfDetailRowExists.
       If Not Field.AreValuesEqual(args.Row(FieldToCheck.Name), ExpectedValue) AndAlso (DetailReferenceField.Parent.FindPrimaryKeys(args.Transaction, DetailReferenceField, args.Row("ID"), 1, False).Length > 0) = TriggerIfDetailRowExists Then
-        args.ErrorMessage = String.Format(If(TriggerIfDetailRowExists, "Da mindestens ein Datensatz der Datei '{0}' sich (im Feld '{1}') auf diesen Datensatz bezieht, muss das Feld '{2}' '{3}' enthalten.", "Da kein Datensatz der Datei '{0}' sich (im Feld '{1}') auf diesen Datensatz bezieht, muss das Feld '{2}' '{3}' enthalten."), DetailReferenceField.Parent.FriendlyName, DetailReferenceField.FriendlyName, FieldToCheck.FriendlyName, ExpectedValueFormatted)
+        args.ErrorMessage = String.Format("Da {0} Datensatz der Datei '{1}' sich (im Feld '{2}') auf diesen Datensatz bezieht, muss das Feld '{3}' '{4}' enthalten.", If(TriggerIfDetailRowExists, "mindestens ein", "kein"), DetailReferenceField.Parent.FriendlyName, DetailReferenceField.FriendlyName, FieldToCheck.FriendlyName, ExpectedValueFormatted)
       End If
     End Sub
 
