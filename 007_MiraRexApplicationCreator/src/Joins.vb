@@ -201,6 +201,8 @@ Partial Public Class Join
   ''' </summary>
   Public Function GetSqlServerCondition(ByVal args As GetSqlServerConditionArgs) As String Implements ISqlServerCondition.GetSqlServerCondition
     Dim result As New Text.StringBuilder()
+    ' A cross join is joined on its condition alone, the others on their JoinExpression.
+    Dim onExpression As IRowRestrictionExpression = If(myJoinType = JoinType.CrossJoin, Me.Condition, Me.JoinExpression)
 
     Select Case myJoinType
       Case JoinType.InnerJoin
@@ -211,13 +213,11 @@ Partial Public Class Join
         result.Append("RIGHT")
       Case JoinType.CrossJoin
         ' CROSS JOIN takes no ON, so a cross join with a condition is written as INNER JOIN ON it.
-        result.Append(If(Me.Condition Is Nothing, "CROSS", "INNER"))
+        result.Append(If(onExpression Is Nothing, "CROSS", "INNER"))
     End Select
     result.Append(String.Format(" JOIN {0}", SqlScriptCreator.GetTableSource(myJoinedTable, args.FieldSource)))
-    If (myJoinType <> JoinType.CrossJoin) Then
-      result.Append(String.Format(" ON {0}", Me.JoinExpression.GetSqlServerCondition(args)))
-    ElseIf (Me.Condition IsNot Nothing) Then
-      result.Append(String.Format(" ON {0}", Me.Condition.GetSqlServerCondition(args)))
+    If (onExpression IsNot Nothing) Then
+      result.Append(String.Format(" ON {0}", onExpression.GetSqlServerCondition(args)))
     End If
 
     If (Me.NextJoin IsNot Nothing) Then
