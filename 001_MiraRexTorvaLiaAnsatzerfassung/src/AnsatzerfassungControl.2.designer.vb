@@ -1,4 +1,0 @@
-Partial Class AnsatzerfassungControl
-    Inherits System.Windows.Forms.UserControl
-
-End Class
