@@ -21,7 +21,7 @@ Partial Public Class AnsatzerfassungControl
 
 				' This adds 19 entries, "6 pt" through "24 pt", with invariant digits.
 				' RestoreFontSize runs only after they exist.
-				For fontSize As Integer = 6 To MaxFontSize
+				For fontSize As Integer = MinFontSize To MaxFontSize
 					CFontSize.Items.Add(fontSize.ToString(CultureInfo.InvariantCulture) & " pt")
 				Next
 				RestoreFontSize()

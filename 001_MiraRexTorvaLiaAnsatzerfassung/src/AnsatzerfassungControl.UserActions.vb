@@ -157,12 +157,12 @@ Partial Public Class AnsatzerfassungControl
     ''' selected, falls back to 8 pt.
     ''' </summary>
     Private Shared Function GetFontPointsFromIndex(ByVal selectedIndex As Integer) As Integer
-        Dim fontPoints As Integer = 6 + selectedIndex
+        Dim fontPoints As Integer = MinFontSize + selectedIndex
 
-        If fontPoints >= 6 AndAlso fontPoints <= MaxFontSize Then
+        If fontPoints >= MinFontSize AndAlso fontPoints <= MaxFontSize Then
             Return fontPoints
         Else
-            Return 8
+            Return DefaultFontSize
         End If
     End Function
 
@@ -171,10 +171,10 @@ Partial Public Class AnsatzerfassungControl
     ''' which is 2.
     ''' </summary>
     Private Function GetIndexFromFontPoints(ByVal fontPoints As Integer) As Integer
-        If fontPoints >= 6 AndAlso fontPoints <= MaxFontSize Then
-            Return fontPoints - 6
+        If fontPoints >= MinFontSize AndAlso fontPoints <= MaxFontSize Then
+            Return fontPoints - MinFontSize
         Else
-            Return GetIndexFromFontPoints(8)
+            Return GetIndexFromFontPoints(DefaultFontSize)
         End If
     End Function
 

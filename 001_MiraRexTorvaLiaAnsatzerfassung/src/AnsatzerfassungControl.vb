@@ -24,10 +24,10 @@ Partial Public Class AnsatzerfassungControl
 
     Private Sub RestoreFontSize()
         If ConfigurationManager.DefaultPersistenceHandler Is Nothing Then
-            CFontSize.SelectedIndex = GetIndexFromFontPoints(8)
+            CFontSize.SelectedIndex = GetIndexFromFontPoints(DefaultFontSize)
         Else
             ' The size is kept per workstation and defaults to 8 points when nothing is stored.
-            CFontSize.SelectedIndex = GetIndexFromFontPoints(CInt(ConfigurationManager.Item(FontSizeConfigurationKey, OptionScope.WorkStation, 8)))
+            CFontSize.SelectedIndex = GetIndexFromFontPoints(CInt(ConfigurationManager.Item(FontSizeConfigurationKey, OptionScope.WorkStation, DefaultFontSize)))
         End If
     End Sub
 
