@@ -228,7 +228,7 @@ Public Class Store
         End With
 
         ' Stamped so that a file saved from this data carries version 9 for the check on load.
-        myAnsatzerfassungData.Version = 9
+        myAnsatzerfassungData.Version = AnsatzerfassungData.NeededVersion
         myWasDataLoaded = True
     End Sub
 
