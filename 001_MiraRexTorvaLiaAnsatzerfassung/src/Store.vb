@@ -201,13 +201,13 @@ Public Class Store
                 .OrganisatorischeEinheitEchtNummer = String.Empty
             Else
                 .OrganisatorischeEinheitEchtNummer = _
-                    CStr(DefaultObjects.ApplicationDescription.Database.Tables("OrganisatorischeEinheit").RowDescription(.OrganisatorischeEinheit))
+                    DefaultObjects.ApplicationDescription.Database.Tables("OrganisatorischeEinheit").RowDescription(.OrganisatorischeEinheit)
             End If
         End With
         With DefaultObjects.ApplicationDescription.Database
-            myAnsatzerfassungData.RechtstraegerBezeichnung = CStr(.Tables("Rechtstraeger").RowDescription(myAnsatzerfassungData.Rechtstraeger))
-            myAnsatzerfassungData.Planvariante01Bezeichnung = CStr(.Tables("Planvariante").RowDescription(myAnsatzerfassungData.Planvariante01))
-            myAnsatzerfassungData.Planvariante23Bezeichnung = CStr(.Tables("Planvariante").RowDescription(myAnsatzerfassungData.Planvariante23))
+            myAnsatzerfassungData.RechtstraegerBezeichnung = .Tables("Rechtstraeger").RowDescription(myAnsatzerfassungData.Rechtstraeger)
+            myAnsatzerfassungData.Planvariante01Bezeichnung = .Tables("Planvariante").RowDescription(myAnsatzerfassungData.Planvariante01)
+            myAnsatzerfassungData.Planvariante23Bezeichnung = .Tables("Planvariante").RowDescription(myAnsatzerfassungData.Planvariante23)
 
             If myAnsatzerfassungData.Bewirtschafter <> Guid.Empty Then
                 Dim bewirtschafterRow As DataRow = _
