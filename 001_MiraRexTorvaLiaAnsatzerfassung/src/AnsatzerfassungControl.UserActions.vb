@@ -192,7 +192,7 @@ Partial Public Class AnsatzerfassungControl
         cTotalsGrid.Font = cMainGrid.Font
         ResizeTotals()
         ' Five lines, each font height plus 10 px. A 13 px font gives (13 + 10) * 5 = 115.
-        cTotalsGrid.Height = CInt((Me.GetFontHeight(cTotalsGrid.Font) + 10) * 5)
+        cTotalsGrid.Height = (Me.GetFontHeight(cTotalsGrid.Font) + 10) * 5
 
         CErlaeuterung0.Font = cMainGrid.Font
         CErlaeuterung1.Font = cMainGrid.Font
@@ -310,7 +310,7 @@ Partial Public Class AnsatzerfassungControl
             Dim drv As DataRowView = CType(BindingContext(MainView).Current, DataRowView)
 
             If drv IsNot Nothing Then
-                Dim row As DataRow = DirectCast(drv.Row, DataRow)
+                Dim row As DataRow = drv.Row
 
                 RoundEnteredAnsatz(row, "Ansatz2")
                 RoundEnteredAnsatz(row, "Ansatz3")
@@ -385,7 +385,7 @@ Partial Public Class AnsatzerfassungControl
             Dim drv As DataRowView = CType(BindingContext(MainView).Current, DataRowView)
 
             If drv IsNot Nothing Then
-                Dim row As DataRow = DirectCast(drv.Row, DataRow)
+                Dim row As DataRow = drv.Row
 
                 ' The assignment raises ColumnChanged, which marks the document edited and
                 ' recomputes totals.
