@@ -925,8 +925,7 @@ Public Class Store
             Throw New ArgumentNullException("row")
         End If
         ' Throws when the number has fewer than 15 characters.
-        Dim sbGldObjGrp As String = row.HaushaltsstelleNummer.Substring(0, 15)
-        Return sbGldObjGrp
+        Return row.HaushaltsstelleNummer.Substring(0, 15)
     End Function
 
     Public Shared Function GetSbGldObjGrpUk(ByVal row As AnsatzerfassungDataSet.AnsatzerfassungSelectRow) As String
@@ -974,8 +973,7 @@ Public Class Store
         ' Subtotal rows are never given a Bezeichnung, and that is what marks them here. Any
         ' detail row with an empty or null Bezeichnung also counts as a subtotal and is
         ' removed by RemoveSubtotalRows.
-        Dim isSubtotalRowValue As Boolean = row.IsHaushaltsstelleBezeichnungNull OrElse String.IsNullOrEmpty(row.HaushaltsstelleBezeichnung)
-        Return isSubtotalRowValue
+        Return row.IsHaushaltsstelleBezeichnungNull OrElse String.IsNullOrEmpty(row.HaushaltsstelleBezeichnung)
     End Function
 
     Public Shared Function IsUnterkontoSubtotal(ByVal row As AnsatzerfassungDataSet.AnsatzerfassungSelectRow) As Boolean
@@ -984,8 +982,7 @@ Public Class Store
         End If
         ' Group-level subtotal rows carry an empty UnterkontoNummer; Unterkonto-level rows
         ' carry the Unterkonto number of the row that opened them.
-        Dim result As Boolean = IsSubtotal(row) AndAlso row.UnterkontoNummer.Length > 0
-        Return result
+        Return IsSubtotal(row) AndAlso row.UnterkontoNummer.Length > 0
     End Function
 
     ''' <summary>
