@@ -535,12 +535,12 @@ Partial Public Class AnsatzerfassungControl
         computeTotalsDelayed = True
         If cMainGrid.CurrentRow IsNot Nothing Then
             Dim currentDRV As DataRowView = CType(cMainGrid.CurrentRow.DataBoundItem, DataRowView)
-            Dim myStoreRow As DataRow = currentDRV.Row
+            Dim currentRow As DataRow = currentDRV.Row
             ' Column ReadOnly is switched for the whole grid as the current row changes. Subtotal
             ' and read-only lines lock both plan years and their notes.
             Dim isSubtotal As Boolean = _
-                Store.IsSubtotal(CType(myStoreRow, AnsatzerfassungDataSet.AnsatzerfassungSelectRow)) OrElse _
-                myStoreRow("IsReadOnly").Equals(True)
+                Store.IsSubtotal(CType(currentRow, AnsatzerfassungDataSet.AnsatzerfassungSelectRow)) OrElse _
+                currentRow("IsReadOnly").Equals(True)
             cMainGrid.Columns("Ansatz2").ReadOnly = isSubtotal
             cMainGrid.Columns("Ansatz3").ReadOnly = isSubtotal
             CCopyErlaeuterungenCurrent.Enabled = Not isSubtotal
