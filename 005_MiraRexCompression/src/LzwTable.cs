@@ -14,7 +14,7 @@ namespace MiraRex.Compression {
 		private LzwTableEntry[] lzwArray;
 		
 		private String EntryKey (int prefix, byte suffix) {
-			return ((Int32)prefix).ToString() + ":" + ((Byte)suffix).ToString();
+			return prefix.ToString() + ":" + suffix.ToString();
 		}
 		
 		private class LzwTableEntry {
