@@ -52,8 +52,7 @@ namespace MiraRex.Compression {
 		public bool FirstFreeIndexIsPowerOf2 {
 			get {
 				var i = lzwTable.Count;
-				var i_minus_1 = i - 1;
-				return ((i & i_minus_1) == 0);
+				return ((i & (i - 1)) == 0);
 			}
 		}
 		public void GetSuffixByIndex (short code, ref byte suffix) {
