@@ -49,7 +49,7 @@ Partial Public Class RowMarker
             ' example, width 20 places it at (2, 2). Controls 16 wide or narrower draw it at the
             ' origin.
             If Me.ClientRectangle.Width > 16 Then
-                imageStartY = CType((Me.ClientRectangle.Width - 16), Integer) \ 2
+                imageStartY = (Me.ClientRectangle.Width - 16) \ 2
             Else
                 imageStartY = 0
             End If
