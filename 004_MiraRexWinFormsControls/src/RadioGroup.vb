@@ -362,7 +362,7 @@ Partial Public Class RadioGroup
   ''' <summary>Called when a radio button is clicked.</summary>
   Private Sub RadioClickEventHandler(ByVal sender As Object, ByVal e As EventArgs)
     Dim NewIndex As Integer = SelectedIndex
-    Dim DB As Binding
+    Dim dataBinding As Binding
 
     ' Clicking the already checked button raises nothing and writes nothing.
     If NewIndex = myLastIndex Then Exit Sub
@@ -372,9 +372,9 @@ Partial Public Class RadioGroup
     RaiseChangeEvents()
 
     ' The bindings are pushed to the data source at once, instead of waiting for validation.
-    For Each DB In DataBindings
-      DB.WriteValue()
-    Next DB
+    For Each dataBinding In DataBindings
+      dataBinding.WriteValue()
+    Next dataBinding
   End Sub
 
 
