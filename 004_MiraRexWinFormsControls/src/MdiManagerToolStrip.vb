@@ -118,9 +118,9 @@ Public Class MdiManagerToolStrip
                 End If
                 ' The tooltip is taken from the form only if it implements
                 ' ICurrentContentDescriber. Otherwise it is left unchanged.
-                Dim imd As ICurrentContentDescriber = TryCast(mdiChildForm, ICurrentContentDescriber)
-                If imd IsNot Nothing Then
-                    b.ToolTipText = imd.CurrentContentDescription
+                Dim describer As ICurrentContentDescriber = TryCast(mdiChildForm, ICurrentContentDescriber)
+                If describer IsNot Nothing Then
+                    b.ToolTipText = describer.CurrentContentDescription
                 End If
             End If
         Next
