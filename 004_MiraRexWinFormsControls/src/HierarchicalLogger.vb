@@ -132,14 +132,14 @@ Public Class HierarchicalLogger
     Public Sub LogMessage(ByVal message As String, ByVal imageIndex As Integer, ByVal selectedImageIndex As Integer)
 
         ' Messages have no Tag and never become currentNode, so they cannot hold children.
-        Dim action As New TreeNode(Clean(message), imageIndex, selectedImageIndex)
+        Dim messageNode As New TreeNode(Clean(message), imageIndex, selectedImageIndex)
 
         If currentNode Is Nothing Then
-            ctlTreeView.Nodes.Add(action)
+            ctlTreeView.Nodes.Add(messageNode)
         Else
-            currentNode.Nodes.Add(action)
+            currentNode.Nodes.Add(messageNode)
         End If
-        action.EnsureVisible()
+        messageNode.EnsureVisible()
 
         UpdateUI()
 
