@@ -38,7 +38,7 @@ Namespace FieldTypes
         Dim validFileExtensions = DefaultObjects.ApplicationDescription.GeneralOptions(myValidFileExtensionsOptionField.Name)
         ' Does the option exist as expected?
         If validFileExtensions IsNot Nothing AndAlso validFileExtensions.Value IsNot Nothing Then
-          ' Split at semicolons and convert to lower case. Also remove duplicates that may sneak in via new option value and config import (issue 203).
+          ' Split at semicolons and convert to lower case. Also remove duplicates that may sneak in via new option value and config import.
           Dim validFileExtensionsList As New List(Of String)()
           ' A DBNull option leaves the list empty, so every extension is removed below.
           If Not Convert.IsDBNull(validFileExtensions.Value) Then
