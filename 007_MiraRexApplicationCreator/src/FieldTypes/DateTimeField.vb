@@ -346,7 +346,7 @@ Public Class DateTimeField
 			' Compares against today's date at the time this text is built. A default within 14
 			' days is described relatively, for example three days back gives "3.00:00:00 before".
 			' Negative differences are made positive so no minus sign appears.
-			Dim difference As TimeSpan = DateTime.Today.Subtract(CType(Me.DefaultValue, DateTime))
+			Dim difference As TimeSpan = DateTime.Today.Subtract(Me.DefaultValue)
 			If difference.Ticks = 0 Then
 				Return "Default value is the current date."
 			ElseIf Math.Abs(difference.Days) <= 14 Then

@@ -44,7 +44,7 @@ Public Class FieldIsNull
                                             field.Parent.FindView.FindDisplayField(field.Parent.PrimaryKeyField).Name, _
                                             SqlServer.SqlScriptCreator.GetFindViewName(field.Parent.FindView), _
                                             field.Parent.FindView.FindDisplayField(field).Name, _
-                                            CObj(IIf(trueFindsNull, String.Empty, " NOT"))), parameterName), DBNull.Value)
+                                            IIf(trueFindsNull, String.Empty, " NOT")), parameterName), DBNull.Value)
     End Sub
   End Class
 End Class

@@ -158,7 +158,7 @@ Namespace RowValidatorTypes
                                 For Each fv As FieldValuePair In Me.Constraints
                                     ' The comparison is by reference against the first constraint,
                                     ' so every entry after the first gets a leading comma.
-                                    If fv IsNot CType(Me.Constraints(0), FieldValuePair) Then str.Append(", ")
+                                    If fv IsNot Me.Constraints(0) Then str.Append(", ")
                                     str.Append("'"c)
                                     str.Append(fv.Field.FriendlyName)
                                     str.Append("' = '")

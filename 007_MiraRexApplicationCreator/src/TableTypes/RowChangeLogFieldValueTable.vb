@@ -58,7 +58,7 @@ Public Class RowChangeLogFieldValueTable
                 .Add(myRowChangeLogField)
                 .Add(myFieldIndexField)
             End With
-            DefaultIndex = CType(Indexes(Indexes.Count - 1), Index)
+            DefaultIndex = Indexes(Indexes.Count - 1)
         End With
         ' A field is logged at most once per change-log entry. The same index identifies rows on
         ' import.
@@ -68,7 +68,7 @@ Public Class RowChangeLogFieldValueTable
                 .Add(myRowChangeLogField)
                 .Add(myFieldNameField)
             End With
-            RowDescribingIndex = CType(Indexes(Indexes.Count - 1), Index)
+            RowDescribingIndex = Indexes(Indexes.Count - 1)
             ImportIndex = RowDescribingIndex
         End With
 

@@ -32,7 +32,7 @@ Public Class RowChangeLogLinkTable
         With Indexes.Add
             .Unique = True
             .Fields.Add(myRowChangeLogField)
-            DefaultIndex = CType(Indexes(Indexes.Count - 1), Index)
+            DefaultIndex = Indexes(Indexes.Count - 1)
         End With
         ' Leading with the changed row groups each record's history together. The log reference
         ' keeps the pair unique.
@@ -42,7 +42,7 @@ Public Class RowChangeLogLinkTable
                 .Add(myChangeLoggedRowField)
                 .Add(myRowChangeLogField)
             End With
-            RowDescribingIndex = CType(Indexes(Indexes.Count - 1), Index)
+            RowDescribingIndex = Indexes(Indexes.Count - 1)
         End With
 
         MaxUIOperations = Operations.SelectFromAllTables

@@ -92,7 +92,7 @@ Namespace UpdateActions
 			If Not field.IsNullable Then
 				' Queued after the UPDATEs so existing rows already carry a reference when the
 				' field becomes non-nullable.
-				SubActions.Add(New ChangeFieldNullability(CType(myReplacingReference, ReferenceField), False))
+				SubActions.Add(New ChangeFieldNullability(myReplacingReference, False))
 			End If
 
 			' Step 11: Remove old field.
