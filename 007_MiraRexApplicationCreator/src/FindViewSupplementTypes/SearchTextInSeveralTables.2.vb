@@ -100,7 +100,7 @@ Public Class SearchTextInSeveralTables
      sbJoins.ToString + sbWhereCondition.ToString, _
      ProcedureUsage.ServerInlineTableFunction _
      )
-    searchFunction.Parameters.Add(DirectCast(parameterTemplate, Field), ParameterDirection.Input)
+    searchFunction.Parameters.Add(parameterTemplate, ParameterDirection.Input)
     mainTable.Parent.Procedures.Add(searchFunction)
 
     Create = New SearchTextInSeveralTables(name, mainTable, parameterTemplate, searchFunction)

@@ -88,7 +88,7 @@ Namespace ProcedureTypes
             ' holding every DELETE is skipped.
             builder.IndentIf()
             builder.Append("@Confirmation <> ")
-            builder.Line(DirectCast(confirmationPhraseParameter, StringField).FormatValueForSqlServer(confirmationPhraseParameter.ConfirmationPhrase))
+            builder.Line(confirmationPhraseParameter.FormatValueForSqlServer(confirmationPhraseParameter.ConfirmationPhrase))
             builder.Line("RAISERROR('Wrong confirmation phrase.', 16, 1)")
             builder.DecreaseIndent()
             builder.LineElse()

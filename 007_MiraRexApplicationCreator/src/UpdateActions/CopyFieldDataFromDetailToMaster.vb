@@ -39,8 +39,8 @@ Namespace UpdateActions
 					Me.mySourceTableName,
 					SqlScriptCreator.GetFieldName(Me.FieldInMasterTable, True, True),
 					Me.mySourceFieldName,
-					SqlScriptCreator.GetFieldName(DirectCast(Me.FieldInMasterTable.Parent.PrimaryKeyField, Field), True, True),
-					SqlScriptCreator.GetFieldName(DirectCast(Me.mySourceTable.FindReferenceField(Me.FieldInMasterTable.Parent), Field), True, True))
+					SqlScriptCreator.GetFieldName(Me.FieldInMasterTable.Parent.PrimaryKeyField, True, True),
+					SqlScriptCreator.GetFieldName(Me.mySourceTable.FindReferenceField(Me.FieldInMasterTable.Parent), True, True))
 		End Function
 	End Class
 End Namespace

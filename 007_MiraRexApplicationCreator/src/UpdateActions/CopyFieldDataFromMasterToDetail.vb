@@ -22,7 +22,7 @@ Namespace UpdateActions
 		Protected Overrides Function GetSqlServerVersioningUpdateStatements() As String
 			' Each detail row receives the value from the master row it references. Detail rows
 			' with a NULL reference find no join partner and stay unchanged.
-			Return String.Format("UPDATE {1} SET {3} = {2} FROM {1} INNER JOIN {0} ON {5} = {4};", Me.sourceTableName, SqlScriptCreator.GetNativeTableName(Me.FieldInDetailTable.Parent), Me.sourceFieldName, SqlScriptCreator.GetFieldName(Me.FieldInDetailTable, True, True), SqlScriptCreator.GetFieldName(DirectCast(Me.sourceTable.PrimaryKeyField, Field), True, True), SqlScriptCreator.GetFieldName(DirectCast(Me.FieldInDetailTable.Parent.FindReferenceField(Me.sourceTable), Field), True, True))
+			Return String.Format("UPDATE {1} SET {3} = {2} FROM {1} INNER JOIN {0} ON {5} = {4};", Me.sourceTableName, SqlScriptCreator.GetNativeTableName(Me.FieldInDetailTable.Parent), Me.sourceFieldName, SqlScriptCreator.GetFieldName(Me.FieldInDetailTable, True, True), SqlScriptCreator.GetFieldName(Me.sourceTable.PrimaryKeyField, True, True), SqlScriptCreator.GetFieldName(Me.FieldInDetailTable.Parent.FindReferenceField(Me.sourceTable), True, True))
 		End Function
 
 	End Class

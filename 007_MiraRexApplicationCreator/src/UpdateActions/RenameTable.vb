@@ -71,10 +71,10 @@ Namespace UpdateActions
 			Next
 
 			'rename constraints and keys
-			Me.SubActions.Add(New DirectSql(Me.Application, String.Format("EXEC sp_rename '{0}', '{1}', 'OBJECT';", SqlScriptCreator.GetDefaultConstraintName(DirectCast(table.PrimaryKeyField, Field)), SqlScriptCreator.GetDefaultConstraintName(newIdentifier.Name, "ID"))))
+			Me.SubActions.Add(New DirectSql(Me.Application, String.Format("EXEC sp_rename '{0}', '{1}', 'OBJECT';", SqlScriptCreator.GetDefaultConstraintName(table.PrimaryKeyField), SqlScriptCreator.GetDefaultConstraintName(newIdentifier.Name, "ID"))))
 			For Each defaultable As DefaultableField In table.Fields.OfType(Of DefaultableField)()
 				If defaultable.HasDefault Then
-					Me.SubActions.Add(New DirectSql(Me.Application, String.Format("EXEC sp_rename '{0}', '{1}', 'OBJECT';", SqlScriptCreator.GetDefaultConstraintName(DirectCast(defaultable, Field)), SqlScriptCreator.GetDefaultConstraintName(newIdentifier.Name, defaultable.Name))))
+					Me.SubActions.Add(New DirectSql(Me.Application, String.Format("EXEC sp_rename '{0}', '{1}', 'OBJECT';", SqlScriptCreator.GetDefaultConstraintName(defaultable), SqlScriptCreator.GetDefaultConstraintName(newIdentifier.Name, defaultable.Name))))
 				End If
 			Next
 			Me.SubActions.Add(New DirectSql(Me.Application, String.Format("EXEC sp_rename 'PK_{0}', 'PK_{1}', 'OBJECT';", table.Name, newIdentifier.Name)))
