@@ -272,7 +272,7 @@ Namespace FieldTypes
         Public Overrides Sub AddSqlServerCheckExpression(ByVal conditionBuilder As ConditionBuilder, ByVal serverFieldName As String)
             MyBase.AddSqlServerCheckExpression(conditionBuilder, serverFieldName)
 
-            If MaxLength <= 4000 AndAlso MinLength > 0 Then
+            If MaxLength <= SqlScriptCreator.MaxNvarcharLength AndAlso MinLength > 0 Then
                 If IsNullable Then
                     conditionBuilder.AddExpression(String.Format("{0} IS NULL OR DATALENGTH({0}) >= {1}", serverFieldName, MinLength * 2))
                 Else
@@ -291,7 +291,7 @@ Namespace FieldTypes
             Get
                 ' 4000 is the largest length NVARCHAR(n) accepts. CreateSqlServerParameter uses
                 ' the same threshold and must stay in step with it.
-                If MaxLength <= 4000 Then
+                If MaxLength <= SqlScriptCreator.MaxNvarcharLength Then
                     Return "NVARCHAR(" & MaxLength.ToString() & ")"
                 Else
                     Return "NTEXT"
@@ -300,7 +300,7 @@ Namespace FieldTypes
         End Property
 
         Public Overrides Function CreateSqlServerParameter() As System.Data.SqlClient.SqlParameter
-            If MaxLength <= 4000 Then
+            If MaxLength <= SqlScriptCreator.MaxNvarcharLength Then
                 Return New SqlParameter(Name, SqlDbType.NVarChar)
             Else
                 Return New SqlParameter(Name, SqlDbType.NText)

@@ -62,12 +62,12 @@ Namespace FieldTypes
 
         Public Sub New(ByVal name As String, ByVal isNullable As Boolean, ByVal defaultValue As String)
             ' 4000 is the largest length that still maps to NVARCHAR.
-            MyBase.New(name, isNullable, 1, 4000, defaultValue)
+            MyBase.New(name, isNullable, 1, SqlServer.SqlScriptCreator.MaxNvarcharLength, defaultValue)
             CheckFileAttachmentField()
         End Sub
 
         Public Sub New(ByVal name As String, ByVal isNullable As Boolean, ByVal fileAttachmentField As FileAttachmentField)
-            MyBase.New(name, isNullable, 1, 4000)
+            MyBase.New(name, isNullable, 1, SqlServer.SqlScriptCreator.MaxNvarcharLength)
 
             myFileAttachmentField = fileAttachmentField
             CheckFileAttachmentField()
@@ -75,7 +75,7 @@ Namespace FieldTypes
 
         Public Sub New(ByVal name As String, ByVal isNullable As Boolean, ByVal defaultValue As String, _
               ByVal fileAttachmentField As FileAttachmentField)
-            MyBase.New(name, isNullable, 1, 4000, defaultValue)
+            MyBase.New(name, isNullable, 1, SqlServer.SqlScriptCreator.MaxNvarcharLength, defaultValue)
 
             myFileAttachmentField = fileAttachmentField
             CheckFileAttachmentField()

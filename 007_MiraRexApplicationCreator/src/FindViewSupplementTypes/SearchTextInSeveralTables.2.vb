@@ -90,7 +90,7 @@ Public Class SearchTextInSeveralTables
     Next
 
     ' 4000 is the largest fixed length of an nvarchar parameter.
-    If maxLength > 4000 Then maxLength = 4000
+    If maxLength > SqlScriptCreator.MaxNvarcharLength Then maxLength = SqlScriptCreator.MaxNvarcharLength
     Dim parameterTemplate As New StringField(name, True, 1, maxLength)
 
     ' The name combines the main table and the search name, so a search name may be used only once
