@@ -82,12 +82,12 @@ Public Class TimeSpanTickField
                 Case TimestampPrecision.Minute
                     ' 600,000,000 ticks are one minute and 10,000,000 are one second. For example,
                     ' 90 seconds (900,000,000 ticks) fails Minute precision.
-                    If internalRepresentation Mod 600000000 <> 0 _
+                    If internalRepresentation Mod TimeSpan.TicksPerMinute <> 0 _
                     Then
                         Return "Das Feld " & Me.FriendlyName & " kann nur auf Minuten genau angegeben werden."
                     End If
                 Case TimestampPrecision.Second
-                    If internalRepresentation Mod 10000000 <> 0 _
+                    If internalRepresentation Mod TimeSpan.TicksPerSecond <> 0 _
                     Then
                         Return "Das Feld " & Me.FriendlyName & " kann nur auf Sekunden genau angegeben werden."
                     End If
@@ -115,9 +115,9 @@ Public Class TimeSpanTickField
             Case TimestampPrecision.Full
                 Return value
             Case TimestampPrecision.Second
-                Return RoundToTicks(value, 10000000)
+                Return RoundToTicks(value, TimeSpan.TicksPerSecond)
             Case TimestampPrecision.Minute
-                Return RoundToTicks(value, 600000000)
+                Return RoundToTicks(value, TimeSpan.TicksPerMinute)
         End Select
     End Function
 
@@ -163,7 +163,7 @@ Public Class TimeSpanTickField
                 Return New TimeSpan(i \ 100, i Mod 100, 0).Ticks
             End If
         ElseIf Double.TryParse(text, NumberStyles.AllowDecimalPoint, Nothing, d) AndAlso d >= 0 Then
-            Return CLng(36000000000.0 * d)
+            Return CLng(TimeSpan.TicksPerHour * d)
         End If
         ' A trailing colon gets a zero, so 8: parses as 8:0, which is eight hours.
         If text.EndsWith(":") Then text = text & "0"
