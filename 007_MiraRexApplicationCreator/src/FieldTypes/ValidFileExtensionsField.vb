@@ -116,11 +116,10 @@ Namespace FieldTypes
                 Dim extensions() As String = DirectCast(value, String).Split(New Char() {";"c})
                 For Each extension As String In extensions
                     If Not FileExtension.IsExtensionSyntaxValid(extension) Then
-                        ' The 64 is fixed message text. The rule itself lives in
-                        ' FileExtension.IsExtensionSyntaxValid, so keep both in step.
+                        ' The rule itself lives in FileExtension.IsExtensionSyntaxValid.
                         Return String.Format("Die Dateiendung '{0}' im Feld {1} ist nicht gültig. Sie muss aus 1 - {2} " _
                                              & "Buchstaben a - z, A - Z oder Ziffern 0 - 9 bestehen.", _
-                                             extension, FriendlyName, 64)
+                                             extension, FriendlyName, FileExtension.MaxExtensionLength)
                     Else
                         ' The lookup uses the lower-case extension, so "EXE" and "exe" hit the
                         ' same key. The first failing extension is the one reported.
