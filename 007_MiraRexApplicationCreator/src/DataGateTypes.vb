@@ -539,7 +539,7 @@ Public MustInherit Class DataGateContextBase
                 For index As Integer = 0 To accessorsWithCreatableOrder.Count - 1
                     ' Added and Modified rows are written in one forward pass, so a parent
                     ' table's inserts and updates both come before any child table's.
-                    accessorsWithCreatableOrder(index).Save(CType(DataRowState.Modified Or DataRowState.Added, DataRowState), False)
+                    accessorsWithCreatableOrder(index).Save(DataRowState.Modified Or DataRowState.Added, False)
                 Next
 
                 For child = 0 To accessorsWithCreatableOrder.Count - 1

@@ -974,7 +974,7 @@ Partial Public MustInherit Class Field
       ' A procedure parameter is addressed by its index in the procedure's parameter list.
       ' forceSetter is True, so parameters always get a setter, even for system or
       ' server-determined fields.
-      Dim setterCode As String = DataGateGetPropertySetterCode(describerNamespace, CType(parameter.Parent.Parameters.IndexOf(parameter), Int32).ToString(CultureInfo.InvariantCulture), True)
+      Dim setterCode As String = DataGateGetPropertySetterCode(describerNamespace, parameter.Parent.Parameters.IndexOf(parameter).ToString(CultureInfo.InvariantCulture), True)
 
       .WriteLine("''' <summary>")
       .WriteLine("''' " & Me.DataGateGetFieldPropertyXmlCommentText(parameter).Replace("<", "&lt;"))
@@ -984,7 +984,7 @@ Partial Public MustInherit Class Field
       .WriteLine("        Get")
       ' Nothing as the row-version argument means the generated getter has no row-version
       ' argument.
-      .WriteLine("            {0}", Me.DataGateGetPropertyGetterCode(Nothing, Nothing, describerNamespace, CType(parameter.Parent.Parameters.IndexOf(parameter), Int32).ToString(CultureInfo.InvariantCulture)))
+      .WriteLine("            {0}", Me.DataGateGetPropertyGetterCode(Nothing, Nothing, describerNamespace, parameter.Parent.Parameters.IndexOf(parameter).ToString(CultureInfo.InvariantCulture)))
       .WriteLine("        End Get")
       .WriteLine("        Set(ByVal value As {0}{1})", Me.DataGatePropertyTypeFullName(describerNamespace), nullableSuffix)
       .WriteLine("            {0}", setterCode)
@@ -1023,7 +1023,7 @@ Partial Public MustInherit Class Field
       .WriteLine("    Public Function Format{0}() As String", parameter.Name)
       ' The generated format call passes the parameter's index, the same index used by the
       ' accessor.
-      .WriteLine("        Return FormatParameterValue({0})", CType(parameter.Parent.Parameters.IndexOf(parameter), Int32))
+      .WriteLine("        Return FormatParameterValue({0})", parameter.Parent.Parameters.IndexOf(parameter))
       .WriteLine("    End Function")
     End With
   End Sub

@@ -66,7 +66,7 @@ Public Class RowDuplicator
             Me.OnEnterTableParsing(currentTableEventArgs)
             If currentTableEventArgs.Allow And Not Me.myAborted Then
                 For Each ref As ReferenceField In From detailRef In sourceTable.FindDetailReferences(False) Where detailRef.DetailView IsNot Nothing AndAlso CurrentUserMayDuplicateRow(detailRef.Parent, myPermissionMode) Order By detailRef.Parent.FriendlyName, detailRef.FriendlyName
-                    Me.ParseInternal(DirectCast(ref.Parent, Table), ref)
+                    Me.ParseInternal(ref.Parent, ref)
                 Next
             End If
         End If
@@ -218,7 +218,7 @@ Public Class RowDuplicator
                                         Else
                                             ' The child's new key is not needed here. Its own
                                             ' details are linked inside the nested call.
-                                            Me.DuplicateRowInternal(CType(detailReference.Parent, Table), CType(detailRow("ID"), Guid), detailReference, returnValue)
+                                            Me.DuplicateRowInternal(detailReference.Parent, CType(detailRow("ID"), Guid), detailReference, returnValue)
                                         End If
                                     Next
                                 End If

@@ -329,7 +329,7 @@ Namespace DatabaseDiagrams
         ' operations give 10, 30, 50, 70, 90, 110.
         Dim columnLeft(singleOperations.Length) As Integer
         For i As Integer = 0 To singleOperations.Length
-          columnLeft(i) = node.Left + node.Width * CInt(i) \ CInt(singleOperations.Length())
+          columnLeft(i) = node.Left + node.Width * i \ singleOperations.Length()
         Next
         For i As Integer = 0 To singleOperations.Length - 1
           Dim operation As Operations = singleOperations(i)

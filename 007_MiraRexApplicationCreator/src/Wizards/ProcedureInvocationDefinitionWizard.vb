@@ -173,7 +173,7 @@ Partial Public Class ProcedureInvocationDefinitionWizard
                 ' The enumeration value is the position of the chosen entry. Position 1 is
                 ' "UseAutoGeneration", so reordering the entries in InitializeStep would invert
                 ' this test.
-                Return CType(Me(myUseAutoGenerationField), Integer).Equals(CInt(1))
+                Return CType(Me(myUseAutoGenerationField), Integer).Equals(1)
             End Get
         End Property
 

@@ -341,7 +341,7 @@ Namespace Wizards
             ' The mask check requires both the SelectFromAllTables flag and op to be set in
             ' MaxUIOperations. The table must also have an edit view, and at least one role must
             ' be granted both operations.
-            Return (CType(table.MaxUIOperations, Operations) And (Operations.SelectFromAllTables Or op)) = (Operations.SelectFromAllTables Or op) _
+            Return (table.MaxUIOperations And (Operations.SelectFromAllTables Or op)) = (Operations.SelectFromAllTables Or op) _
                 AndAlso table.EditView IsNot Nothing AndAlso _
                 table.EditView.Permissions.GrantedRoles(Operations.SelectFromAllTables Or op).Count > 0
         End Function
