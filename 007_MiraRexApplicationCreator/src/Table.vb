@@ -481,7 +481,7 @@ Partial Public Class Table
     Else
       Dim result As ViewField = vt.DisplayFields.Find(refField)
       If result Is Nothing Then
-        result = vt.DisplayFields.Add(CType(refField, Field), vt.AliasName & refField.Name, True)
+        result = vt.DisplayFields.Add(refField, vt.AliasName & refField.Name, True)
       End If
       Return result
     End If
@@ -2410,7 +2410,7 @@ Partial Public Class Table
     doc.IncreaseHeadingLevel()
     doc.Bookmark("Table_" & Me.Name & "_ParentTableReferences")
     ' Only this table's own reference fields are listed, including self references.
-    Dim parentTableReferences As ItemReturningCollection(Of ReferenceField) = DirectCast(Me.Fields, ItemReturningCollection(Of Field)).FindAll(Of ReferenceField)()
+    Dim parentTableReferences As ItemReturningCollection(Of ReferenceField) = Me.Fields.FindAll(Of ReferenceField)()
     doc.Heading(String.Format(CultureInfo.InvariantCulture, "Parent Table References ({0})", parentTableReferences.Count))
     If parentTableReferences.Count = 0 Then
       doc.Paragraph("(None)")

@@ -458,7 +458,7 @@ Namespace AdHocAnalysis
 			Else
 				' A supplement reference counts as used when its child node is used, even if the
 				' field itself is not selected.
-				Dim suppNode As TableNodeBase = CType(Me.Nodes(suppRefField), TableNodeBase)
+				Dim suppNode As TableNodeBase = Me.Nodes(suppRefField)
 				Return (Not suppNode Is Nothing) AndAlso suppNode.IsUsed
 			End If
 		End Function

@@ -176,7 +176,7 @@ Namespace Wizards.DataChangeRequestWizardSteps
                     If myPayload.DetailReference IsNot Nothing Then
                         With .FieldRequests.Add(New FieldRequest)
                             .IdentifierName = myPayload.DetailReference.Name
-                            .DataTypeName = CType(myPayload.DetailReference, GuidField).DataType.FullName
+                            .DataTypeName = myPayload.DetailReference.DataType.FullName
                             .Value = myPayload.DetailValue
                         End With
                     End If

@@ -99,8 +99,8 @@ Namespace Wizards.DataChangeRequestWizardSteps
                     With request.RowRequests.Add(New RowRequest(myPayload.Table.Name, Guid.NewGuid(), TableRequest.Insert)).FieldRequests
                         ' Both reference fields are cast to GuidField. PreviousValue is DBNull
                         ' because the row is new.
-                        .Add(New FieldRequest With {.IdentifierName = myPayload.DetailReference.Name, .DataTypeName = CType(myPayload.DetailReference, FieldTypes.GuidField).DataType.FullName, .PreviousValue = DBNull.Value, .Value = myPayload.DetailValue})
-                        .Add(New FieldRequest With {.IdentifierName = myPayload.OtherReference.Name, .DataTypeName = CType(myPayload.OtherReference, FieldTypes.GuidField).DataType.FullName, .PreviousValue = DBNull.Value, .Value = pair.Id})
+                        .Add(New FieldRequest With {.IdentifierName = myPayload.DetailReference.Name, .DataTypeName = myPayload.DetailReference.DataType.FullName, .PreviousValue = DBNull.Value, .Value = myPayload.DetailValue})
+                        .Add(New FieldRequest With {.IdentifierName = myPayload.OtherReference.Name, .DataTypeName = myPayload.OtherReference.DataType.FullName, .PreviousValue = DBNull.Value, .Value = pair.Id})
                     End With
                 ElseIf originalCheckedState AndAlso Not pair.Checked Then
                     request.RowRequests.Add(New RowRequest(myPayload.Table.Name, myMembershipTablePrimaryKeysByMasterKey(pair.Id), TableRequest.Delete))
