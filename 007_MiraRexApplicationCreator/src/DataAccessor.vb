@@ -559,7 +559,7 @@ Public Class DataAccessor
                             ' OnFieldValueChange. A missing or empty input list means that any
                             ' field change triggers it.
                             If (runtimeCalculator.Invocations And RuntimeCalculatorInvocations.OnFieldValueChange) _
-                             <> CType(0, RuntimeCalculatorInvocations) _
+                             <> RuntimeCalculatorInvocations.None _
                              AndAlso (runtimeCalculator.InputFieldsForOnFieldValueChangeInvocation Is Nothing _
                             OrElse runtimeCalculator.InputFieldsForOnFieldValueChangeInvocation.Count = 0 _
                             OrElse runtimeCalculator.InputFieldsForOnFieldValueChangeInvocation.Contains(field.Field)) Then
@@ -2386,7 +2386,7 @@ Public Class DataAccessor
             For Each runtimeCalculator In myTable.RuntimeCalculators
                 ' Bitwise test: a calculator runs when its Invocations share at least one flag
                 ' with invocations. All calculators receive the same args instance.
-                If (runtimeCalculator.Invocations And invocations) <> CType(0, RuntimeCalculatorInvocations) Then
+                If (runtimeCalculator.Invocations And invocations) <> RuntimeCalculatorInvocations.None Then
                     runtimeCalculator.Invoke(args)
                 End If
             Next

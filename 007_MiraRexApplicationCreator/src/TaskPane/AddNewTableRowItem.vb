@@ -22,7 +22,7 @@ Namespace TaskPane
         Public Overloads Shared ReadOnly Property MayOffer(ByVal table As Table) As Boolean
             Get
                 If table.MasterForm Is Nothing Then Return False
-                Return (CInt(table.EditView.Permissions.GetCurrentUserPermissions.Operations) And CInt(table.MaxUIOperations) And 2) = 2
+                Return (CInt(table.EditView.Permissions.GetCurrentUserPermissions.Operations) And CInt(table.MaxUIOperations) And Operations.InsertIntoFirstTable) = Operations.InsertIntoFirstTable
             End Get
         End Property
 
