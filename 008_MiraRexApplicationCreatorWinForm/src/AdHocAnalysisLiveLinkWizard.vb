@@ -1128,7 +1128,7 @@ Public Class AdHocAnalysisLiveLinkWizard
                 Else result.Append(" Es wird keine Überschriftszeile aus den Feldnamen gebildet.")
 
                 result.Append(" Die Tabelle erhält folgendes Word-Format: ")
-                result.Append(DirectCast(Me.myFormatField, EnumerationField).Entries(Me.Format).FriendlyName)
+                result.Append(Me.myFormatField.Entries(Me.Format).FriendlyName)
 
                 result.Append(". Die folgenden Formatierungen werden davon übernommen: ")
 

@@ -531,7 +531,7 @@ Public Class AdHocAnalysisQueryExecutionControl
 						For Each action As TableActionBase In tblActions
 							Dim item As ToolStripItem = Me.CContextMenuStrip.Items.Add( _
 								action.FriendlyName & _
-								CStr(If(action.AreOptionsSet(TableActionOptions.AskBeforeInvocation), "...", String.Empty)), _
+								If(action.AreOptionsSet(TableActionOptions.AskBeforeInvocation), "...", String.Empty), _
 								Nothing, _
 								Sub()
 									' Actions flagged AskBeforeInvocation get an ellipsis in

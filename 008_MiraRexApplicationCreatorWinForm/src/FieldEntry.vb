@@ -521,7 +521,7 @@ Partial Public Class FieldEntry : Inherits UserControl : Implements IFieldValueR
 
 						Dim sf As StringField = TryCast(entryField.Field, StringField)
 						If sf IsNot Nothing Then
-							Dim layoutHint As StringFieldLayoutHint = TryCast(sf.Hints.OfType(Of StringFieldLayoutHint)().FirstOrDefault, StringFieldLayoutHint)
+							Dim layoutHint As StringFieldLayoutHint = sf.Hints.OfType(Of StringFieldLayoutHint)().FirstOrDefault
 							If layoutHint IsNot Nothing AndAlso layoutHint.UseMaximalHeight Then
 								' Records the row index and line count. The percent height for
 								' these rows is set in CreateEntryControls once the total is

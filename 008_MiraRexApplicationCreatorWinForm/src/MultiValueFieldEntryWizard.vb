@@ -226,7 +226,7 @@ Public Class MultiValueFieldEntryWizard
             Dim checked As CheckableTabularDataBaseCollection = Me.GetCheckedData()
             ' Column 0 is the hidden Value column added first in InitializeStep. Moving it breaks
             ' this lookup.
-            Dim result As Object() = checked.Select(Function(item As CheckableTabularDataBase) CObj(item.GetColumnData(0, Nothing))).ToArray
+            Dim result As Object() = checked.Select(Function(item As CheckableTabularDataBase) item.GetColumnData(0, Nothing)).ToArray
             ' No ticks yields Nothing, matching the other steps.
             If result.Length = 0 Then Return Nothing
             Return result

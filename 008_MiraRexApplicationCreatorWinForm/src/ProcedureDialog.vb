@@ -1040,7 +1040,7 @@ Public Class ProcedureDialog
 
           Else
             ' display output parameter values
-            Me.DisplayOutputParameterValues(CType(args.Parameters.GetValueArray, Object()))
+            Me.DisplayOutputParameterValues(args.Parameters.GetValueArray)
 
             Me.cButtonCancel.Text = "Schließen"
 
