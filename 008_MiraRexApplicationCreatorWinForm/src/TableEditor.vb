@@ -870,12 +870,12 @@ Public Class TableEditor
       ByVal sender As Object, ByVal e As DataAccessor.UIEnableControlEventArgs)
     If Me.myEditableControlsByField.ContainsKey(e.ViewField.Field) Then
       ' NoEdit is set when the field is read-only, when e.Enable is False, when Update is not
-      ' granted, or when MaxUIOperations lacks the bit with value 4.
+      ' granted, or when MaxUIOperations lacks UpdateFirstTable.
       DirectCast(Me.myEditableControlsByField.Item(e.ViewField.Field), IDataControl).NoEdit = _
           Not (Not e.ViewField.IsReadOnly) OrElse _
           Not e.Enable OrElse _
           Not Me.CurrentUserPermissions.IsGranted(Operations.UpdateFirstTable) OrElse _
-          Not (CInt(Me.DataForm.Table.MaxUIOperations) And 4) <> 0
+          Not (CInt(Me.DataForm.Table.MaxUIOperations) And Operations.UpdateFirstTable) <> 0
     End If
   End Sub
 
