@@ -173,7 +173,7 @@ Public Class FileDuplicateFinder
       For Each fileName As System.IO.FileInfo In fileNames
         fileNames_Sorted.Add(fileName)
       Next
-      fileNames_Sorted.Sort(CType(myComparer, IComparer(Of System.IO.FileInfo)))
+      fileNames_Sorted.Sort(myComparer)
       ' An aborted search returns Nothing rather than an empty collection.
       If myIsAborted Then
         myIsRunning = False
