@@ -239,7 +239,7 @@ Namespace StringHandling
 		ByVal fullName As String) As String
 			' Example: shortcut "Str" and fullName "street" give "Street". Characters of shortcut
 			' beyond fullName's length are dropped.
-			Dim length As Integer = CInt(Math.Min(shortcut.Length, fullName.Length))
+			Dim length As Integer = Math.Min(shortcut.Length, fullName.Length)
 			Dim myStringBuilder As New StringBuilder
 			For i As Integer = 0 To length - 1
 				Dim cShortcut As String = shortcut.Chars(i)
