@@ -284,7 +284,7 @@ Public Class HtmlDocumenter
         'textbox ascii char 13 erzeugt ein return an der line.html autsrtben
         Dim firstLine As Boolean = True
         ' CRLF must be collapsed before LF is replaced, or a CRLF would turn into two breaks.
-        For Each line As String In value.Replace(CStr(ControlChars.CrLf), CStr(ControlChars.Cr)).Replace(ControlChars.Lf, ControlChars.Cr).Split(ControlChars.Cr)
+        For Each line As String In value.Replace(ControlChars.CrLf, CStr(ControlChars.Cr)).Replace(ControlChars.Lf, ControlChars.Cr).Split(ControlChars.Cr)
             If firstLine Then
                 firstLine = False
             Else
