@@ -76,7 +76,7 @@ Namespace Collections
 
 		Protected Overrides Sub RemoveItem(ByVal index As Integer)
 			myItemsByUniqueProperty.Remove(Me(index).UniquePropertyValue)
-			If CheckChanges Then RemoveHandler DirectCast(Me(index), IUniqueProperty(Of TUniqueProperty)).UniquePropertyChanging, AddressOf UniquePropertyChangingHandler
+			If CheckChanges Then RemoveHandler Me(index).UniquePropertyChanging, AddressOf UniquePropertyChangingHandler
 			MyBase.RemoveItem(index)
 		End Sub
 
