@@ -51,7 +51,7 @@ Namespace StringHandling
 					Dim index As Integer
 					If Me.myLastOccuranceOnly Then
 						index = baseString.LastIndexOf(realSearchString)
-						If index <> -1 Then
+						If index <> NotInString Then
 							' Handle replacements in case LastOccuranceOnly = True
 							Dim builder As New StringBuilder
 							builder.Append(value.Substring(0, index))
@@ -71,7 +71,7 @@ Namespace StringHandling
 						End If
 					Else
 						index = baseString.IndexOf(realSearchString)
-						If index <> -1 Then
+						If index <> NotInString Then
 							' Handle replacements in case LastOccuranceOnly = False
 							If myKeepCaseOnReplace Then
 								value = ReplaceAndKeepCase( _
@@ -140,7 +140,7 @@ Namespace StringHandling
 			' not lowercased. With ignoreCaseOnSearch, searchFor must therefore be given in lower
 			' case to match.
 			Dim iSourceIndex As Integer = source.IndexOf(searchFor, StringComparison.Ordinal)
-			While iSourceIndex <> -1
+			While iSourceIndex <> NotInString
 				If iSourceIndex > 0 Then
 					myStringBuilder.Append(value.Substring(0, iSourceIndex))
 				End If
@@ -150,7 +150,7 @@ Namespace StringHandling
 				' iSourceShift shows the size of the replacement.
 				Dim replacementSearch As Integer = source.IndexOf(replaceBy, StringComparison.Ordinal)
 				Dim iSourceShift As Integer
-				If replacementSearch = -1 Then
+				If replacementSearch = NotInString Then
 					iSourceShift = searchForLength
 				Else
 					iSourceShift = replaceByLength
