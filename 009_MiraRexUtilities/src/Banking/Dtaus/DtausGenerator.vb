@@ -329,7 +329,7 @@ Namespace Banking.Dtaus
       ' write record 187
       myTargetStream.Write(String.Format(CultureInfo.InvariantCulture, baseCTransRecord0187, _
               receiverBlz, receiverAccountNumber, transactionType, Me.GetDMCent(amount), _
-              Me.mySenderBlz, Me.mySenderAccountNumber, Me.GetEuroCent(amount), GetDtausString(receiverName, 128)).PadRight(RecordLength).Substring(0, RecordLength))
+              Me.mySenderBlz, Me.mySenderAccountNumber, Me.GetEuroCent(amount), GetDtausString(receiverName, RecordLength)).PadRight(RecordLength).Substring(0, RecordLength))
       ' The totals below are added only after both blocks are written, so a write that throws
       ' leaves them unchanged.
       myTargetStream.Write(String.Format(CultureInfo.InvariantCulture, baseCTransRecord0230, _
