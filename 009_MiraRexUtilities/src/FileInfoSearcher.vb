@@ -259,7 +259,7 @@ Public Class FileInfoSearcher
 #Region "properties"
 
     Private myStartFolderName As String = String.Empty
-    Private myFileNamePattern As String = "*"
+    Private myFileNamePattern As String = DefaultFileNamePattern
     Private myIncludeSubfolders As Boolean = True
     Private myMinimumFileSize As Long
     Private myMaximumFileSize As Long = Long.MaxValue
@@ -510,7 +510,7 @@ Public Class FileInfoSearcher
                 OnStartFolderNameChanged()
             End If
             If FileNamePattern.Length = 0 Then
-                myFileNamePattern = "*"
+                myFileNamePattern = DefaultFileNamePattern
                 OnFileNamePatternChanged()
             End If
             ' Sizes are stored in the chosen unit and converted only here, so changing
