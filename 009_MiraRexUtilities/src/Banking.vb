@@ -38,10 +38,10 @@ Public Class SepaHelper
         Dim bban As String = myBankCode & New String("0"c, 10 - myAccountNumber.Length) & myAccountNumber
         ' The 24-digit number exceeds Int64, so Decimal is used; 98 minus (value mod 97) always
         ' falls in 1..98.
-        Dim iban As Integer = 98 - Convert.ToInt32(Decimal.Remainder(CDec(bban & NumericalCountryCodeGermany), 97))
+        Dim checkDigits As Integer = 98 - Convert.ToInt32(Decimal.Remainder(CDec(bban & NumericalCountryCodeGermany), 97))
 
         ' D2 keeps single-digit check digits two wide, so the result is always 22 characters.
-        Return String.Format(CultureInfo.InvariantCulture, "{0}{1:D2}{2}", CountryCodeGermany, iban, bban)
+        Return String.Format(CultureInfo.InvariantCulture, "{0}{1:D2}{2}", CountryCodeGermany, checkDigits, bban)
     End Function
 
     Public Function GetNumericalCountryCode(ByVal countryCode As String) As String
