@@ -34,10 +34,10 @@ Public Class AnsatzerfassungData
 
     ' 5: 30.10.2003: Eigene Sichten hinzugefügt.
 
-    ' 4: 20.06.2003: HIP-43/SB-1: Ansätze aus dem HH "Soll" werden 
+    ' 4: 20.06.2003: Ansätze aus dem HH "Soll" werden 
     '                jetzt angezeigt, p-Soll-Ergebnisse hinzugefügt.
 
-    ' 3: 18.02.2003: HIP-3.41: Anzeige des letzten Kommentars
+    ' 3: 18.02.2003: Anzeige des letzten Kommentars
     '                an entsprechender Steuerung
 
     ' 2: 28.10.2002: Die Nebenrechnungswerte werden nicht mehr
