@@ -57,20 +57,20 @@ Partial Public Class AnsatzerfassungControl
 
             ' The counter is shared by the four positive filters and reset before the negative
             ' ones, so each set starts from zero. Unterkonto uses the overload without it.
-            Dim relationZaehler As Integer = 0
+            Dim digitFilterStart As Integer = 0
 
-            AddFilter(bc, relationZaehler, cFilterSachbuchteil, 2, False)
-            AddFilter(bc, relationZaehler, cFilterGliederung, 4, False)
-            AddFilter(bc, relationZaehler, cFilterObjekt, 2, False)
-            AddFilter(bc, relationZaehler, cFilterGruppierung, 4, False)
+            AddFilter(bc, digitFilterStart, cFilterSachbuchteil, 2, False)
+            AddFilter(bc, digitFilterStart, cFilterGliederung, 4, False)
+            AddFilter(bc, digitFilterStart, cFilterObjekt, 2, False)
+            AddFilter(bc, digitFilterStart, cFilterGruppierung, 4, False)
             AddFilter(bc, cFilterUnterkonto, 6, False)
 
-            relationZaehler = 0
+            digitFilterStart = 0
 
-            AddFilter(bc, relationZaehler, cNegativeFilterSachbuchteil, 2, True)
-            AddFilter(bc, relationZaehler, cNegativeFilterGliederung, 4, True)
-            AddFilter(bc, relationZaehler, cNegativeFilterObjekt, 2, True)
-            AddFilter(bc, relationZaehler, cNegativeFilterGruppierung, 4, True)
+            AddFilter(bc, digitFilterStart, cNegativeFilterSachbuchteil, 2, True)
+            AddFilter(bc, digitFilterStart, cNegativeFilterGliederung, 4, True)
+            AddFilter(bc, digitFilterStart, cNegativeFilterObjekt, 2, True)
+            AddFilter(bc, digitFilterStart, cNegativeFilterGruppierung, 4, True)
             AddFilter(bc, cNegativeFilterUnterkonto, 6, True)
 
             Dim verursachendeOeNummer As String = cFilterVerursachendeOENummer.Text
