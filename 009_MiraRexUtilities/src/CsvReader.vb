@@ -110,7 +110,7 @@ Public Class CsvReader
         Dim currentValueIsQuoted As Boolean
         Dim inQuotes As Boolean
         Dim firstRowSeparatorChar As Char
-        Dim maxRowSeparatorIndex As Integer
+        Dim rowSeparatorLength As Integer
         Dim currentChar As Integer
         Dim actualChar As Char
 
@@ -122,7 +122,7 @@ Public Class CsvReader
         ' matched after it. The constructor guarantees the separator has at least one
         ' character.
         firstRowSeparatorChar = myRowSeparator(0)
-        maxRowSeparatorIndex = myRowSeparator.Length
+        rowSeparatorLength = myRowSeparator.Length
 
         While True
             'Abort loop if no more chars could be read.
@@ -171,7 +171,7 @@ Public Class CsvReader
                 ' row ends here whether or not they match. A character that does not match has
                 ' already been read and is dropped. End of stream also ends the row.
                 Dim rowSeparatorIndex As Integer = 1
-                While rowSeparatorIndex < maxRowSeparatorIndex
+                While rowSeparatorIndex < rowSeparatorLength
                     currentChar = mySourceReader.Read()
 
                     If currentChar < 0 Then
