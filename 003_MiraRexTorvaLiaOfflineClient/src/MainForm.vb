@@ -59,7 +59,7 @@ Public Class MainForm
     ''' The window title names the file being edited (opened, or saved under a new name).
     ''' </summary>
     Private Sub ShowFileNameInTitle(ByVal fileName As String)
-        Text = System.IO.Path.GetFileNameWithoutExtension(fileName) & " - SF Buchungsplan Offline"
+        Text = System.IO.Path.GetFileNameWithoutExtension(fileName) & " - " & DefaultWindowTitle
     End Sub
 
     Private Sub CloseFile()
