@@ -39,14 +39,14 @@ Public Class ScriptAndCodeTests
 
   ''' <summary>
   ''' The object model writes a date field's default as a Visual Basic literal on the 24-hour clock, with the time of
-  ''' day that the field's usage keeps.
+  ''' day that the field's usage keeps and no fraction of a second, which a Visual Basic date literal can't hold.
   ''' </summary>
   <Fact>
   Public Sub DateTimeDefaultsBecomeVisualBasicLiterals()
     Dim due As New FieldTypes.DateTimeField("Due", False, #2000-01-01#, #2099-12-31#, #2024-03-01#)
-    Assert.Equal("#3/1/2024 00:00:00.0000000#", due.FormatValueForVb(due.UntypedDefaultValue))
+    Assert.Equal("#3/1/2024 00:00:00#", due.FormatValueForVb(due.UntypedDefaultValue))
     Dim start As New FieldTypes.DateTimeField("Start", False, #2000-01-01#, #2099-12-31#, #2024-03-01 15:30:00#, FieldTypes.DateTimeField.DateTimeUsage.DateAndTime)
-    Assert.Equal("#3/1/2024 15:30:00.0000000#", start.FormatValueForVb(start.UntypedDefaultValue))
+    Assert.Equal("#3/1/2024 15:30:00#", start.FormatValueForVb(start.UntypedDefaultValue))
   End Sub
 
 End Class

@@ -215,7 +215,7 @@ Partial Public Class DateTimeField
         Else
             ' Backslashes escape #, / and : so the VB date literal keeps those characters whatever
             ' separators the current culture uses.
-            Return String.Format("{0:\#M\/d\/yyyy HH\:mm\:ss\.fffffff\#}", _
+            Return String.Format("{0:\#M\/d\/yyyy HH\:mm\:ss\#}", _
             CType(value, Date))
         End If
     End Function

@@ -216,7 +216,7 @@ Public Class DateTimeField
 		Else
 			' Produces a Visual Basic date literal between # signs, month first, for generated
 			' code. Nothing and DBNull give an empty string.
-			Return String.Format("{0:\#M\/d\/yyyy HH\:mm\:ss\.fffffff\#}", CType(value, DateTime))
+			Return String.Format("{0:\#M\/d\/yyyy HH\:mm\:ss\#}", CType(value, DateTime))
 		End If
 	End Function
 
