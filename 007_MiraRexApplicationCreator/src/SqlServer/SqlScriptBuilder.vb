@@ -389,12 +389,12 @@ Namespace SqlServer
             LineEnd()
             Line()
             ' Zero rows from either branch means the record does not exist yet. The insert writes
-            ' status 0 after inserting and status 1 where its permission check fails.
+            ' status 0 after inserting and rolls back where its permission check fails.
             IndentIf()
             Line("@RowCount = 0")
             LineBegin()
             Line()
-            AppendInsertIntoFirstTableScript(view, parameters, False, "SET @ImportScriptStatus = 0;", "SET @ImportScriptStatus = 1;")
+            AppendInsertIntoFirstTableScript(view, parameters, False, "SET @ImportScriptStatus = 0;", "ROLLBACK TRANSACTION;")
             LineEnd()
 
             IndentIf()
