@@ -108,8 +108,8 @@ Public Class RemainingTimeEstimater
 					End If
 					' Rounds to the nearest step: 5 seconds below 1 hour, 1 minute below 1
 					' day, otherwise 1 hour. Example: 62 s gives 60 s, and 63 s gives 65 s.
-					remainingTicks = (remainingTicks _
-					  + scale \ 2) \ scale * scale
+					remainingTicks = ((remainingTicks _
+					  + scale \ 2) \ scale) * scale
 					' An estimate under half a step would round to 0 and read as finished, so
 					' one step is shown instead. Example: 2 s gives 5 s.
 					If remainingTicks = 0L Then

@@ -36,6 +36,13 @@ Public Class MiscellaneousTests
   End Sub
 
   <Fact>
+  Public Sub RemainingTimeIsExtrapolatedAndRoundedToFiveSeconds()
+    Dim estimater As New RemainingTimeEstimater()
+    Threading.Thread.Sleep(5100)
+    Assert.InRange(estimater(0.25F).TotalSeconds, 15.0, 20.0)
+  End Sub
+
+  <Fact>
   Public Sub CryptoHelperDecryptsWhatItEncrypted()
     Dim secret As String = CryptoHelper.Encrypt("Kennwort ä")
     Assert.NotEqual(secret, CryptoHelper.Encrypt("Kennwort ä"))
