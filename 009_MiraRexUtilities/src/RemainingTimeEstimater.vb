@@ -224,11 +224,11 @@ Public Class RemainingTimeEstimater
 	Public ReadOnly Property FinishTime(ByVal completionRatio As Single) As DateTime
 		Get
 			' lastReturnTime stays Nothing (Date.MinValue) until RemainingTime has computed
-			' once, and this early return does not compute. Start() does not reset it.
+			' once, so RemainingTime is asked first: its first call always computes.
+			Dim remaining As TimeSpan = Me.RemainingTime(completionRatio)
 			If Me.lastReturnTime = Nothing Then
 				Return Date.MaxValue
 			End If
-			Dim remaining As TimeSpan = Me.RemainingTime(completionRatio)
 			' An unknown remaining time of TimeSpan.MaxValue would make Add throw, so the
 			' result is capped at Date.MaxValue.
 			If Date.MaxValue - Me.lastReturnTime < remaining Then
@@ -357,7 +357,7 @@ Public Class RemainingTimeEstimater
 	  ByVal showRemainingTime As Boolean, ByVal showFinishTime As Boolean) As String
 		' The remaining text is built before the finish text. On a first call this computes an
 		' estimate and sets lastReturnTime, which FinishTime needs. If showRemainingTime is
-		' False on the first call, the finish text stays empty.
+		' False, FinishTime computes the estimate itself.
 		Dim elapsedText As String
 		If showElapsedTime Then
 			elapsedText = Me.ElapsedTimeText

@@ -36,10 +36,12 @@ Public Class MiscellaneousTests
   End Sub
 
   <Fact>
-  Public Sub RemainingTimeIsExtrapolatedAndRoundedToFiveSeconds()
+  Public Sub RemainingAndFinishTimeAreEstimatedAfterFiveSeconds()
     Dim estimater As New RemainingTimeEstimater()
+    Dim finishOnly As New RemainingTimeEstimater()
     Threading.Thread.Sleep(5100)
     Assert.InRange(estimater(0.25F).TotalSeconds, 15.0, 20.0)
+    Assert.StartsWith("Fertig bis: ", finishOnly.GetCompleteText(0.01F, False, False, True))
   End Sub
 
   <Fact>
