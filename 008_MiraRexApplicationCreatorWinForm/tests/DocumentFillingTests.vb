@@ -46,4 +46,43 @@ Public Class DocumentFillingTests
     completer.MainForm.Close()
   End Sub
 
+  ''' <summary>A picture, whose text frame Word refuses to read, and a text box after it.</summary>
+  Public Class Picture
+    Public ReadOnly Property TextFrame As Object
+      Get
+        Throw New Runtime.InteropServices.COMException("Dieses Objekt unterstützt keinen angefügten Text.")
+      End Get
+    End Property
+  End Class
+
+  Public Class TextBox
+    Public ReadOnly Property TextFrame As TextBox = Me
+    Public ReadOnly Property HasText As Boolean = True
+    Public Property TextRange As Object
+  End Class
+
+  ''' <summary>
+  ''' A picture in the document, such as a logo, does not stop the Word filler: the text box after it is
+  ''' filled too, and the pass over the shapes reports its own time.
+  ''' </summary>
+  <Fact>
+  Public Sub WordFillerFillsTextBoxAfterPicture()
+    Dim completer As ApplicationCompleter = Program.Start(Program.CreateDescription())
+    completer.MainForm.Show()
+    Dim values As New PlaceholderNameValueDictionary
+    values.Add("Kunde", completer.ApplicationDescription.Database.Tables("Customer").Fields("CustomerName"), "Meier", "Meier")
+    Dim word As Object = MiraRex.RunningObjects.GetObject(, "Word.Application")
+    Dim boxText As Object = word.Documents.Open("Textfeld")
+    boxText.Range.Text = "An {Kunde}"
+    Dim box As New TextBox With {.TextRange = boxText.Range}
+    Dim document As Object = word.Documents.Open("Logo.docx")
+    document.Range.ShapeRange.Add(New Picture)
+    document.Range.ShapeRange.Add(box)
+    Dim args As New FillDocumentArgs("Logo.docx", values)
+    Assert.True(New MicrosoftWordDocumentFiller().FillDocument(args))
+    Assert.Equal("An Meier", boxText.Range.Text)
+    Assert.Contains(args.DiagnosticMessages, Function(m) m.Text.StartsWith("Textfelder durchlaufen [V2FillShapeRangePlaceholders] dauerte"))
+    completer.MainForm.Close()
+  End Sub
+
 End Class

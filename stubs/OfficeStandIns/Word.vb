@@ -3,7 +3,8 @@
 ' MicrosoftWordDocumentFiller call; the typed text is kept in Selection.Text, and a document is plain
 ' text in memory, where a test can read it. It reads no file: opening a document that is open already
 ' gives that document, as Word does, and a new one starts empty. A document has one story and one
-' section, and no bookmarks, form fields, content controls, shapes, headers or footers.
+' section, and no bookmarks, form fields, content controls, headers or footers; its shapes are those that a
+' caller adds to its Range's ShapeRange.
 
 Imports System.Runtime.InteropServices
 
@@ -52,6 +53,7 @@ End Class
 
 Public Class WordDocument
     Friend ReadOnly Content As New System.Text.StringBuilder
+    Friend ReadOnly Shapes As New List(Of Object)
 
     Public Sub New(ByVal application As WordApplication, ByVal fullName As String)
         Me.Application = application
@@ -102,7 +104,13 @@ Public Class WordRange
     Public Property [End] As Integer
     Public ReadOnly Property Find As WordFind
     Public ReadOnly Property Bookmarks As New List(Of Object)
-    Public ReadOnly Property ShapeRange As New List(Of Object)
+
+    ''' <summary>The shapes of the whole document, as the one story anchors them all.</summary>
+    Public ReadOnly Property ShapeRange As List(Of Object)
+        Get
+            Return myDocument.Shapes
+        End Get
+    End Property
 
     Friend ReadOnly Property Document As WordDocument
         Get

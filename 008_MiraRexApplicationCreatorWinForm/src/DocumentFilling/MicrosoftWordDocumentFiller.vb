@@ -374,12 +374,18 @@ Namespace DocumentFilling
 				For Each shape As Object In range.ShapeRange
 					shapeCounter += 1
 					StartTimeMeasuring(args, [String].Format("ShapeRange {0:N0}", shapeCounter))
-					Dim textFrame As Object = shape.TextFrame
-					If textFrame IsNot Nothing AndAlso textFrame.HasText Then
-						Dim tr As Object = textFrame.TextRange
-						V2FillTextPlaceholders(tr, args, storyRangeNumber, sectionNumber, headerNumber, footerNumber)
-						V2FillBookmarkPlaceholders(tr, args, normalizedValues, legacyFormFieldBookmarkNames)
-					End If
+					' A shape without text, such as a picture, refuses its text frame; the next
+					' shapes are still filled.
+					Try
+						Dim textFrame As Object = shape.TextFrame
+						If textFrame IsNot Nothing AndAlso textFrame.HasText Then
+							Dim tr As Object = textFrame.TextRange
+							V2FillTextPlaceholders(tr, args, storyRangeNumber, sectionNumber, headerNumber, footerNumber)
+							V2FillBookmarkPlaceholders(tr, args, normalizedValues, legacyFormFieldBookmarkNames)
+						End If
+					Catch comex As COMException
+						args.RemarksFromFiller.Add(comex.Message)
+					End Try
 					StopTimeMeasuring(args)
 				Next
 			Catch ex As InvalidOperationException
