@@ -342,8 +342,8 @@ Public Class RecursiveReferenceTableControl
         End Sub
         Private Sub myTreeView_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles myTreeView.KeyDown
             If e.KeyCode = Keys.Return AndAlso (Not e.Shift AndAlso Not e.Control AndAlso Not e.Alt) Then
-                ' With no node selected this assigns Guid.Empty, not DBNull.
-                DatabaseValue = myTreeView.SelectedPrimaryKey
+                ' With no row selected (Guid.Empty), as right after ShowDropDown, the value stays.
+                If myTreeView.SelectedPrimaryKey <> Guid.Empty Then DatabaseValue = myTreeView.SelectedPrimaryKey
                 HideDropDown()
                 e.Handled = True
             End If

@@ -86,4 +86,41 @@ Public Class DataFormTests
     Assert.Equal(DBNull.Value, box.DatabaseValue)
   End Sub
 
+  ''' <summary>
+  ''' A reference into a tree of rows (a table that refers to itself) keeps its row when the user opens the tree,
+  ''' which shows no row chosen, and presses Enter at once.
+  ''' </summary>
+  <Fact>
+  Public Sub TreeReferenceKeepsItsRowOnEnterBeforeAChoice()
+    Dim description As ApplicationDescription = Program.CreateDescription()
+    Dim category As Table = description.Database.Tables.Add("Category")
+    category.Fields.Add(New FieldTypes.StringField("CategoryName", False, 1, 80)).CreateIndex(True, True).SetRowDescribing()
+    Dim parent As Field = category.Fields.Add(New FieldTypes.ReferenceField(category, True))
+    parent.CreateIndex(True).Fields.Add("CategoryName")
+    category.AddEditView().Permissions.Grant(description.Roles("Clerk"), Operations.Full)
+    Dim factory As New TableDataFactory
+    Dim rows As New DataTable
+    rows.Columns.Add(category.PrimaryKeyField.Name, GetType(Guid))
+    rows.Columns.Add(parent.Name, GetType(Guid))
+    rows.Columns.Add("CategoryName", GetType(String))
+    Dim id As Guid = Guid.NewGuid
+    rows.Rows.Add(id, DBNull.Value, "Obst")
+    factory.Tables("Category") = rows
+
+    Dim completer As ApplicationCompleter = Program.Start(description, factory)
+    Dim box = DirectCast(completer.ControlCreators.CreateControl(New ControlCreatorInfo(parent, True, False)), RecursiveReferenceTableControl)
+    Dim form As New Form
+    form.Controls.Add(box)
+    form.Show()
+    box.DatabaseValue = id
+    ' A click on the arrow reaches the combo box as CBN_DROPDOWN (7) in a reflected WM_COMMAND.
+    Dim combo As ComboBox = Program.ControlsOf(Of ComboBox)(box).Single
+    Dim flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+    GetType(ComboBox).GetMethod("WndProc", flags).Invoke(combo, {Message.Create(combo.Handle, &H2111, New IntPtr(7 << 16), IntPtr.Zero)})
+    Dim tree As Object = combo.GetType().GetProperty("TreeView").GetValue(combo)
+    GetType(Control).GetMethod("OnKeyDown", flags).Invoke(tree, {New KeyEventArgs(Keys.Return)})
+    Assert.Equal(id, box.DatabaseValue)
+    form.Close()
+  End Sub
+
 End Class
