@@ -35,7 +35,7 @@ Public Class FindResult
 	Friend Sub New(ByVal partialPrimaryKeys As System.Collections.Generic.List(Of Guid))
 		If partialPrimaryKeys Is Nothing Then _
 			Throw New ArgumentNullException("partialPrimaryKeys")
-		' An empty list gives an empty array, and the result is still KeyFound.
+		' An empty list gives an empty array, and the result is Canceled.
 		Dim AllFoundPrimaryKeys(partialPrimaryKeys.Count - 1) As Guid
 		Dim Index As Integer = AllFoundPrimaryKeys.GetLowerBound(0)
 		For Each Key As Guid In partialPrimaryKeys
@@ -98,7 +98,12 @@ Public Class FindResult
 	Private Sub NewPrimaryKeys(ByVal allFoundPrimaryKeys() As Guid)
 		If allFoundPrimaryKeys Is Nothing Then _
 			Throw New ArgumentNullException("allFoundPrimaryKeys")
-		myResultType = FindResultType.KeyFound
+		' An empty key list means nothing was chosen, so it is not reported as KeyFound.
+		If allFoundPrimaryKeys.Length = 0 Then
+			myResultType = FindResultType.Canceled
+		Else
+			myResultType = FindResultType.KeyFound
+		End If
 		' The array is stored as passed, so a caller of the array constructor still shares it.
 		myFoundPrimaryKeys = allFoundPrimaryKeys
 	End Sub

@@ -29,6 +29,35 @@ Public Class ServerScreensTests
   End Sub
 
   ''' <summary>
+  ''' A table with many rows opens its master form through the find dialog: a user who unselects the found row
+  ''' and presses OK has chosen nothing, and no form opens.
+  ''' </summary>
+  <Fact>
+  Public Sub FindDialogWithNoRowSelectedOpensNoForm()
+    Dim description As ApplicationDescription = Program.CreateDescription()
+    Dim customer As Table = description.Database.Tables("Customer")
+    customer.ManyRowsExpected = True
+    Dim factory As New TableDataFactory
+    Dim rows As New DataTable
+    rows.Columns.Add(customer.PrimaryKeyField.Name, GetType(Guid))
+    rows.Columns.Add("CustomerName", GetType(String))
+    rows.Rows.Add(Guid.NewGuid, "Meier")
+    factory.Tables("Customer") = rows
+    Dim completer As ApplicationCompleter = Program.Start(description, factory)
+    completer.MainForm.Show()
+    Dim editor As MasterFormEditor = Nothing
+    Dialogs.Answer(Of FindDialog)(
+      Sub(dialog)
+        Dim button = Function(text As String) Program.ControlsOf(Of Button)(dialog).First(Function(b) b.Text.Replace("&", "") = text)
+        button("Suchen").PerformClick()
+        Program.ControlsOf(Of DataGridView)(dialog).Single(Function(g) g.Name = "cGridResults").ClearSelection()
+        button("OK").PerformClick()
+      End Sub, Sub() editor = completer.ShowDatabaseForm(customer.MasterForm, False))
+    Assert.Null(editor)
+    completer.MainForm.Close()
+  End Sub
+
+  ''' <summary>
   ''' The find dialog's limit dialog, opened without a limit, closes with Abbrechen: leaving the empty box for the
   ''' Abbrechen button neither keeps the focus in the box nor shows the error message.
   ''' </summary>

@@ -3,8 +3,8 @@ Imports MiraRex.ApplicationCreator.AdHocAnalysis
 Imports MiraRex.ApplicationCreator.FieldTypes
 
 ''' <summary>
-''' The program's SQL Server factory, except that the views' adapters fill from ADO.NET DataTables of the test
-''' (keyed by table name) instead of a server; their commands are the factory's own.
+''' The program's SQL Server factory, except that the views' and the searches' adapters fill from ADO.NET DataTables
+''' of the test (keyed by table name) instead of a server; their commands are the factory's own.
 ''' </summary>
 Public Class TableDataFactory
   Implements IDBFactory
@@ -60,7 +60,7 @@ Public Class TableDataFactory
   End Function
 
   Public Function CreateDataAdapter(ByVal criteria As SearchCriteriaCollection, ByVal connection As IDbConnection, ByVal fieldsToReturn() As ViewField) As IDbDataAdapter Implements IDBFactory.CreateDataAdapter
-    Return myServer.CreateDataAdapter(criteria, connection, fieldsToReturn)
+    Return Adapter(criteria.FindView, myServer.CreateDataAdapter(criteria, connection, fieldsToReturn))
   End Function
 
   Public Function CreateDataAdapter(ByVal procedure As Procedure, ByVal connection As IDbConnection) As IDbDataAdapter Implements IDBFactory.CreateDataAdapter
