@@ -226,9 +226,9 @@ Partial Public MustInherit Class TableEditorBase
     Public Sub DeleteAllDetailRows() Implements ITableEditor.DeleteAllDetailRows
         ' Before any load there are no tables, so there is nothing to delete.
         If Me.myDataAccessor.Data.Tables.Count <= 0 Then Return
-        ' Returns without deleting when Edit is not granted and the reference field cascades
+        ' Returns without deleting when Delete is not granted and the reference field cascades
         ' deletes.
-        If Not Me.myCurrentUserPermissions.IsGranted(Operations.UpdateFirstTable) AndAlso TypeOf Me.myDataForm Is DetailForm AndAlso CType(Me.myDataForm, DetailForm).ReferenceField.CascadeDeletes Then
+        If Not Me.myCurrentUserPermissions.IsGranted(Operations.DeleteFromFirstTable) AndAlso TypeOf Me.myDataForm Is DetailForm AndAlso CType(Me.myDataForm, DetailForm).ReferenceField.CascadeDeletes Then
             Return
         End If
         For Each rowView As DataRowView In Me.myDataAccessor.Data.Tables(0).DefaultView

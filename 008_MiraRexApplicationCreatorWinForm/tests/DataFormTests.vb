@@ -62,6 +62,46 @@ Public Class DataFormTests
   End Sub
 
   ''' <summary>
+  ''' Deleting a customer whose orders the database deletes with it leaves the orders to the database where the
+  ''' user may change orders but not delete them: deleting them here would send deletes that the database refuses.
+  ''' </summary>
+  <Fact>
+  Public Sub CascadingDetailRowsStayWithoutDeletePermission()
+    Dim description As ApplicationDescription = Program.CreateDescription()
+    Dim orders As DetailForm = description.Database.Tables("Customer").MasterForm.DetailForms(0)
+    orders.ReferenceField.CascadeDeletes = True
+    orders.View.Permissions.Revoke(description.Roles("Clerk"), Operations.DeleteFromFirstTable)
+    Dim id As Guid = Guid.NewGuid
+    Dim completer As ApplicationCompleter = Program.Start(description, CustomerWithOrder(description, id))
+    completer.MainForm.Show()
+    Dim editor As MasterFormEditor = completer.ShowDatabaseForm(description.Database.Tables("Customer").MasterForm, id)
+    Application.DoEvents()
+    Assert.True(editor.PerformCommand(IDataDocument.DataDocumentCommand.Delete, False))
+    Dim orderEditor As TableEditor = Program.ControlsOf(Of TableEditor)(editor).Single(Function(e) e.DataForm Is orders)
+    Assert.Equal(DataRowState.Unchanged, orderEditor.Accessor.FirstTable.Rows(0).RowState)
+    ' The deleted customer is not saved.
+    Dialogs.Answer(Of Form)(Sub(box) box.DialogResult = DialogResult.No, Sub() completer.MainForm.Close())
+  End Sub
+
+  ''' <summary>The rows of the screens: one customer (id) with one order.</summary>
+  Private Function CustomerWithOrder(ByVal description As ApplicationDescription, ByVal id As Guid) As TableDataFactory
+    Dim factory As New TableDataFactory
+    Dim customers As New DataTable
+    customers.Columns.Add(description.Database.Tables("Customer").PrimaryKeyField.Name, GetType(Guid))
+    customers.Columns.Add("CustomerName", GetType(String))
+    customers.Rows.Add(id, "Meier")
+    factory.Tables("Customer") = customers
+    Dim order As Table = description.Database.Tables("SalesOrder")
+    Dim orders As New DataTable
+    orders.Columns.Add(order.PrimaryKeyField.Name, GetType(Guid))
+    orders.Columns.Add(order.Fields.OfType(Of FieldTypes.ReferenceField).Single.Name, GetType(Guid))
+    orders.Columns.Add("OrderNumber", GetType(Integer))
+    orders.Rows.Add(Guid.NewGuid, id, 1)
+    factory.Tables("SalesOrder") = orders
+    Return factory
+  End Function
+
+  ''' <summary>
   ''' A file name box that a form sets read-only, and then editable again, gets its clear and search buttons back.
   ''' </summary>
   <Fact>

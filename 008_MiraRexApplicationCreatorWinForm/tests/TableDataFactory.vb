@@ -16,8 +16,10 @@ Public Class TableDataFactory
     Inherits DataAdapter
     Implements IDbDataAdapter
     Private ReadOnly mySource As DataTable
-    Public Sub New(ByVal source As DataTable, ByVal server As IDbDataAdapter)
+    Private ReadOnly myDetailReferenceField As ReferenceField
+    Public Sub New(ByVal source As DataTable, ByVal server As IDbDataAdapter, ByVal detailReferenceField As ReferenceField)
       mySource = source
+      myDetailReferenceField = detailReferenceField
       SelectCommand = server.SelectCommand
       InsertCommand = server.InsertCommand
       UpdateCommand = server.UpdateCommand
@@ -27,7 +29,15 @@ Public Class TableDataFactory
       Next
     End Sub
     Public Overrides Function Fill(ByVal dataSet As DataSet) As Integer
-      Return Fill(dataSet, "Table", mySource.CreateDataReader(), 0, 0)
+      Dim rows As DataTable = mySource
+      ' A detail view's adapter reads the rows of the parent key that its select command is given.
+      If myDetailReferenceField IsNot Nothing Then
+        rows = mySource.Clone()
+        For Each row As DataRow In mySource.Select(String.Format("{0} = '{1}'", myDetailReferenceField.Name, CType(SelectCommand.Parameters(0), IDataParameter).Value))
+          rows.ImportRow(row)
+        Next
+      End If
+      Return Fill(dataSet, "Table", rows.CreateDataReader(), 0, 0)
     End Function
     Public Property SelectCommand As IDbCommand Implements IDbDataAdapter.SelectCommand
     Public Property InsertCommand As IDbCommand Implements IDbDataAdapter.InsertCommand
@@ -35,8 +45,8 @@ Public Class TableDataFactory
     Public Property DeleteCommand As IDbCommand Implements IDbDataAdapter.DeleteCommand
   End Class
 
-  Private Function Adapter(ByVal view As View, ByVal server As IDbDataAdapter) As IDbDataAdapter
-    Return New TableAdapter(Tables(view.FirstViewTable.Table.Name), server)
+  Private Function Adapter(ByVal view As View, ByVal server As IDbDataAdapter, Optional ByVal detailReferenceField As ReferenceField = Nothing) As IDbDataAdapter
+    Return New TableAdapter(Tables(view.FirstViewTable.Table.Name), server, detailReferenceField)
   End Function
 
   Public Function CreateDataAdapter(ByVal view As View, ByVal connection As IDbConnection, ByVal useImport As Boolean) As IDbDataAdapter Implements IDBFactory.CreateDataAdapter
@@ -44,7 +54,7 @@ Public Class TableDataFactory
   End Function
 
   Public Function CreateDataAdapter(ByVal view As View, ByVal connection As IDbConnection, ByVal detailReferenceField As ReferenceField) As IDbDataAdapter Implements IDBFactory.CreateDataAdapter
-    Return Adapter(view, myServer.CreateDataAdapter(view, connection, detailReferenceField))
+    Return Adapter(view, myServer.CreateDataAdapter(view, connection, detailReferenceField), detailReferenceField)
   End Function
 
   Public Function CreateConnection() As IDbConnection Implements IDBFactory.CreateConnection
