@@ -1081,8 +1081,12 @@ Partial Public Class MasterFormEditor
                        Return TrySave()
 
                    Case IDataDocument.DataDocumentCommand.Delete
-                       MasterTableEditor.DeleteCurrentRow()
-                       Return True
+                       ' A table that confirms its deletes asks in its editor, so the user is not
+                       ' asked twice.
+                       If UserConfirmsCommand(askUserFirst AndAlso Not myMasterForm.Table.ConfirmDelete, "Möchten Sie diesen Datensatz löschen?") Then
+                           MasterTableEditor.DeleteCurrentRow()
+                           Return True
+                       End If
                    Case IDataDocument.DataDocumentCommand.AddNew
                        MasterTableEditor().AddNewRow()
                    Case IDataDocument.DataDocumentCommand.Duplicate

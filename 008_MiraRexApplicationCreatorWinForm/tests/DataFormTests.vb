@@ -62,6 +62,29 @@ Public Class DataFormTests
   End Sub
 
   ''' <summary>
+  ''' Deleting a customer from the main form's menu asks first: a user who cancels keeps the customer.
+  ''' </summary>
+  <Fact>
+  Public Sub DeleteFromTheMenuAsksFirst()
+    Dim description As ApplicationDescription = Program.CreateDescription()
+    ' The customer's order goes with it, so nothing refuses the delete.
+    description.Database.Tables("Customer").MasterForm.DetailForms(0).ReferenceField.CascadeDeletes = True
+    Dim id As Guid = Guid.NewGuid
+    Dim completer As ApplicationCompleter = Program.Start(description, CustomerWithOrder(description, id))
+    completer.MainForm.Show()
+    Dim editor As MasterFormEditor = completer.ShowDatabaseForm(description.Database.Tables("Customer").MasterForm, id)
+    Application.DoEvents()
+    Dim questions As New List(Of String)
+    Dialogs.Answer(Of Form)(Sub(box)
+                              questions.Add(box.Text)
+                              box.Close()
+                            End Sub, Sub() completer.MainForm.PerformDataDocumentCommand(IDataDocument.DataDocumentCommand.Delete, True))
+    Assert.Single(questions)
+    Assert.False(editor.HasChanges())
+    completer.MainForm.Close()
+  End Sub
+
+  ''' <summary>
   ''' Deleting a customer whose orders the database deletes with it leaves the orders to the database where the
   ''' user may change orders but not delete them: deleting them here would send deletes that the database refuses.
   ''' </summary>
