@@ -36,7 +36,7 @@ Partial Public Class MembershipTableEditor
     Private Sub EnableButtons()
         cButtonAdd.Enabled = _
           (cListNonmembers.SelectedIndex >= 0) _
-          And CurrentUserPermissions.IsGranted(Rules.Operations.ReadData)
+          And CurrentUserPermissions.IsGranted(Operations.InsertIntoFirstTable)
         cButtonRemove.Enabled = _
           (cListMembers.SelectedIndex >= 0) _
           And CurrentUserPermissions.IsGranted(Rules.Operations.RemoveFromLists)
@@ -90,7 +90,7 @@ Partial Public Class MembershipTableEditor
 
     Private Sub AddMember()
         If (cListNonmembers.SelectedIndex >= 0) And _
-          CurrentUserPermissions.IsGranted(Rules.Operations.ReadData) Then
+          CurrentUserPermissions.IsGranted(Operations.InsertIntoFirstTable) Then
 
             ' Handlers can veto here, so pending edits elsewhere are checked before a new row
             ' is added.
