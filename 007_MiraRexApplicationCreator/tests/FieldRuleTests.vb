@@ -70,6 +70,14 @@ Public Class FieldRuleTests
   End Sub
 
   <Fact>
+  Public Sub NarrowingAnIntegerRangeDropsADefaultOutsideIt()
+    Dim quantity As New IntegerField("Quantity", False, 0, 100, 50)
+    quantity.MaxValue = 10
+    Assert.False(quantity.HasDefault)
+    Assert.Equal(10, quantity.MaxValue)
+  End Sub
+
+  <Fact>
   Public Sub EncryptedStringIsStoredEncryptedAndReadBackDecrypted()
     Dim accessor As DataAccessor = ContactAccessor()
     Dim secret As EncryptedStringField = DirectCast(accessor.Table.Fields("Secret"), EncryptedStringField)
