@@ -70,11 +70,20 @@ Public Class FieldRuleTests
   End Sub
 
   <Fact>
-  Public Sub NarrowingAnIntegerRangeDropsADefaultOutsideIt()
+  Public Sub NarrowingARangeDropsADefaultOutsideIt()
     Dim quantity As New IntegerField("Quantity", False, 0, 100, 50)
     quantity.MaxValue = 10
     Assert.False(quantity.HasDefault)
     Assert.Equal(10, quantity.MaxValue)
+    Dim weight As New FloatField("Weight", False, 0, 100, 50)
+    weight.SetRange(0, 10)
+    Dim price As New DecimalField("Price", False, 0, 100, 50)
+    price.SetRange(0, 10)
+    Dim count As New LongIntegerField("Count", False, 0, 100, 50)
+    count.SetRange(0, 10)
+    Dim due As New DateTimeField("Due", False, #1/1/2020#, #12/31/2030#, #6/1/2025#)
+    due.SetRange(#1/1/2020#, #12/31/2021#)
+    Assert.False(weight.HasDefault Or price.HasDefault Or count.HasDefault Or due.HasDefault)
   End Sub
 
   <Fact>

@@ -51,7 +51,7 @@ Partial Public Class DateTimeField
         ' DefaultValue setter trims it to the current usage.
         If Me.HasDefault Then
             If Me.DefaultValue < Me.MinValue Or Me.DefaultValue > Me.MaxValue Then
-                Me.UntypedDefaultValue = Nothing
+                Me.RemoveDefaultValue()
             Else
                 Me.DefaultValue = Me.DefaultValue
             End If

@@ -67,7 +67,7 @@ Public Class DateTimeField
 		MyBase.MaxObject = Me.TrimToUsage(maxValue)
 		If Me.HasDefault Then
 			If Me.DefaultValue < Me.MinValue Or Me.DefaultValue > Me.MaxValue Then
-				Me.UntypedDefaultValue = Nothing
+				Me.RemoveDefaultValue()
 			Else
 				Me.DefaultValue = Me.DefaultValue
 			End If

@@ -20,7 +20,7 @@ Public Class DecimalField
         Me.MinObject = minValue
         Me.MaxObject = maxValue
 
-        If Me.HasDefault AndAlso (Me.DefaultValue < minValue Or Me.DefaultValue > maxValue) Then Me.UntypedDefaultValue = Nothing
+        If Me.HasDefault AndAlso (Me.DefaultValue < minValue Or Me.DefaultValue > maxValue) Then Me.RemoveDefaultValue()
     End Sub
 
     Public Sub New(ByVal name As String, ByVal isNullable As Boolean, ByVal minValue As Decimal, ByVal maxValue As Decimal)

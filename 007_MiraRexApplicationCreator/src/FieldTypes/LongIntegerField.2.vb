@@ -39,7 +39,7 @@ Namespace FieldTypes
       MyBase.MinObject = minValue
       MyBase.MaxObject = maxValue
       'Reset DefaultValue if out of range
-      If HasDefault AndAlso (DefaultValue < minValue Or DefaultValue > maxValue) Then UntypedDefaultValue = Nothing
+      If HasDefault AndAlso (DefaultValue < minValue Or DefaultValue > maxValue) Then RemoveDefaultValue()
     End Sub
 
     ''' -----------------------------------------------------------------------------
