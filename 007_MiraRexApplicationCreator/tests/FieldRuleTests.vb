@@ -123,6 +123,17 @@ Public Class FieldRuleTests
   End Sub
 
   ''' <summary>
+  ''' The row change log keeps a field's old value as XML text; formatted, it reads as the value itself.
+  ''' </summary>
+  <Fact>
+  Public Sub ChangeLogValueIsFormattedAsTheLoggedValue()
+    Dim app As New ApplicationDescription("LogApp")
+    app.Database = New DatabaseDefinition("LogDb")
+    Dim oldValue As SerializableValueField(Of Object) = TableTypes.RowChangeLogTable.Create(app, 30).FieldValueTable.OldValueField
+    Assert.Equal("Muster", oldValue.FormatValue(oldValue.Serialize("Muster", True)))
+  End Sub
+
+  ''' <summary>
   ''' A letter address rule given no title fields builds the address from the gender, given name and surname as they
   ''' are entered.
   ''' </summary>

@@ -99,7 +99,7 @@ Namespace FieldTypes
       ElseIf value.GetType() Is DataTypeToSerialize Then
         Return MyBase.FormatValue(transaction, ignoreArbitraryRestrictions, value)
       Else
-        Return Me.FormatValue(transaction, ignoreArbitraryRestrictions, Me.Deserialize(value))
+        Return MyBase.FormatValue(transaction, ignoreArbitraryRestrictions, Me.Deserialize(value))
       End If
     End Function
 

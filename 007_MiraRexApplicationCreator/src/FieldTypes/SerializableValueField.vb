@@ -185,11 +185,11 @@ Namespace FieldTypes
       Else
 
         ' Only an exact type match counts as already deserialized. Anything else is taken as
-        ' stored XML text, deserialized, and formatted again.
+        ' stored XML text, deserialized, and formatted as the value it holds.
         If value.GetType() Is DataTypeToSerialize Then
           Return MyBase.FormatValue(transaction, ignoreArbitraryRestrictions, value)
         Else
-          Return FormatValue(transaction, ignoreArbitraryRestrictions, Deserialize(value))
+          Return MyBase.FormatValue(transaction, ignoreArbitraryRestrictions, Deserialize(value))
         End If
 
       End If
