@@ -134,6 +134,17 @@ Public Class FieldRuleTests
   End Sub
 
   ''' <summary>
+  ''' A web address handed in as a Uri is stored as it is written, escapes included, and so passes the field's check.
+  ''' </summary>
+  <Fact>
+  Public Sub UriFieldStoresAnEscapedAddressAsItIsWritten()
+    Dim web As New UriField("Website", True, 200, True)
+    Dim stored As String = web.ConvertToPoor(New Uri("https://www.example.com/Preisliste%202024.pdf"))
+    Assert.Equal("https://www.example.com/Preisliste%202024.pdf", stored)
+    Assert.Equal("", web.GetValueErrorMessage(stored))
+  End Sub
+
+  ''' <summary>
   ''' A letter address rule given no title fields builds the address from the gender, given name and surname as they
   ''' are entered.
   ''' </summary>

@@ -122,7 +122,7 @@ Namespace FieldTypes
             If value Is Nothing OrElse value.ToString().Length = 0 Then
                 Return String.Empty
             Else
-                Return value.ToString()
+                Return value.OriginalString
             End If
         End Function
 

@@ -170,7 +170,7 @@ Public Class UriField
     Then
       Return String.Empty
     Else
-      Return value.ToString()
+      Return value.OriginalString
     End If
   End Function 'ConvertToPoor
 
