@@ -254,4 +254,13 @@ Public Class FieldRuleTests
     Assert.Contains("ALTER TABLE dbo.Customer ALTER COLUMN CustomerName NVARCHAR(120) NOT NULL;", widen)
   End Sub
 
+  <Fact>
+  Public Sub EnumerationEntryActionsKeepTheDefaultOnItsEntry()
+    Dim status As New EnumerationField("Status", False, {"Open", "Closed"}, "Closed")
+    SampleDescription.Create().Database.Tables("Customer").Fields.Add(status)
+    Dim insert As String = New InsertEnumerationFieldEntry(status, "Closed", "InProgress").SqlServerUpdateStatement
+    Assert.Equal("Closed", status.DefaultEntry.Name)
+    Assert.Contains("ALTER TABLE dbo.Customer ADD CONSTRAINT DF_Customer_Status DEFAULT(2) FOR Status;", insert)
+  End Sub
+
 End Class

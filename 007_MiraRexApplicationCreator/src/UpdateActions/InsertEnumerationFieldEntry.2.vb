@@ -21,6 +21,9 @@ Namespace UpdateActions
 			If entry.Parent IsNot Nothing Then Throw New ArgumentException("The new entry must not yet belong to an EnumerationField.")
 
 			Dim field As EnumerationField = beforeEntry.Parent
+			' A default at or above beforeEntry moves up with the rows.
+			Dim defaultEntry As EnumerationField.Entry = field.DefaultEntry
+			If defaultEntry IsNot Nothing AndAlso defaultEntry.Value >= beforeEntry.Value Then SubActions.Add(New RemoveDefaultValue(field)) Else defaultEntry = Nothing
 
 			' Queued before the shift so the widened range already allows the highest value the
 			' UPDATE produces.
@@ -33,6 +36,7 @@ Namespace UpdateActions
 
 			' After the add, entry.Value is its appended position at the end.
 			field.Entries.MoveBefore(entry.Value, beforeEntry.Value)
+			If defaultEntry IsNot Nothing Then SubActions.Add(New IntroduceDefaultValue(field, defaultEntry.Value))
 		End Sub
 
 		Private Sub NewInternal(ByVal field As EnumerationField, ByVal beforeEntryName As String, ByVal entry As EnumerationField.Entry)

@@ -26,6 +26,9 @@ Namespace UpdateActions
 			If Not entry.Parent Is Nothing Then Throw New ArgumentException("The new entry must not yet belong to an EnumerationField.")
 
 			Dim f As EnumerationField = beforeEntry.Parent
+			' A default at or above the existing entry's value moves up with the rows.
+			Dim d As EnumerationField.Entry = f.DefaultEntry
+			If d IsNot Nothing AndAlso d.Value >= beforeEntry.Value Then SubActions.Add(New RemoveDefaultValue(f)) Else d = Nothing
 			SubActions.Add(New AddEnumerationFieldEntry(f, entry))
 			' Rows holding the existing entry's value or higher move up one. For example,
 			' inserting before value 2 turns 2 into 3 and 3 into 4. NULL rows are not changed.
@@ -33,6 +36,7 @@ Namespace UpdateActions
 			' Reorders the field's entry list so that it matches the values shifted in the
 			' database.
 			f.Entries.MoveBefore(entry.Value, beforeEntry.Value)
+			If d IsNot Nothing Then SubActions.Add(New IntroduceDefaultValue(f, d.Value))
 		End Sub
 		''' <summary>
 		''' Looks up the existing entry by name. An unknown name raises ArgumentException.
