@@ -261,6 +261,9 @@ Public Class FieldRuleTests
     Dim insert As String = New InsertEnumerationFieldEntry(status, "Closed", "InProgress").SqlServerUpdateStatement
     Assert.Equal("Closed", status.DefaultEntry.Name)
     Assert.Contains("ALTER TABLE dbo.Customer ADD CONSTRAINT DF_Customer_Status DEFAULT(2) FOR Status;", insert)
+    Dim remove As String = New RemoveEnumerationFieldEntry(status, "InProgress", "Open").SqlServerUpdateStatement
+    Assert.Equal("Closed", status.DefaultEntry.Name)
+    Assert.Contains("ALTER TABLE dbo.Customer ADD CONSTRAINT DF_Customer_Status DEFAULT(1) FOR Status;", remove)
   End Sub
 
 End Class

@@ -48,10 +48,15 @@ Namespace UpdateActions
 			If entry.Value < (field.Entries.Count - 1) Then
 				SubActions.Add(New DirectSql(Application, String.Format("UPDATE {0} SET {1} = {1} - 1 WHERE {1} > {2};", fieldTableTableName, field.Name, entry.Value)))
 			End If
+			' A default at or above the entry moves like the rows, the entry's own to the replacement.
+			Dim defaultEntry As EnumerationField.Entry = field.DefaultEntry
+			If defaultEntry IsNot Nothing AndAlso defaultEntry.Value >= entry.Value Then SubActions.Add(New RemoveDefaultValue(field)) Else defaultEntry = Nothing
+			If defaultEntry Is entry Then defaultEntry = replacementEntry
 			SubActions.Add(New ShrinkEnumerationFieldRange(field))
 			' Removed from the model only after ShrinkEnumerationFieldRange has read the old
 			' Entries.Count.
 			field.Entries.Remove(entry)
+			If defaultEntry IsNot Nothing Then SubActions.Add(New IntroduceDefaultValue(field, defaultEntry.Value))
 		End Sub
 
 		Private Sub NewInternal(ByVal entry As EnumerationField.Entry, ByVal replacementEntryName As String)

@@ -56,9 +56,14 @@ Namespace UpdateActions
 			If entry.Value < f.Entries.Count - 1 Then
 				SubActions.Add(New DirectSql(Me.Application, String.Format("UPDATE {0} SET {1} = {1} - 1 WHERE {1} > {2};", tn, f.Name, entry.Value)))
 			End If
+			' A default at or above the entry moves like the rows, the entry's own to the replacement.
+			Dim d As EnumerationField.Entry = f.DefaultEntry
+			If d IsNot Nothing AndAlso d.Value >= entry.Value Then SubActions.Add(New RemoveDefaultValue(f)) Else d = Nothing
+			If d Is entry Then d = replacementEntry
 			SubActions.Add(New ShrinkEnumerationFieldRange(f))
 
 			f.Entries.Remove(entry)
+			If d IsNot Nothing Then SubActions.Add(New IntroduceDefaultValue(f, d.Value))
 		End Sub
 		''' <summary>
 		''' The replacement name must exist in the same field as the entry.
