@@ -252,6 +252,8 @@ Public Class FieldRuleTests
     Assert.Contains("MailAddress LIKE '_%@_%._%'", rename)
     Dim widen As String = New ChangeStringFieldMaxLength(DirectCast(customer.Fields("CustomerName"), StringField), 120).SqlServerUpdateStatement
     Assert.Contains("ALTER TABLE dbo.Customer ALTER COLUMN CustomerName NVARCHAR(120) NOT NULL;", widen)
+    Dim sequence As String = New AddRowSequenceField(customer, "Sequence").SqlServerUpdateStatement
+    Assert.Contains("UPDATE dbo.Customer SET Sequence = 0;", sequence)
   End Sub
 
   <Fact>

@@ -17,8 +17,7 @@ Namespace FieldTypes
     Public Sub New(ByVal name As String)
       ' A sequence starts at 0, so the column is INTEGER.
       MyBase.New(name, False, 0, Integer.MaxValue)
-      ' The field is a system field hidden from searching and from the user interface.
-      SetSystemField()
+      ' The field is hidden from searching and from the user interface.
       UseForSearching = False
       ' Goes through the override below. Hidden passes, only Editable is refused.
       UserInterface = UserInterfaceOption.Hidden
